@@ -1,0 +1,30 @@
+Namespace Global.eTimeTrackLiteLibrary.Data.Master
+    Public Class ParallelDatabaseDetails
+        Public Property DatabaseName As String
+        Public Property DatabasePassword As String
+        Public Property DatabaseType As String
+        Public Property DatabaseUserName As String
+        Public Property Direction As String
+        Public Property EmployeeCode As String
+        Public Property InValue As String
+        Public Property IsParallelDatabaseDowload As Boolean
+        Public Property IsReservedField1 As Boolean
+        Public Property IsReservedField2 As Boolean
+        Public Property LogDate As String
+        Public Property LogDateFormat As String
+        Public Property LogDateTime As String
+        Public Property LogDateTimeFormat As String
+        Public Property LogTime As String
+        Public Property LogTimeFormat As String
+        Public Property OutValue As String
+        Public Property Port As String
+        Public Property ReservedField1 As String
+        Public Property ReservedField1Value As String
+        Public Property ReservedField2 As String
+        Public Property ReservedField2Value As String
+        Public Property ServerName As String
+        Public Property Service As String
+        Public Property TableName As String
+        Public Property WorkCode As String
+    End Class
+End Namespace
