@@ -398,7 +398,7 @@ Public Class CalculateAttendenceManagement
             'If EndTime is earlier than BeginTime then make Endtime for next day
             If CDate(BeginTime) > CDate(EndTime) Then
                 ' Example: OD 22:00 to 06:00 moves the end to 06:00 next day, an 8-hour span.
-                EndTime = DateAdd(DateInterval.Day, 1, EndTime).ToString("yyyy-MM-dd HH:mm:ss")
+                EndTime = DateAdd(DateInterval.Day, 1, CDate(EndTime)).ToString("yyyy-MM-dd HH:mm:ss")
             End If
 
             DVPunch = New DataView(LocalDataset.Tables("LogRecords"), "logDate =#" & BeginTime & "# ", "", DataViewRowState.CurrentRows)
@@ -446,7 +446,7 @@ Public Class CalculateAttendenceManagement
 
                 'If EndTime is earlier than BeginTime then make Endtime for next day
                 If CDate(BeginTime) > CDate(EndTime) Then
-                    EndTime = DateAdd(DateInterval.Day, 1, EndTime).ToString("yyyy-MM-dd HH:mm:ss")
+                    EndTime = DateAdd(DateInterval.Day, 1, CDate(EndTime)).ToString("yyyy-MM-dd HH:mm:ss")
                 End If
 
                 DVPunch = New DataView(LocalDataset.Tables("LogRecords"), "logDate =#" & BeginTime & "# ", "", DataViewRowState.CurrentRows)

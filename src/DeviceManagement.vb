@@ -530,4 +530,33 @@ Partial Public Class DeviceManagement
         objCommand.Parameters.AddWithValue("?", value)
     End Sub
 
+    ''' <summary>
+    ''' Copies one punch into a parallel database reached through OLE DB: the insert runs only when
+    ''' the check query finds no row. A failure is reported in objError.
+    ''' </summary>
+    Public Shared Sub AddDeviceLogsToParallelDatabase(ByVal InsertQuery As String, ByVal CheckQuery As String, ByVal ConnectionString As String, ByRef objError As ErrorObj)
+        Dim objConnection As New OleDbConnection(ConnectionString)
+        CopyLogToParallelDatabase(objConnection, Function(Sql) New OleDbCommand(Sql, objConnection), InsertQuery, CheckQuery, objError)
+    End Sub
+
+    ''' <summary>The same copy for a MySQL parallel database, reached through its ODBC driver.</summary>
+    Public Shared Sub AddDeviceLogsToParallelMySqlDatabase(ByVal InsertQuery As String, ByVal CheckQuery As String, ByVal ConnectionString As String, ByRef objError As ErrorObj)
+        Dim objConnection As New Odbc.OdbcConnection(ConnectionString)
+        CopyLogToParallelDatabase(objConnection, Function(Sql) New Odbc.OdbcCommand(Sql, objConnection), InsertQuery, CheckQuery, objError)
+    End Sub
+
+    Private Shared Sub CopyLogToParallelDatabase(ByVal objConnection As Object, ByVal NewCommand As Func(Of String, Object), ByVal InsertQuery As String, ByVal CheckQuery As String, ByRef objError As ErrorObj)
+        Try
+            objConnection.Open()
+            Dim objReader As Object = NewCommand(CheckQuery).ExecuteReader()
+            Dim IsCopied As Boolean = objReader.Read()
+            objReader.Close()
+            If Not IsCopied Then NewCommand(InsertQuery).ExecuteNonQuery()
+        Catch ex As Exception
+            objError.Message = ex.Message
+        Finally
+            objConnection.Close()
+        End Try
+    End Sub
+
 End Class
