@@ -158,12 +158,12 @@ Namespace Global.System.Data.OleDb
 
         ''' <summary>
         ''' Jet's (and SQL Server's) CREATE TABLE with SQLite's types; an AUTOINCREMENT or IDENTITY
-        ''' column beside another primary key is numbered by a trigger.
+        ''' column beside another primary key is numbered by a trigger (so it drops NOT NULL).
         ''' </summary>
         Private Function TranslateCreateTable(ByVal Sql As String) As String
             Dim TableName As String = Regex.Match(Sql, "create\s+table\s+([\w\[\]\.]+)", RegexOptions.IgnoreCase).Groups(1).Value
             Dim AutoColumn As Match = Regex.Match(Sql, "[(,]\s*([\w\[\]]+)\s+(?:(?:int|integer|number|long)\s+)?(?:AUTOINCREMENT|COUNTER|IDENTITY\s*\(\s*\d+\s*,\s*\d+\s*\))", RegexOptions.IgnoreCase)
-            Sql = Regex.Replace(Sql, "\b(?:(?:int|integer|number|long)\s+)?(?:AUTOINCREMENT|COUNTER|IDENTITY\s*\(\s*\d+\s*,\s*\d+\s*\))", "INTEGER", RegexOptions.IgnoreCase)
+            Sql = Regex.Replace(Sql, "\b(?:(?:int|integer|number|long)\s+)?(?:AUTOINCREMENT|COUNTER|IDENTITY\s*\(\s*\d+\s*,\s*\d+\s*\))(?:\s+NOT\s+NULL)?", "INTEGER", RegexOptions.IgnoreCase)
             Sql = Regex.Replace(Sql, "\b(?:n?varchar|text|memo|char)\b(\s*\(\s*\w+\s*\))?", "TEXT COLLATE NOCASE", RegexOptions.IgnoreCase)
             Sql = Regex.Replace(Sql, "\b(?:number|long|byte|smallint)\b", "INT", RegexOptions.IgnoreCase)
             Sql = Regex.Replace(Sql, "\b(?:yesno|bit)\b", "YESNO", RegexOptions.IgnoreCase)
