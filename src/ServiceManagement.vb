@@ -130,7 +130,7 @@ Public Class ServiceManagement
     ''' </summary>
     Public Shared Sub GetParallelDatabaseDetailsForWeb(ByRef objParallelDatabaseDetails As ParallelDatabaseDetails, ByRef objError As ErrorObj, ByVal sSource As String)
         objError.Message = ""
-        Dim objOleDbConnection As OleDbConnection
+        Dim objOleDbConnection As New OleDbConnection
         Try
             setupDB(objOleDbConnection, sSource)
             objOleDbConnection.Open()
@@ -187,7 +187,7 @@ Public Class ServiceManagement
     ''' IsExists is only ever set to True, so the caller must start it at False.
     ''' </summary>
     Public Shared Sub CheckExistenceOfDevice(ByVal SerialNumber As String, ByRef IsExists As Boolean, ByRef objErrorObj As ErrorObj, ByVal sSource As String)
-        Dim objOleDbConnection As OleDbConnection
+        Dim objOleDbConnection As New OleDbConnection
         Try
             setupDB(objOleDbConnection, sSource)
             objOleDbConnection.Open()
@@ -216,7 +216,7 @@ Public Class ServiceManagement
     ''' DeviceId is left unchanged when no device has this serial number.
     ''' </summary>
     Public Shared Sub GetDeviceIdBySerialNumber(ByVal SerialNumber As String, ByRef DeviceId As Integer, ByRef objError As ErrorObj, ByVal sSource As String)
-        Dim objOleDbConnection As OleDbConnection
+        Dim objOleDbConnection As New OleDbConnection
         Try
             setupDB(objOleDbConnection, sSource)
             objOleDbConnection.Open()
@@ -246,7 +246,7 @@ Public Class ServiceManagement
     ''' skipped without error.
     ''' </summary>
     Public Shared Sub AddDeviceOperationLogs(ByVal DeviceOperationLogCode As Integer, ByVal DeviceOperationLogExecutedOn As String, ByVal SerialNumber As String, ByRef objError As ErrorObj, ByVal sSource As String)
-        Dim objOleDbConnection As OleDbConnection
+        Dim objOleDbConnection As New OleDbConnection
         Try
             setupDB(objOleDbConnection, sSource)
             objOleDbConnection.Open()
@@ -287,7 +287,7 @@ Public Class ServiceManagement
     ''' written.
     ''' </summary>
     Public Shared Sub SaveEmployeeBioForWeb(ByVal sSource As String, ByVal EmployeeId As Integer, ByVal EmployeeName As String, ByVal Password As String, ByVal Card As String, ByVal Group As Integer, ByVal arrFP As ArrayList, ByVal Face As String, ByVal BioVer As String, ByRef objErrorObj As ErrorObj, Optional ByVal FromSensorId As Integer = -1)
-        Dim objOleDbConnection As OleDbConnection
+        Dim objOleDbConnection As New OleDbConnection
         Try
             setupDB(objOleDbConnection, sSource)
             objOleDbConnection.Open()
@@ -393,7 +393,7 @@ Public Class ServiceManagement
         EmployeeId = 0
         objError = New ErrorObj()
         objError.Message = ""
-        Dim objOleDbConnection As OleDbConnection
+        Dim objOleDbConnection As New OleDbConnection
         Try
             setupDB(objOleDbConnection, sSource)
             objOleDbConnection.Open()
@@ -477,7 +477,7 @@ Public Class ServiceManagement
     ''' All four values, including CreatedDate, are stored as text parameters.
     ''' </summary>
     Public Shared Sub AddDeviceErrorMessage(ByVal SerialNumber As String, ByVal ErrorMessage As String, ByVal LogStream As String, ByVal CreatedDate As String, ByRef objError As ErrorObj, ByVal sSource As String)
-        Dim objOleDbConnection As OleDbConnection
+        Dim objOleDbConnection As New OleDbConnection
         Try
             setupDB(objOleDbConnection, sSource)
             objOleDbConnection.Open()
@@ -505,7 +505,7 @@ Public Class ServiceManagement
     ''' being ByRef.
     ''' </summary>
     Public Shared Sub UpdateDeviceOpStampBySerialNumber(ByVal SerialNumber As String, ByRef OpStamp As String, ByRef objErrorObj As ErrorObj, ByVal sSource As String)
-        Dim objOleDbConnection As OleDbConnection
+        Dim objOleDbConnection As New OleDbConnection
         Try
             setupDB(objOleDbConnection, sSource)
             objOleDbConnection.Open()
@@ -529,7 +529,7 @@ Public Class ServiceManagement
 
     Public Shared Sub AddDeviceLogsForWebMonthwise(ByVal DeviceId As Integer, ByRef strData As String, ByRef isDirty As Boolean, ByRef objErrorObj As ErrorObj, ByVal oParallelDatabaseDetails As ParallelDatabaseDetails, ByVal sSource As String)
 
-        Dim objOleDbConnection As OleDbConnection
+        Dim objOleDbConnection As New OleDbConnection
         Dim sptable As String
         isDirty = False
         ' Line feeds become CRLF and the text is then split on CR alone, so every line after the
@@ -797,7 +797,7 @@ Public Class ServiceManagement
     ''' An unknown serial number updates no row and reports no error.
     ''' </summary>
     Public Shared Sub UpdateDeviceTransactionStampBySerialNumber(ByVal SerialNumber As String, ByRef TransactionStamp As String, ByRef objErrorObj As ErrorObj, ByVal sSource As String)
-        Dim objOleDbConnection As OleDbConnection
+        Dim objOleDbConnection As New OleDbConnection
         Try
             setupDB(objOleDbConnection, sSource)
             objOleDbConnection.Open()

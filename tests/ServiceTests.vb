@@ -56,6 +56,9 @@ Public Class ServiceTests
         Dim objMessages As DataTable = TestDatabase.Query(FileName, "select SerialNumber, ErrorMessage, LogStream, CreatedDate || '' from DeviceErrorMessages order by CreatedDate")
         Assert.Equal({"ABC123 bad raw 2024-03-05 08:00:00", "XYZ789 worse raw2 2024-03-06 10:00:00"}, objMessages.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray())
 
+        ServiceManagement.CheckExistenceOfDevice("ABC123", IsExists, objError, Path.Combine(TestDatabase.Folder, "missing.txt"))
+        Assert.StartsWith("Could not find file", objError.Message)
+
         Assert.Equal("select * from T where D='x' and E='y'", ServiceManagement.ReplaceHashAfterWhereForWeb("select * from T where D=#x# and E=#y#"))
         Assert.Equal("select #a# from T", ServiceManagement.ReplaceHashAfterWhereForWeb("select #a# from T"))
     End Sub
