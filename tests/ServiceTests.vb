@@ -22,6 +22,9 @@ Public Class ServiceTests
         Dim Gate As Integer = AddDevice("Gate", "ABC123", "inout")
         Dim Canteen As Integer = AddDevice("Canteen", "XYZ789", "in")
         Dim objError As New ErrorObj With {.Message = ""}
+        ' The service reads the same settings layout, here with an encrypted password line.
+        SettingsManagement.SaveDBSettings("MS Access", FileName, "True", "pw", objError)
+        Assert.Equal({"MS Access", FileName, "True"}, File.ReadAllLines(Source).Take(3).ToArray())
 
         Dim IsExists As Boolean = False
         ServiceManagement.CheckExistenceOfDevice("XYZ789", IsExists, objError, Source)
@@ -80,10 +83,14 @@ Public Class ServiceTests
         Dim objMarch As DataTable = TestDatabase.Query(FileName, "select DeviceId, UserId, LogDate || '', Direction, C1, C4, C5, WorkCode from DeviceLogs_3_2024 order by LogDate")
         Assert.Equal({Gate & " 101 2024-03-05 08:00:00 in in 0 1 0", Gate & " 101 2024-03-05 17:30:00 out out 1 1 0"},
             objMarch.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray())
-        Dim objApril As DataTable = TestDatabase.Query(FileName, "select DeviceLogId, UserId, C5 from DeviceLogs_4_2024")
-        Assert.Equal("1 202 ", String.Join(" ", objApril.Rows(0).ItemArray))
         Dim objEmployees As DataTable = TestDatabase.Query(FileName, "select EmployeeCode, EmployeeName, EmployeeCodeInDevice, CompanyId, DepartmentId, CategoryId, RecordStatus from Employees order by EmployeeCode")
         Assert.Equal({"101 101 101 1 1 1 1", "202 202 202 1 1 1 1"}, objEmployees.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray())
+
+        ' A device set to "in" stores that direction whatever the punch says; C1 keeps the punch's own.
+        Dim Canteen As Integer = AddDevice("Canteen", "XYZ789", "in")
+        Data = "202" & vbTab & "2024-04-01 13:00:00" & vbTab & "1" & vbLf
+        ServiceManagement.AddDeviceLogsForWebMonthwise(Canteen, Data, IsDirty, objError, New ParallelDatabaseDetails, Source)
+        Assert.Equal({"1 202 in in", "2 202 in out"}, TestDatabase.Query(FileName, "select DeviceLogId, UserId, Direction, C1 from DeviceLogs_4_2024 order by LogDate").Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray())
 
         Data = Batch
         ServiceManagement.AddDeviceLogsForWebMonthwise(Gate, Data, IsDirty, objError, New ParallelDatabaseDetails, Source)
@@ -113,11 +120,18 @@ Public Class ServiceTests
         Assert.Equal(1, CompanyId)
         Assert.Equal("E 77", String.Join(" ", TestDatabase.Query(FileName, "select StringCode, NumericCode from Employees where EmployeeId=" & Bob).Rows(0).ItemArray))
 
+        ' A device code that an active employee holds as employee code makes no second employee.
+        EmployeeManagement.AddEmployee(New Employee With {.EmployeeName = "Cy", .EmployeeCode = "888", .DeviceCode = "9", .CompanyId = 1, .DepartmentId = 1, .CategoryId = 1}, objError)
+        Dim Taken As Integer = -1
+        ServiceManagement.getEmployeeIdbyDeviceCodeForWeb(Source, "888", 1, Taken, objError)
+        Assert.Equal(0, Taken)
+        Assert.Equal(3L, TestDatabase.Query(FileName, "select count(*) from Employees").Rows(0)(0))
+
         ServiceManagement.SaveEmployeeBioForWeb(Source, Ann, "Ann", "1234", "[0000000000]", 2, New ArrayList From {"T0", "T1"}, "F", "10", objError)
         ServiceManagement.SaveEmployeeBioForWeb(Source, Ann, "", "0", "0", 0, New ArrayList From {"T1b"}, "F2", "10", objError, 1)
         ServiceManagement.SaveEmployeeBioForWeb(Source, Bob, "Bob", "", "12345", 0, New ArrayList, "", "10", objError)
         Assert.Equal("", objError.Message)
-        Dim objRows As DataTable = TestDatabase.Query(FileName, "select EmployeeName, EmployeeDevicePassword, EmployeeRFIDNumber, EmployeeDeviceGroup from Employees order by EmployeeId")
+        Dim objRows As DataTable = TestDatabase.Query(FileName, "select EmployeeName, EmployeeDevicePassword, EmployeeRFIDNumber, EmployeeDeviceGroup from Employees where EmployeeId in (" & Ann & "," & Bob & ") order by EmployeeId")
         Assert.Equal({"Ann 1234  2", "Bob  12345 "}, objRows.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray())
         Dim objBio As DataTable = TestDatabase.Query(FileName, "select EmployeeId, BioType, BioVersion, BioId, Bio from EmployeesBio order by BioType, BioId")
         Assert.Equal({Ann & " Face 10 0 F2", Ann & " Fingerprint 10 0 T0", Ann & " Fingerprint 10 1 T1b"}, objBio.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray())
