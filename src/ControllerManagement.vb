@@ -541,7 +541,7 @@ Public Class ControllerManagement
         Try
             setupDB()
             objcommand = New OleDbCommand
-            objcommand.CommandText = "SELECT" + TopClause(NoofRecords) + " * FROM ( " & vw_ControllerLogs & " )  a" & " " & " where  ControllerLogsRecordStatus=1 and ControllersRecordStatus=1 order by ControllerName,LogDate  desc "
+            objcommand.CommandText = "SELECT" + TopClause(NoofRecords) + " * FROM ( " & vw_ControllerLogs & " )  a" & " " & " where  ControllerLogsRecordStatus=1 and ControllersRecordStatus=1" & If(String.IsNullOrEmpty(FilterExpression), "", " and " & FilterExpression) & " order by ControllerName,LogDate  desc "
             myDataSet = New DataSet
             MyFill(objcommand, myDataSet)
             objdataView = myDataSet.Tables(0).DefaultView
