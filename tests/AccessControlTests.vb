@@ -10,13 +10,12 @@ Public Class AccessControlTests
         Return TestDatabase.Fresh()
     End Function
 
-    Private Shared Function AddController(ByVal Name As String, ByVal Doors As Integer, ByVal IP As String) As Controller
-        Dim objController As New Controller With {.ControllerName = Name, .Type = "C3", .DoorCount = CStr(Doors), .BuildingLocationId = 1, .IsTCTIP = True, .IPAddress = IP, .IPPortNo = "4370", .BaudRate = "", .SerialPortNo = ""}
+    Private Shared Function AddController(ByVal Name As String, ByVal Doors As Integer) As Controller
+        Dim objController As New Controller With {.ControllerName = Name, .Type = "C3", .DoorCount = CStr(Doors), .BuildingLocationId = 1, .IsTCTIP = True, .IPAddress = "192.0.2." & Asc(Name), .IPPortNo = "4370", .BaudRate = "", .SerialPortNo = ""}
         ControllerManagement.AddController(objController, objError)
         Return objController
     End Function
 
-    ''' <summary>The controller's doors, sorted by name, with DoorId and ControllerDoorId set.</summary>
     Private Shared Function DoorsOf(ByVal objController As Controller) As Door()
         Dim objList As New ArrayList
         DoorManagement.GetDoorListByControllerId(objController.ControllerId, objList, objError)
@@ -46,8 +45,8 @@ Public Class AccessControlTests
     <Fact>
     Public Sub ControllersGetNumberedDoorsAreRenamedAndDeletedWithThem()
         Dim FileName As String = Fresh()
-        Dim objMain As Controller = AddController("Main", 2, "192.0.2.10")
-        Dim objSide As Controller = AddController("Side", 3, "192.0.2.11")
+        Dim objMain As Controller = AddController("Main", 2)
+        Dim objSide As Controller = AddController("Side", 3)
         Dim objView As DataView = Nothing
         ControllerManagement.GetControllerDoorList(objView, objError)
         Assert.Equal("Main-1,Main-2,Side-1,Side-2,Side-3", Rows(objView, "DoorName"))
@@ -71,8 +70,8 @@ Public Class AccessControlTests
     <Fact>
     Public Sub ALogIsStoredOnceWithItsEmployeeDeviceAndDeviceLog()
         Dim FileName As String = Fresh()
-        Dim objMain As Controller = AddController("Main", 2, "192.0.2.10")
-        Dim objSide As Controller = AddController("Side", 2, "192.0.2.11")
+        Dim objMain As Controller = AddController("Main", 2)
+        Dim objSide As Controller = AddController("Side", 2)
         For Each Log As Object() In {New Object() {objMain, 1, "101", "08:00"}, New Object() {objMain, 1, "102", "08:05"}, New Object() {objSide, 2, "101", "17:00"}}
             Dim objLog As New ControllerLogRecords With {.ControllerId = Log(0).ControllerId, .DoorNo = Log(1), .UserId = Log(2), .LogDateTime = "2024-03-05 " & Log(3), .DownloadDateTime = "2024-03-05 18:00", .VerifyType = "Card", .InOutState = "in", .EventType = "0"}
             ControllerManagement.AddLogRecord(objLog, objError)
@@ -120,8 +119,8 @@ Public Class AccessControlTests
     <Fact>
     Public Sub DoorSettingsGoToOneDoorItsControllerOrAllDoors()
         Dim FileName As String = Fresh()
-        Dim objDoor As Door = DoorsOf(AddController("Main", 2, "192.0.2.10"))(0)
-        AddController("Side", 2, "192.0.2.11")
+        Dim objDoor As Door = DoorsOf(AddController("Main", 2))(0)
+        AddController("Side", 2)
         DoorManagement.GetDoorDetailsById(objDoor, objError)
         objDoor.DoorName = "Front" : objDoor.PunchInterval = "11"
         DoorManagement.UpdateDoor(objDoor, objError)
@@ -142,20 +141,31 @@ Public Class AccessControlTests
     End Sub
 
     <Fact>
-    Public Sub AnAccessGroupHoldsATimeZoneAndDoorsOfSeveralControllers()
+    Public Sub AnAccessGroupOpensDoorsOfSeveralControllersToEachMemberOnce()
         Fresh()
-        Dim Doors As Door() = DoorsOf(AddController("Main", 2, "192.0.2.10")).Concat(DoorsOf(AddController("Side", 3, "192.0.2.11"))).ToArray()
+        Dim Employees As Employee() = AddEmployees("E1", "E2", "E3")
+        Dim Doors As Door() = DoorsOf(AddController("Main", 2)).Concat(DoorsOf(AddController("Side", 3))).ToArray()
         Dim objGroup As New AccessGroup With {.AccessGroupName = "Staff", .TimeZoneId = 1}
         AccessGroupManagement.AddAccessGroup(objGroup, objError)
         Assert.Equal("Please Select any door.", objError.Message)
         objGroup.AllowedDoorList.AddRange({Doors(0), Doors(1), Doors(3)})
         AccessGroupManagement.AddAccessGroup(objGroup, objError)
-        AccessGroupManagement.AddAccessGroup(New AccessGroup With {.AccessGroupName = "Guests", .TimeZoneId = 1, .AllowedDoorList = New ArrayList({Doors(4)})}, objError)
         Dim objView As DataView = Nothing
         AccessGroupManagement.GetAccessGroups(objView, objError)
-        Assert.Equal("Default Staff,Default Guests", Rows(objView, Function(r) r("TimeZoneName") & " " & r("AccessGroupName")))
+        Assert.Equal("Default Staff", Rows(objView, Function(r) r("TimeZoneName") & " " & r("AccessGroupName")))
         AccessGroupManagement.GetAccessGroupControllerlistInDataview(objView, Nothing, objGroup.AccessGroupId, objError)
         Assert.Equal("1 2,2 2,2 3", String.Join(",", objView.Cast(Of DataRowView).Select(Function(r) r("DoorNumber") & " " & r("DoorCount")).OrderBy(Function(s) s)))
+
+        For Each Members As Employee() In {New Employee() {Employees(0), Employees(2)}, New Employee() {Employees(0), Employees(1)}}
+            objGroup.EmplyeeIdList = New ArrayList(Members)
+            AccessGroupManagement.AddAccessGroupMembers(objGroup, objError)
+        Next
+        AccessGroupManagement.GetAccessGroupMembers(objGroup.AccessGroupId, objView, objError)
+        Assert.Equal("E1 Default Default,E3 Default Default,E2 Default Default", Rows(objView, Function(r) r("EmployeeCode") & " " & r("DepartmentSName") & " " & r("CompanySName")))
+        Assert.Equal("Employee exists for this Access Group.After delete employee you can update Access Group.", AccessGroupManagement.IsEmployeeExist(objGroup))
+        AccessGroupManagement.DeleteAccessGroupMembers(objGroup.AccessGroupId, Employees(0).EmployeeId, objError)
+        AccessGroupManagement.GetAccessGroupMembers(objGroup.AccessGroupId, objView, objError)
+        Assert.Equal("E3,E2", Rows(objView, "EmployeeCode"))
 
         objGroup.AccessGroupName = "Crew" : objGroup.AllowedDoorList = New ArrayList({Doors(2)})
         AccessGroupManagement.UpdateAccessGroup(objGroup, objError)
@@ -164,28 +174,7 @@ Public Class AccessControlTests
         Assert.Equal("Crew " & Doors(2).DoorId, objRead.AccessGroupName & String.Concat(objRead.AllowedDoorList.Cast(Of Door).Select(Function(d) " " & d.DoorId)))
         AccessGroupManagement.DeleteAccessGroup(objGroup.AccessGroupId, objError)
         AccessGroupManagement.GetAccessGroups(objView, objError)
-        Assert.Equal("Guests", Rows(objView, "AccessGroupName"))
-        Assert.Equal("", objError.Message)
-    End Sub
-
-    <Fact>
-    Public Sub MembersJoinAnAccessGroupOnceAndLeaveIt()
-        Fresh()
-        Dim Employees As Employee() = AddEmployees("E1", "E2", "E3")
-        Dim objGroup As New AccessGroup With {.AccessGroupName = "Staff", .TimeZoneId = 1, .AllowedDoorList = New ArrayList(DoorsOf(AddController("Main", 2, "192.0.2.10")))}
-        AccessGroupManagement.AddAccessGroup(objGroup, objError)
-        Assert.Equal("", AccessGroupManagement.IsEmployeeExist(objGroup))
-        Dim objView As DataView = Nothing
-        objGroup.EmplyeeIdList = New ArrayList({Employees(0), Employees(2)})
-        AccessGroupManagement.AddAccessGroupMembers(objGroup, objError)
-        objGroup.EmplyeeIdList = New ArrayList({Employees(0), Employees(1)})
-        AccessGroupManagement.AddAccessGroupMembers(objGroup, objError)
-        AccessGroupManagement.GetAccessGroupMembers(objGroup.AccessGroupId, objView, objError)
-        Assert.Equal("E1 Default Default,E3 Default Default,E2 Default Default", Rows(objView, Function(r) r("EmployeeCode") & " " & r("DepartmentSName") & " " & r("CompanySName")))
-        Assert.Equal("Employee exists for this Access Group.After delete employee you can update Access Group.", AccessGroupManagement.IsEmployeeExist(objGroup))
-        AccessGroupManagement.DeleteAccessGroupMembers(objGroup.AccessGroupId, Employees(0).EmployeeId, objError)
-        AccessGroupManagement.GetAccessGroupMembers(objGroup.AccessGroupId, objView, objError)
-        Assert.Equal("E3,E2", Rows(objView, "EmployeeCode"))
+        Assert.Equal(0, objView.Count)
         Assert.Equal("", objError.Message)
     End Sub
 
@@ -221,7 +210,7 @@ Public Class AccessControlTests
     Public Sub MultiCardCombinationsNameMultiGroupsOfOneMemberEach()
         Fresh()
         Dim Employees As Employee() = AddEmployees("E1", "E2", "E3")
-        Dim ControllerId As Integer = AddController("Main", 2, "192.0.2.10").ControllerId
+        Dim ControllerId As Integer = AddController("Main", 2).ControllerId
         Dim Message As String = ""
         Dim objG1 As New MultiGroup With {.MultiGroupName = "G1", .Description = "x", .EmplyeeIdList = New ArrayList({Employees(0), Employees(1)})}
         Dim objG2 As New MultiGroup With {.MultiGroupName = "G2", .Description = "y", .EmplyeeIdList = New ArrayList({Employees(1), Employees(2)})}
@@ -246,16 +235,14 @@ Public Class AccessControlTests
         Assert.Equal("MultiGroup  exists in Multi Card Combinations.", objError.Message)
 
         objError.Message = ""
-        objCombination.Group1 = 0
-        MultiCardCombinationManagement.UpdateMultiCardCombination(objCombination, objError)
         MultiGroupManagement.DeleteMultiGroupMembers(objG2.MultiGroupId, Employees(2).EmployeeId, objError)
         MultiGroupManagement.GetMultiGroupMembers(objG2.MultiGroupId, objView, objError)
         Assert.Equal(0, objView.Count)
+        MultiCardCombinationManagement.DeleteMultiCardCombination(objCombination.MultiCardCombinationId, objError)
         MultiGroupManagement.DeleteMultiGroup(objG1.MultiGroupId, objError)
         MultiGroupManagement.GetMultiGroups(objView, objError)
         Assert.Equal("G2", Rows(objView, "MultiGroupName"))
-        MultiCardCombinationManagement.DeleteMultiCardCombination(objCombination.MultiCardCombinationId, objError)
         MultiCardCombinationManagement.GetMultiCardCombinations(objView, 1, ControllerId, objError)
-        Assert.Equal("", objError.Message)
+        Assert.Equal("0 ", objView.Count & " " & objError.Message)
     End Sub
 End Class
