@@ -308,6 +308,12 @@ CREATE TABLE LeaveTypes (
     YearlyLimit DOUBLE,
     IsAllowNegativeBalance YESNO
 );
+CREATE TABLE EmployeeLeaves (
+    EmployeeId INT,
+    LeaveTypeId INT,
+    LeaveYear INT,
+    LeaveLimit DOUBLE
+);
 CREATE TABLE LeaveEntries (
     LeaveEntryId INTEGER PRIMARY KEY AUTOINCREMENT,
     LeaveTypeId INT,
