@@ -79,6 +79,7 @@ Namespace Global.System.Data.OleDb
                 If String.Equals(Tokens(i), "IsNull", StringComparison.OrdinalIgnoreCase) AndAlso Neighbour(Tokens, i, 1) = "(" Then RewriteIsNull(Tokens, i)
             Next
             MoveTopToLimit(Tokens)
+            NameDerivedColumns(Tokens)
             Dim Result As New StringBuilder
             For Each Token As String In Tokens
                 If Result.Length > 0 AndAlso IsWordOrNumber(Token) AndAlso IsWordOrNumber(Result(Result.Length - 1).ToString()) Then Result.Append(" "c)
@@ -111,6 +112,36 @@ Namespace Global.System.Data.OleDb
             Next
             Return Tokens.Count
         End Function
+
+        ''' <summary>
+        ''' In a select from one derived table "( ... ) a", a name Q.C whose Q is not the alias a names the column
+        ''' that Jet calls "Q.C" (a column two of the inner tables share), so it becomes [Q.C].
+        ''' </summary>
+        Private Sub NameDerivedColumns(ByVal Tokens As List(Of String))
+            For i As Integer = 0 To Tokens.Count - 1
+                If Not String.Equals(Tokens(i), "from", StringComparison.OrdinalIgnoreCase) OrElse Neighbour(Tokens, i, 1) <> "(" Then Continue For
+                Dim AliasIndex As Integer = NeighbourIndex(Tokens, Closing(Tokens, NeighbourIndex(Tokens, i, 1)), 1)
+                If AliasIndex < Tokens.Count AndAlso String.Equals(Tokens(AliasIndex), "as", StringComparison.OrdinalIgnoreCase) Then AliasIndex = NeighbourIndex(Tokens, AliasIndex, 1)
+                If AliasIndex >= Tokens.Count OrElse Not Regex.IsMatch(Tokens(AliasIndex), "^[A-Za-z_]\w*$") OrElse Regex.IsMatch(Tokens(AliasIndex), "^(where|order|group|union)$", RegexOptions.IgnoreCase) Then Continue For
+                If Regex.IsMatch(Neighbour(Tokens, AliasIndex, 1), "^(,|join|inner|left|right)$", RegexOptions.IgnoreCase) Then Continue For
+                Dim Depth As Integer = 0
+                Dim j As Integer = AliasIndex + 1
+                While j < Tokens.Count AndAlso Depth >= 0
+                    If Tokens(j) = "(" AndAlso String.Equals(Neighbour(Tokens, j, 1), "select", StringComparison.OrdinalIgnoreCase) Then
+                        j = Closing(Tokens, j) + 1
+                        Continue While
+                    End If
+                    If Tokens(j) = "(" Then Depth += 1
+                    If Tokens(j) = ")" Then Depth -= 1
+                    If j + 2 < Tokens.Count AndAlso Tokens(j + 1) = "." AndAlso Regex.IsMatch(Tokens(j) & Tokens(j + 2), "^[A-Za-z_]\w*$") AndAlso Not String.Equals(Tokens(j), Tokens(AliasIndex), StringComparison.OrdinalIgnoreCase) Then
+                        Tokens(j) = "[" & Tokens(j) & "." & Tokens(j + 2) & "]"
+                        Tokens(j + 1) = ""
+                        Tokens(j + 2) = ""
+                    End If
+                    j += 1
+                End While
+            Next
+        End Sub
 
         ''' <summary>Jet's IsNull(x) tests for Null; SQL Server's IsNull(x, y) replaces it.</summary>
         Private Sub RewriteIsNull(ByVal Tokens As List(Of String), ByVal i As Integer)
