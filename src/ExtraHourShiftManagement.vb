@@ -169,7 +169,7 @@ Public Class ExtraHourShiftManagement
             Dim oCmd As New OleDb.OleDbCommand
 
             If AccessI = False Then
-                oCmd.CommandText = "select * from " & " ( " & vw_MultiShiftDetails & " )  a  where Companies_1.CompanyId In(" & ObjCompanyIdList & ") and Companies.CompanyId In(" & ObjCompanyIdList & ") and Companies.CompanyIsVisible<>" & CInt(AccessI) & " And Companies_1.CompanyIsVisible<>" & CInt(AccessI) & " and" & FilterExperession & ""
+                oCmd.CommandText = "select * from " & " ( " & vw_MultiShiftDetails & " )  a  where Companies_1.CompanyId In(" & ObjCompanyIdList & ") and Companies.CompanyId In(" & ObjCompanyIdList & ") and Companies.CompanyIsVisible<>" & CInt(AccessI) & " And Companies_1.CompanyIsVisible<>" & CInt(AccessI) & " and " & FilterExperession & ""
             Else
                 oCmd.CommandText = "select * from " & " ( " & vw_MultiShiftDetails & " )  a  where Companies_1.CompanyId In(" & ObjCompanyIdList & ") and Companies.CompanyId In(" & ObjCompanyIdList & ") and " & FilterExperession & ""
             End If

@@ -144,7 +144,7 @@ Public Class HolidayManagement
             Dim objDataAdapter As OleDbDataAdapter = New OleDbDataAdapter
             CompaniesAllowedList = CompaniesAllowedList & "," & 0
             objOleDbCommand.CommandType = CommandType.Text
-            objOleDbCommand.CommandText = "SELECT Holidays.HolidayName, Holidays.HolidayId, HolidayDate,Holidays.CompanyId,Holidays.HolidayGroups,Holidays.Description, IIF(IsNull( Companies.CompanySName),'All',Companies.CompanySName) AS CompanySName FROM Holidays LEFT JOIN Companies ON Holidays.CompanyId = Companies.CompanyId where Holidays.CompanyId in(" & CompaniesAllowedList & ") and " & FilterExperession & "order by HolidayDate"
+            objOleDbCommand.CommandText = "SELECT Holidays.HolidayName, Holidays.HolidayId, HolidayDate,Holidays.CompanyId,Holidays.HolidayGroups,Holidays.Description, IIF(IsNull( Companies.CompanySName),'All',Companies.CompanySName) AS CompanySName FROM Holidays LEFT JOIN Companies ON Holidays.CompanyId = Companies.CompanyId where Holidays.CompanyId in(" & CompaniesAllowedList & ") and " & FilterExperession & " order by HolidayDate"
             If objOLEConnection.Provider = "sqloledb" Then
                 objOleDbCommand.CommandText = "SELECT Holidays.HolidayName, Holidays.HolidayId, HolidayDate,Holidays.CompanyId,Holidays.HolidayGroups,Holidays.Description, IsNull( Companies.CompanySName,'All') AS CompanySName FROM Holidays LEFT JOIN Companies ON Holidays.CompanyId = Companies.CompanyId where Holidays.CompanyId in(" & CompaniesAllowedList & ") and " & FilterExperession & "order by HolidayDate"
             ElseIf objOLEConnection.Provider = "OraOLEDB.Oracle" Then

@@ -85,4 +85,125 @@ Public Class EntriesTests
         Assert.Equal({1, 2}, objList.Cast(Of RecordList).Select(Function(r) r.Id).ToArray())
         Assert.Equal("", objError.Message)
     End Sub
+    <Fact>
+    Public Sub ExtraHourRecordsAreKeptAndCompensatedInTime()
+        TwoEmployees()
+        Dim objError As New ErrorObj With {.Message = ""}
+        Dim objSettings As New MasterSettings With {.ExtraHourShiftExpires = 30}
+        Dim objFirst As New ExtraHourshift With {.EmployeeId = "1", .EmployeeName = "Asha", .OnBehalfEmployeeId = "2", .OnBehalfEmployeeName = "Ravi", .MultiShiftdate = "2024-01-20", .Remarks = "cover"}
+        ExtraHourShiftManagement.AddExtraHourshiftManagement(objFirst, objSettings, objError)
+        ExtraHourShiftManagement.AddExtraHourshiftManagement(New ExtraHourshift With {.EmployeeId = "2", .EmployeeName = "Ravi", .OnBehalfEmployeeId = "1", .OnBehalfEmployeeName = "Asha", .MultiShiftdate = "2024-01-21", .Remarks = "O'Neil"}, objSettings, objError)
+        Assert.Equal("", objError.Message)
+        Assert.Equal(1, objFirst.ExtraHourshiftId)
+        ExtraHourShiftManagement.AddExtraHourshiftManagement(New ExtraHourshift With {.EmployeeId = "1", .EmployeeName = "Asha", .OnBehalfEmployeeName = "Ravi", .MultiShiftdate = "2024-01-20"}, objSettings, objError)
+        Assert.Equal("Multi shift already exists on that date for Employee", objError.Message)
+        ExtraHourShiftManagement.AddExtraHourshiftManagement(New ExtraHourshift With {.EmployeeId = "1", .EmployeeName = "", .MultiShiftdate = "2024-02-20"}, objSettings, objError)
+        Assert.Equal("Please enter employee name.", objError.Message)
+
+        objFirst.IsCompensated = 1
+        For Each Day As String In {"2024-01-10", "2024-03-30", "2024-01-25"}
+            objFirst.CompensatedDate = Day
+            ExtraHourShiftManagement.UpdateExtraHourShift(objFirst, objSettings, objError)
+            If Day = "2024-01-10" Then Assert.Equal(" On date Should not be greater than CompensatedDate", objError.Message)
+            If Day = "2024-03-30" Then Assert.Equal(" Compensated Date is not valid", objError.Message)
+        Next
+        Assert.Equal("", objError.Message)
+        Dim objRead As New ExtraHourshift With {.ExtraHourshiftId = 1}
+        ExtraHourShiftManagement.GetExtraHouShiftDetailsById(objRead, objError)
+        Assert.Equal({"1", "2", "1", #1/25/2024#}, {objRead.EmployeeId, objRead.OnBehalfEmployeeId, CStr(objRead.IsCompensated), CDate(objRead.CompensatedDate)})
+
+        Dim objView As DataView = Nothing
+        ExtraHourShiftManagement.GetExtraHourShiftDetails(objView, "1", objError)
+        Assert.Equal({"Asha Ravi", "Ravi Asha"}, objView.Cast(Of DataRowView).Select(Function(r) r("EmployeeName") & " " & r("OnBehalfEmployeeName")).ToArray())
+        ExtraHourShiftManagement.GetExtraHourShiftDetailsWithFilterExperession(objView, "1", False, "IsCompensated=1", objError)
+        Assert.Equal("", objError.Message)
+        Assert.Equal(1, objView.Count)
+        ExtraHourShiftManagement.DeleteExtraHourShift(1, objError)
+        ExtraHourShiftManagement.GetExtraHourShiftDetailsWithFilterExperession(objView, "1", True, "1=1", objError)
+        Assert.Equal("O'Neil", objView(0)("Remarks"))
+        Assert.Equal(1, objView.Count)
+    End Sub
+
+    Private Shared Function Assignment(ByVal ShiftId As Integer, ByVal FromDate As Date, ByVal ToDate As Date, ParamArray EmployeeIds() As Integer) As EmployeeShift
+        Dim objShift As New EmployeeShift With {.ShiftId = ShiftId, .FromDate = FromDate, .ToDate = ToDate, .ShiftType = "F", .LastModifiedBy = "admin", .EmployeeId = EmployeeIds(0)}
+        objShift.EmployeeList.AddRange(EmployeeIds)
+        Return objShift
+    End Function
+
+    <Fact>
+    Public Sub ShiftAssignmentsSplitTheRangeTheyFallIn()
+        Dim FileName As String = TwoEmployees()
+        Dim objError As New ErrorObj With {.Message = ""}
+        EmployeeShiftManagement.AddEmployeeShift(Assignment(4, #1/1/2024#, #12/31/2024#, 1), objError)
+        Dim objFebruary As EmployeeShift = Assignment(2, #2/1/2024#, #2/29/2024#, 1, 2)
+        EmployeeShiftManagement.AddEmployeeShift(objFebruary, objError)
+        Assert.Equal("", objError.Message)
+        Assert.Equal(4, objFebruary.EmployeeShiftId)
+        Const Sql As String = "select EmployeeId, ShiftId, FromDate || '', ToDate || '' from EmployeeShift order by EmployeeId, FromDate"
+        Assert.Equal({"1 4 2024-01-01 00:00:00 2024-01-31 00:00:00", "1 2 2024-02-01 00:00:00 2024-02-29 00:00:00", "1 4 2024-03-01 00:00:00 2024-12-31 00:00:00", "2 2 2024-02-01 00:00:00 2024-02-29 00:00:00"}, Rows(FileName, Sql))
+        EmployeeShiftManagement.AddEmployeeShift(Assignment(2, #3/2/2024#, #3/1/2024#, 1), objError)
+        Assert.Equal("ToDate Should be greater than FromDate.", objError.Message)
+
+        objError.Message = ""
+        Dim objRead As New EmployeeShift With {.EmployeeShiftId = 4}
+        EmployeeShiftManagement.GetEmployeeShiftDetailsById(objRead, objError)
+        Assert.Equal({"2", "2", "F", "2024-02-29"}, {CStr(objRead.EmployeeId), CStr(objRead.ShiftId), objRead.ShiftType, objRead.ToDate.ToString("yyyy-MM-dd")})
+        objRead.LastModifiedBy = "admin"
+        objRead.FromDate = #2/10/2024#
+        EmployeeShiftManagement.UpdateEmployeeShiftById(objRead, objError)
+        EmployeeShiftManagement.DeleteEmployeeShiftById(New ArrayList From {1}, objError)
+        Dim objView As DataView = Nothing
+        EmployeeShiftManagement.GetEmployeeShiftDetails(objView, "1", objError)
+        Assert.Equal({"E101 2024-02-01", "E102 2024-02-10", "E101 2024-03-01"}, objView.Cast(Of DataRowView).Select(Function(r) r("EmployeeCode") & " " & CDate(r("FromDate")).ToString("yyyy-MM-dd")).ToArray())
+        EmployeeShiftManagement.GetEmployeeShiftDetailsWithFilterExperession(objView, "1", False, "EmployeeId=1", objError)
+        Assert.Equal({2, 3}, objView.Cast(Of DataRowView).Select(Function(r) CInt(r("EmployeeShiftId"))).ToArray())
+        Assert.Equal("", objError.Message)
+
+        ' an assignment inside one range and over the edges of two others: deleted, trimmed, trimmed
+        EmployeeShiftManagement.AddEmployeeShift(Assignment(4, #1/1/2024#, #1/20/2024#, 1), objError)
+        EmployeeShiftManagement.AddEmployeeShift(Assignment(2, #1/15/2024#, #3/5/2024#, 1), objError)
+        Assert.Equal({"1 4 2024-01-01 00:00:00 2024-01-14 00:00:00", "1 2 2024-01-15 00:00:00 2024-03-05 00:00:00", "1 4 2024-03-06 00:00:00 2024-12-31 00:00:00"}, Rows(FileName, Sql.Replace("order", "where EmployeeId=1 order")))
+    End Sub
+
+    Private Shared Function NewHoliday(ByVal Name As String, ByVal CompanyId As Integer, ByVal Day As String) As Holiday
+        Return New Holiday With {.HolidayName = Name, .CompanyId = CompanyId, .HolidayDate = Day, .Description = "", .HolidayGroups = ""}
+    End Function
+
+    <Fact>
+    Public Sub HolidaysAreKeptOnePerDateAndCompany()
+        TwoEmployees()
+        Dim objError As New ErrorObj With {.Message = ""}
+        Dim objRepublic As Holiday = NewHoliday("Republic Day", 0, "2024-01-26")
+        HolidayManagement.AddHoliday(objRepublic, objError)
+        HolidayManagement.AddHoliday(NewHoliday("Founders Day", 1, "2024-03-01"), objError)
+        Assert.Equal("", objError.Message)
+        Assert.Equal(1, objRepublic.HolidayId)
+        For Each Mistake As String() In {New String() {"", "Please enter Holiday  Name."}, New String() {"Holi!", "Special characters are not allowed. [  ] ' ! @ % #"}, New String() {"Again", "Holiday already exists on that date for that Company "}}
+            HolidayManagement.AddHoliday(NewHoliday(Mistake(0), 0, "2024-01-26"), objError)
+            Assert.Equal(Mistake(1), objError.Message)
+        Next
+
+        objError.Message = ""
+        Dim objView As DataView = Nothing
+        HolidayManagement.GetHolidayDetails(objView, "1", objError)
+        Assert.Equal({"Republic Day All", "Founders Day Default"}, objView.Cast(Of DataRowView).Select(Function(r) r("HolidayName") & " " & r("CompanySName")).ToArray())
+        Dim objRead As New Holiday With {.HolidayId = 2}
+        HolidayManagement.GetHolidayDetailsById(objRead, objError)
+        objRead.HolidayName = "Foundation Day"
+        HolidayManagement.UpdateHoliday(objRead, objError)
+        Dim objList As New ArrayList
+        HolidayManagement.GetHolidayNamesList(objList, objError)
+        Assert.Equal({"Foundation Day (01-03-2024)", "Republic Day (26-01-2024)"}, objList.Cast(Of RecordList).Select(Function(r) r.Name).ToArray())
+        HolidayManagement.GetHolidayDetailsWithFilterExperession(objView, True, "1", "HolidayGroups is not null", objError)
+        Assert.Equal("", objError.Message)
+        Assert.Equal({"All", "Default"}, objView.Cast(Of DataRowView).Select(Function(r) CStr(r("CompanySName"))).ToArray())
+
+        ' a holiday for all companies replaces the others on its date
+        HolidayManagement.UpdateHoliday(NewHoliday("Spring", 0, "2024-03-01"), objError)
+        HolidayManagement.AddHoliday(NewHoliday("Spring", 0, "2024-03-01"), objError)
+        HolidayManagement.DeleteHoliday(1, objError)
+        HolidayManagement.GetHolidayDetails(objView, "1", objError)
+        Assert.Equal("", objError.Message)
+        Assert.Equal({"Spring All"}, objView.Cast(Of DataRowView).Select(Function(r) r("HolidayName") & " " & r("CompanySName")).ToArray())
+    End Sub
 End Class
