@@ -282,7 +282,7 @@ Public Class LeaveEntryManagement
                 MyExecuteNonQuery(sqlCommand6)
             End While
             '   For Insert  
-            sqlCommand3 = New OleDb.OleDbCommand("Select LeaveEntryId,ToDate,LeaveTypeId,LeaveStatus,IsApproved,ApprovedBy From LeaveEntries Where FromDate  <= #" & (objLeaveEntry.FromDate).ToString("yyyy-MM-dd") & "# and ToDate  >=#" & (objLeaveEntry.ToDate).ToString("yyyy-MM-dd") & "#  and EmployeeId=" & objLeaveEntry.EmployeeId & " and LeaveEntryId<>" & objLeaveEntry.LeaveEntryId & "")
+            sqlCommand3 = New OleDb.OleDbCommand("Select LeaveEntryId,ToDate,LeaveTypeId,LeaveStatus,IsApproved,ApprovedBy,Remarks From LeaveEntries Where FromDate  <= #" & (objLeaveEntry.FromDate).ToString("yyyy-MM-dd") & "# and ToDate  >=#" & (objLeaveEntry.ToDate).ToString("yyyy-MM-dd") & "#  and EmployeeId=" & objLeaveEntry.EmployeeId & " and LeaveEntryId<>" & objLeaveEntry.LeaveEntryId & "")
             MyDataReader2 = MyExecuteReader(sqlCommand3)
             While (MyDataReader2.Read())
                 ToDate = CDate(MyDataReader2.Item("ToDate")).ToString("yyyy-MM-dd")
@@ -290,7 +290,7 @@ Public Class LeaveEntryManagement
                 sqlCommand7 = New OleDb.OleDbCommand("Insert into LeaveEntries(LeaveTypeId,LeaveStatus,EmployeeId,FromDate,ToDate,IsApproved,ApprovedBy,Remarks) values('" & (MyDataReader2.Item("LeaveTypeId")) & "',?,'" & objLeaveEntry.EmployeeId & "','" & (DateAdd(DateInterval.Day, 1, objLeaveEntry.ToDate)).ToString("yyyy-MM-dd") & "','" & ToDate & "','" & CInt(MyDataReader2.Item("IsApproved")) & "',?,?)")
                 sqlCommand7.Parameters.AddWithValue("?", MyDataReader2.Item("LeaveStatus").ToString())
                 sqlCommand7.Parameters.AddWithValue("?", MyDataReader2.Item("ApprovedBy").ToString())
-                sqlCommand7.Parameters.AddWithValue("?", If(objLeaveEntry.Remarks, ""))
+                sqlCommand7.Parameters.AddWithValue("?", MyDataReader2.Item("Remarks").ToString())
                 MyExecuteNonQuery(sqlCommand7)
                 sqlCommand8 = New OleDb.OleDbCommand("Update LeaveEntries set ToDate= '" & DateAdd(DateInterval.Day, -1, objLeaveEntry.FromDate).ToString("yyyy-MM-dd") & "' Where LeaveEntryId=" & (MyDataReader2.Item("LeaveEntryId")))
                 MyExecuteNonQuery(sqlCommand8)
@@ -325,7 +325,7 @@ Public Class LeaveEntryManagement
                 month = a
             End If
 
-            FilterExpression = FilterExpression & "and IsApproved=-1 and (FromDate Between #" & StartDate.ToString("yyyy-MM-dd") & "# And #" & month.ToString("yyyy-MM-dd") & "# or ToDate  between #" & StartDate.ToString("yyyy-MM-dd") & "# And #" & month.ToString("yyyy-MM-dd") & "#)"
+            FilterExpression = FilterExpression & " and IsApproved=-1 and (FromDate Between #" & StartDate.ToString("yyyy-MM-dd") & "# And #" & month.ToString("yyyy-MM-dd") & "# or ToDate  between #" & StartDate.ToString("yyyy-MM-dd") & "# And #" & month.ToString("yyyy-MM-dd") & "#)"
             GetLeaveEntryDetailsWithFilterExperession(objdataview, ObjCompanyIdList, AccessI, FilterExpression, objError)
             While (objdataview.Count <> i)
                 If (objdataview(i).Item("FromDate") < StartDate) Then
