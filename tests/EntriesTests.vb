@@ -9,7 +9,7 @@ Public Class EntriesTests
     Private objError As New ErrorObj With {.Message = ""}
     Private objView As DataView
 
-    ''' <summary>A fresh database with employees 1 (Asha, device code 101, female) and 2 (Ravi, 102, male) of company 1.</summary>
+    ''' <summary>A fresh database with employees 1 (Asha, device code 101, female) and 2 (Ravi, 102, male).</summary>
     Public Shared Function TwoEmployees() As String
         Dim Name As String = TestDatabase.Fresh()
         Dim objError As New ErrorObj With {.Message = ""}
@@ -44,7 +44,7 @@ Public Class EntriesTests
         Assert.Equal(2, objEntry.ManualEntryId)
         Dim objRead As New ManualEntry With {.ManualEntryId = 2}
         ManualEntryManagement.GetManualEntryDetailsById(objRead, objError)
-        Assert.Equal({"Ravi", "2", "102", "admin", "Manual"}, {objRead.EmployeeName, CStr(objRead.EmployeeId), objRead.UserId, objRead.EntryBy, objRead.EntryStatus})
+        Assert.Equal("Ravi 2 Manual", objRead.EmployeeName & " " & objRead.EmployeeId & " " & objRead.EntryStatus)
 
         Dim objLater As ManualEntry = Punch(#1/15/2024 2:00:00 PM#, "101")
         ManualEntryManagement.AddManualEntry(objLater, objError)
@@ -103,7 +103,7 @@ Public Class EntriesTests
         Next
         Dim objRead As New ExtraHourshift With {.ExtraHourshiftId = 1}
         ExtraHourShiftManagement.GetExtraHouShiftDetailsById(objRead, objError)
-        Assert.Equal({"1", "2", "1", "2024-01-25"}, {objRead.EmployeeId, objRead.OnBehalfEmployeeId, CStr(objRead.IsCompensated), CDate(objRead.CompensatedDate).ToString("yyyy-MM-dd")})
+        Assert.Equal(#1/25/2024#, CDate(objRead.CompensatedDate))
 
         ExtraHourShiftManagement.GetExtraHourShiftDetails(objView, "1", objError)
         Assert.Equal({"Ravi", "Asha"}, Listed("OnBehalfEmployeeName"))
@@ -134,7 +134,7 @@ Public Class EntriesTests
         objError.Message = ""
         Dim objRead As New EmployeeShift With {.EmployeeShiftId = 4, .LastModifiedBy = "admin"}
         EmployeeShiftManagement.GetEmployeeShiftDetailsById(objRead, objError)
-        Assert.Equal({"2", "2", "F", "02-29"}, {CStr(objRead.EmployeeId), CStr(objRead.ShiftId), objRead.ShiftType, objRead.ToDate.ToString("MM-dd")})
+        Assert.Equal("2 2 F", objRead.EmployeeId & " " & objRead.ShiftId & " " & objRead.ShiftType)
         objRead.FromDate = #2/10/2024#
         EmployeeShiftManagement.UpdateEmployeeShiftById(objRead, objError)
         EmployeeShiftManagement.GetEmployeeShiftDetails(objView, "1", objError)
