@@ -94,7 +94,7 @@ Public Class ShiftGroupManagement
         ' The length limit is on the untrimmed text. 250 characters pass, 251 are rejected.
         If Len(objShiftGroup.ShiftGroupFName) > 250 Then Return "Please enter Shift Group Name with less than 250 characters."
 
-        If CheckSpecialCharacters(objShiftGroup.ShiftGroupSName) Then Return "Special characters are not allowed. [  ] ' ! @ % #"
+        If CheckSpecialCharacters(objShiftGroup.ShiftGroupFName) Then Return "Special characters are not allowed. [  ] ' ! @ % #"
 
         If Trim(objShiftGroup.ShiftGroupSName) = "" Then Return "Please enter Shift Short Name."
         If Len(objShiftGroup.ShiftGroupSName) > 250 Then Return "Please enter Shift Short Name with less than 250 characters."

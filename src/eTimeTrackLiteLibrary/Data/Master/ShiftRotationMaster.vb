@@ -65,15 +65,49 @@ Namespace Global.eTimeTrackLiteLibrary.Data.Master
         Public Property ShiftId7 As Integer
         Public Property ShiftId8 As Integer
         Public Property ShiftId9 As Integer
+        ''' <summary>
+        ''' ShiftId1 to ShiftId31 as one comma list, the form the rotation is generated from; setting it
+        ''' fills them in order and sets the ones after the list to 0.
+        ''' </summary>
         Public Property Shiftidlist As String
+            Get
+                Dim Ids(30) As String
+                For i As Integer = 1 To 31
+                    Ids(i - 1) = CStr(CallByName(Me, "ShiftId" & i, CallType.Get))
+                Next
+                Return String.Join(",", Ids)
+            End Get
+            Set(ByVal value As String)
+                Dim Ids() As String = (value & "").Split(","c)
+                For i As Integer = 1 To 31
+                    CallByName(Me, "ShiftId" & i, CallType.Let, If(i <= Ids.Length, CInt(Val(Ids(i - 1))), 0))
+                Next
+            End Set
+        End Property
         Public Property ShiftRotationMasterId As Integer
         Public Property ShiftRotationMasterName As String
         Public Property ShiftRotationMasterType As String
         Public Property SundayWeeklyOff As String
         Public Property WeeklyOff1 As String
         Public Property WeeklyOff2 As String
+        ''' <summary>The same value as WeeklyOff1, the day name stored with the master.</summary>
         Public Property WhichDayWeeklyOff1 As String
+            Get
+                Return WeeklyOff1
+            End Get
+            Set(ByVal value As String)
+                WeeklyOff1 = value
+            End Set
+        End Property
+        ''' <summary>The same value as WeeklyOff2, the day name stored with the master.</summary>
         Public Property WhichDayWeeklyOff2 As String
+            Get
+                Return WeeklyOff2
+            End Get
+            Set(ByVal value As String)
+                WeeklyOff2 = value
+            End Set
+        End Property
         Public Property WhichSaturDay As String
     End Class
 End Namespace
