@@ -261,7 +261,7 @@ Public Class ShiftCalendarManagement
         ElseIf (Len(objShiftCalendar.ShiftCalendarFullName) > 50) Then
             Return "Please enter Shift Calendar Name with less than 50 characters."
 
-        ElseIf (objShiftCalendar.ShiftCalendarShortName = "") Then
+        ElseIf (Trim(objShiftCalendar.ShiftCalendarShortName) = "") Then
             Return "Please enter Short Name."
 
         ElseIf (Len(objShiftCalendar.ShiftCalendarShortName) > 50) Then

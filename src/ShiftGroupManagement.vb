@@ -67,7 +67,7 @@ Public Class ShiftGroupManagement
 
             cmd = New OleDbCommand("Update  ShiftGroups set ShiftGroupFName=?,ShiftGroupSName=? where ShiftGroupId=  " & objShiftGroup.ShiftGroupId & "")
             cmd.Parameters.AddWithValue("@ShiftGroupFName", Trim(objShiftGroup.ShiftGroupFName))
-            cmd.Parameters.AddWithValue("@ShiftGroupSName", objShiftGroup.ShiftGroupSName)
+            cmd.Parameters.AddWithValue("@ShiftGroupSName", Trim(objShiftGroup.ShiftGroupSName))
             Call MyExecuteNonQuery(cmd)
 
             cmd = New OleDbCommand("Delete from ShiftGroupShifts  where ShiftGroupId=" & objShiftGroup.ShiftGroupId & "")

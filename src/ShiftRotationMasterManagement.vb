@@ -134,7 +134,7 @@ Public Class ShiftRotationMasterManagement
 
             Dim mySqlDr As OleDb.OleDbDataReader
 
-            Dim mysqlcmd As New OleDb.OleDbCommand("Select 1 From ShiftRotationMasters   where ShiftRotationMasterName='" & objShiftRotationMaster.ShiftRotationMasterName & "' and  ShiftRotationMasterId <>" & objShiftRotationMaster.ShiftRotationMasterId & " ")
+            Dim mysqlcmd As New OleDb.OleDbCommand("Select 1 From ShiftRotationMasters   where ShiftRotationMasterName='" & Trim(objShiftRotationMaster.ShiftRotationMasterName) & "' and  ShiftRotationMasterId <>" & objShiftRotationMaster.ShiftRotationMasterId & " ")
             mySqlDr = MyExecuteReader(mysqlcmd)
 
             If mySqlDr.Read = True Then
