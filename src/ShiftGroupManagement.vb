@@ -67,7 +67,7 @@ Public Class ShiftGroupManagement
 
             cmd = New OleDbCommand("Update  ShiftGroups set ShiftGroupFName=?,ShiftGroupSName=? where ShiftGroupId=  " & objShiftGroup.ShiftGroupId & "")
             cmd.Parameters.AddWithValue("@ShiftGroupFName", Trim(objShiftGroup.ShiftGroupFName))
-            cmd.Parameters.AddWithValue("@ShiftGroupSName", objShiftGroup.ShiftGroupSName)
+            cmd.Parameters.AddWithValue("@ShiftGroupSName", Trim(objShiftGroup.ShiftGroupSName))
             Call MyExecuteNonQuery(cmd)
 
             cmd = New OleDbCommand("Delete from ShiftGroupShifts  where ShiftGroupId=" & objShiftGroup.ShiftGroupId & "")
@@ -94,7 +94,7 @@ Public Class ShiftGroupManagement
         ' The length limit is on the untrimmed text. 250 characters pass, 251 are rejected.
         If Len(objShiftGroup.ShiftGroupFName) > 250 Then Return "Please enter Shift Group Name with less than 250 characters."
 
-        If CheckSpecialCharacters(objShiftGroup.ShiftGroupSName) Then Return "Special characters are not allowed. [  ] ' ! @ % #"
+        If CheckSpecialCharacters(objShiftGroup.ShiftGroupFName) Then Return "Special characters are not allowed. [  ] ' ! @ % #"
 
         If Trim(objShiftGroup.ShiftGroupSName) = "" Then Return "Please enter Shift Short Name."
         If Len(objShiftGroup.ShiftGroupSName) > 250 Then Return "Please enter Shift Short Name with less than 250 characters."
