@@ -136,7 +136,7 @@ Partial Public Class DeviceManagement
             oOleDbDataReader.Close()
             Dim oOleDbCommand As OleDbCommand
             oOleDbCommand = New OleDbCommand("Select 1 from DeviceLogs where UserId=? and LogDate='" & objDeviceLogs.LogDateInString & "'")
-            oOleDbCommand.Parameters.AddWithValue("?", AsText(objDeviceLogs.DeviceEmpCode))
+            oOleDbCommand.Parameters.AddWithValue("?", AsText(Trim(objDeviceLogs.DeviceEmpCode)))
             oOleDbCommand.CommandType = CommandType.Text
             oOleDbCommand.Connection = oOleDbConnection
             oOleDbCommand.CommandText = RefineQueryForWeb(oOleDbCommand.CommandText, oOleDbConnection)
@@ -157,7 +157,7 @@ Partial Public Class DeviceManagement
                 oOleDbCommand.Dispose()
 
                 oOleDbCommand = New OleDbCommand("Select DeviceLogId from DeviceLogs where UserId=? and LogDate='" & objDeviceLogs.LogDateInString & "'  order by DeviceLogId desc")
-                oOleDbCommand.Parameters.AddWithValue("?", AsText(objDeviceLogs.DeviceEmpCode))
+                oOleDbCommand.Parameters.AddWithValue("?", AsText(Trim(objDeviceLogs.DeviceEmpCode)))
                 oOleDbCommand.CommandType = CommandType.Text
                 oOleDbCommand.Connection = oOleDbConnection
                 oOleDbCommand.CommandText = RefineQueryForWeb(oOleDbCommand.CommandText, oOleDbConnection)

@@ -61,7 +61,7 @@ Partial Public Class DeviceManagement
 
 
             objOLEDBCommandDeviceLogsSelect = New OleDbCommand("Select 1 from DeviceLogs where UserId=? and LogDate=?")
-            AddCommandParameter(objOLEDBCommandDeviceLogsSelect, objDeviceLogs.DeviceEmpCode)
+            AddCommandParameter(objOLEDBCommandDeviceLogsSelect, Trim(objDeviceLogs.DeviceEmpCode))
             AddCommandParameter(objOLEDBCommandDeviceLogsSelect, objDeviceLogs.LogDateInString)
             objOLEDBDIDeviceLogs = MyExecuteReader(objOLEDBCommandDeviceLogsSelect)
 
@@ -79,7 +79,7 @@ Partial Public Class DeviceManagement
                 MyExecuteNonQuery(objOLEDBCommandDeviceLogs)
                 '''''''''''''delete duplicate logs from device logs
                 objOLEDBCommandDeviceLogsDelete = New OleDbCommand("Select DeviceLogId from DeviceLogs where UserId=? and LogDate=? order by DeviceLogId desc")
-                AddCommandParameter(objOLEDBCommandDeviceLogsDelete, objDeviceLogs.DeviceEmpCode)
+                AddCommandParameter(objOLEDBCommandDeviceLogsDelete, Trim(objDeviceLogs.DeviceEmpCode))
                 AddCommandParameter(objOLEDBCommandDeviceLogsDelete, objDeviceLogs.LogDateInString)
                 objOLEDBDIDeviceLogsDelete = MyExecuteReader(objOLEDBCommandDeviceLogsDelete)
 

@@ -43,7 +43,9 @@ Namespace Global.System.Data.OleDb
 
         ''' <summary>Turns the Jet text that the library sends into SQLite's.</summary>
         Friend Function Translate(ByVal Sql As String, ByVal Provider As String) As String
-            Sql = ConvertPattern.Replace(Sql & "", "substr($2,1,$1)")
+            ' SQL Server's Convert(varchar(n), date, 120) on sqloledb (Jet has none): the first n characters,
+            ' compared without trailing spaces, and held as a date when they are one, as a date parameter is.
+            If String.Equals(Provider, "sqloledb", StringComparison.OrdinalIgnoreCase) Then Sql = ConvertPattern.Replace(Sql & "", "coalesce(datetime(rtrim(substr($2,1,$1))),rtrim(substr($2,1,$1)))")
             If Regex.IsMatch(Sql, "^\s*create\s+table", RegexOptions.IgnoreCase) Then Return TranslateCreateTable(Sql)
             Dim Tokens As New List(Of String)
             For Each objMatch As Match In TokenPattern.Matches(Sql)
@@ -158,12 +160,12 @@ Namespace Global.System.Data.OleDb
 
         ''' <summary>
         ''' Jet's (and SQL Server's) CREATE TABLE with SQLite's types; an AUTOINCREMENT or IDENTITY
-        ''' column beside another primary key is numbered by a trigger.
+        ''' column beside another primary key is numbered by a trigger (so it drops NOT NULL).
         ''' </summary>
         Private Function TranslateCreateTable(ByVal Sql As String) As String
             Dim TableName As String = Regex.Match(Sql, "create\s+table\s+([\w\[\]\.]+)", RegexOptions.IgnoreCase).Groups(1).Value
             Dim AutoColumn As Match = Regex.Match(Sql, "[(,]\s*([\w\[\]]+)\s+(?:(?:int|integer|number|long)\s+)?(?:AUTOINCREMENT|COUNTER|IDENTITY\s*\(\s*\d+\s*,\s*\d+\s*\))", RegexOptions.IgnoreCase)
-            Sql = Regex.Replace(Sql, "\b(?:(?:int|integer|number|long)\s+)?(?:AUTOINCREMENT|COUNTER|IDENTITY\s*\(\s*\d+\s*,\s*\d+\s*\))", "INTEGER", RegexOptions.IgnoreCase)
+            Sql = Regex.Replace(Sql, "\b(?:(?:int|integer|number|long)\s+)?(?:AUTOINCREMENT|COUNTER|IDENTITY\s*\(\s*\d+\s*,\s*\d+\s*\))(?:\s+NOT\s+NULL)?", "INTEGER", RegexOptions.IgnoreCase)
             Sql = Regex.Replace(Sql, "\b(?:n?varchar|text|memo|char)\b(\s*\(\s*\w+\s*\))?", "TEXT COLLATE NOCASE", RegexOptions.IgnoreCase)
             Sql = Regex.Replace(Sql, "\b(?:number|long|byte|smallint)\b", "INT", RegexOptions.IgnoreCase)
             Sql = Regex.Replace(Sql, "\b(?:yesno|bit)\b", "YESNO", RegexOptions.IgnoreCase)
