@@ -253,7 +253,7 @@ Partial Public Class DeviceManagement
     End Sub
     Public Shared Sub UpdateEmployeeGroupById(ByVal EmployeeId As Integer, ByVal Group As String, ByRef objErrorObj As ErrorObj)
         Try
-            objErrorObj.Message = ValidateEmpRFID(Group)
+            objErrorObj.Message = If(Group = "", "Please Enter Group.", "")
             If Not objErrorObj.Message = "" Then
                 Exit Sub
             End If
