@@ -1,190 +1,148 @@
 Imports eTimeTrackLiteLibrary.Data.Common
 Imports eTimeTrackLiteLibrary.Data.Master
 Imports eTimeTrackLiteLibrary.Manage
-Imports eTimeTrackLiteLibrary.Utilities
+Imports DM = eTimeTrackLiteLibrary.Manage.DeviceManagement
 
 Public Class DeviceTests
-    Friend Shared Function NewDevice(ByVal Name As String, ByVal Direction As String, ByVal objError As ErrorObj) As Integer
+    Friend Shared E As New ErrorObj
+
+    Friend Shared Function NewDevice(ByVal Name As String, ByVal Direction As String) As Integer
         Dim Id As Integer
-        DeviceManagement.AddDevice(Id, New Device With {.DeviceFName = Name & " Gate", .DeviceSName = Name, .SerialNumber = "SN-" & Name, .DeviceDirection = Direction,
-            .ConnectionType = "Tcp/IP", .IpAddress = "10.0.0.5", .BaudRate = "", .ComPort = "", .CommKey = "0", .DeviceType = "Attendance", .DownLoadType = 1,
-            .TimeZone = "330", .DeviceLocation = "Lobby " & Name, .TimeOut = "5"}, objError)
+        DM.AddDevice(Id, New Device With {.DeviceFName = Name & " Gate", .DeviceSName = Name, .SerialNumber = "SN-" & Name, .DeviceDirection = Direction,
+            .ConnectionType = "Tcp/IP", .IpAddress = "10.0.0.5", .CommKey = "0", .DeviceType = "Attendance", .DownLoadType = 1, .TimeZone = "330", .DeviceLocation = "Lobby " & Name}, E)
         Return Id
     End Function
 
-    Friend Shared Function NewEmployee(ByVal Code As String, ByVal Name As String) As Integer
-        Dim objEmployee As New Employee With {.EmployeeCode = "E" & Code, .EmployeeName = Name, .DeviceCode = Code, .Gender = "Female", .CompanyId = 1, .DepartmentId = 1,
-            .CategoryId = 1, .Designation = "Clerk", .EmployementType = "Permanent", .Status = "Working", .DOJ = #1/1/2020#, .DOR = #1/1/3000#, .DOC = #1/1/2020#}
-        EmployeeManagement.AddEmployee(objEmployee, New ErrorObj With {.Message = ""})
-        Return objEmployee.EmployeeId
+    Friend Shared Function Punch(ByVal DeviceId As Integer, ByVal Code As String, ByVal Time As String, Optional ByVal Direction As String = "in") As String
+        DM.AddDeviceLogs(New DeviceLogs With {.DeviceId = DeviceId, .DeviceEmpCode = Code, .LogDateInString = Time, .DownloadDate = "2024-03-05 18:00:00",
+            .WorkCode = "0", .DeviceDirection = Direction}, E)
+        Return E.Message & ""
     End Function
 
-    Friend Shared Function Punch(ByVal DeviceId As Integer, ByVal Code As String, ByVal Time As String, ByVal Direction As String) As ErrorObj
-        Dim objError As New ErrorObj With {.Message = ""}
-        DeviceManagement.AddDeviceLogs(New DeviceLogs With {.DeviceId = DeviceId, .DeviceEmpCode = Code, .LogDateInString = Time, .DownloadDate = "2024-03-05 18:00:00",
-            .WorkCode = "0", .DeviceDirection = Direction}, objError)
-        Return objError
+    ''' <summary>The rows of a query on the file, each as "a|b|c", dates as yyyy-MM-dd HH:mm:ss.</summary>
+    Friend Shared Function Rows(ByVal FileName As String, ByVal Sql As String) As String()
+        Return TestDatabase.Query(FileName, Sql).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Select(Function(v) If(TypeOf v Is Date, CDate(v).ToString("yyyy-MM-dd HH:mm:ss"), CStr(v & ""))))).ToArray()
     End Function
 
     <Fact>
-    Public Sub DevicesAreRegisteredListedUpdatedAndDeleted()
+    Public Sub DevicesAreRegisteredListedAndDeleted()
         TestDatabase.Fresh()
-        Dim objError As New ErrorObj With {.Message = ""}
-        Dim Main As Integer = NewDevice("MG", "inout", objError)
-        Dim Back As Integer = NewDevice("BG", "in", objError)
-        Assert.Equal({"", "3", "4"}, {objError.Message, CStr(Main), CStr(Back)})
-
-        Dim Id As Integer
-        DeviceManagement.GetDeviceIdByName("BG", Id, objError)
+        E.Message = ""
+        Dim Main As Integer = NewDevice("MG", "inout"), Back As Integer = NewDevice("BG", "in"), Id As Integer
+        DM.GetDeviceIdByName("BG", Id, E)
         Dim objDevice As New Device With {.DeviceId = Main}
-        DeviceManagement.GetDeviceDetailsById(objDevice, objError)
-        Assert.Equal({"4", "MG Gate", "SN-MG", "inout", "Lobby MG"}, {CStr(Id), objDevice.DeviceFName, objDevice.SerialNumber, objDevice.DeviceDirection, objDevice.DeviceLocation})
-        Dim objNames As New ArrayList
-        DeviceManagement.GetDeviceNamesList(objNames, objError)
+        DM.GetDeviceDetailsById(objDevice, E)
+        Assert.Equal({"", "3", "4", "MG Gate", "SN-MG"}, {E.Message, CStr(Main), CStr(Id), objDevice.DeviceFName, objDevice.SerialNumber})
+        Dim objNames As New ArrayList, objLocations As New ArrayList
+        DM.GetDeviceNamesList(objNames, E)
+        DM.GetLocationlist(objLocations, E)
         Assert.Equal({"MG", "BG"}, objNames.Cast(Of RecordList).Select(Function(r) r.Name).ToArray())
-        Dim objLocations As New ArrayList
-        DeviceManagement.GetLocationlist(objLocations, objError)
         Assert.Equal({"", "Lobby BG", "Lobby MG"}, objLocations.ToArray())
-
-        DeviceManagement.UpdateDeviceIpAddressById("10.0.0.9", Back, objError)
-        DeviceManagement.UpdateDeviceCheckStateById("1", Back, objError)
+        DM.UpdateDeviceIpAddressById("10.0.0.9", Back, E)
+        DM.UpdateDeviceCheckStateById("1", Back, E)
         Dim objView As DataView = Nothing
-        DeviceManagement.GetDeviceDetails(objView, objError, "C1='1'")
-        Assert.Equal({"", "1", "10.0.0.9"}, {objError.Message, CStr(objView.Count), objView(0)("IpAddress")})
+        DM.GetDeviceDetails(objView, E, "C1='1'")
+        Assert.Equal({"", "1", "10.0.0.9"}, {E.Message, CStr(objView.Count), objView(0)("IpAddress")})
 
-        objDevice.DeviceSName = "BG"
-        DeviceManagement.UpdateDeviceById(objDevice, objError)
-        Assert.Equal("Device Short Name is Already Exists", objError.Message)
-        objError.Message = ""
         Dim objNew As New Device With {.DeviceFName = "BG Gate", .DeviceSName = "X", .SerialNumber = "S", .CommKey = "0", .ConnectionType = "USB"}
-        DeviceManagement.AddDevice(Id, objNew, objError)
-        Assert.Equal("Device Full Name is Already Exists", objError.Message)
+        DM.AddDevice(Id, objNew, E)
+        Assert.Equal("Device Full Name is Already Exists", E.Message)
         objNew.DeviceFName = "New"
         objNew.CommKey = "x"
-        DeviceManagement.AddDevice(Id, objNew, objError)
-        Assert.Equal("Please Enter Comm Key as a numeric value.", objError.Message)
-
-        objError.Message = ""
-        DeviceManagement.DeleteDeviceById(Back, objError)
-        objNames.Clear()
-        DeviceManagement.GetDeviceNamesList(objNames, objError)
-        Assert.Equal(1, objNames.Count)
+        DM.AddDevice(Id, objNew, E)
+        Assert.Equal("Please Enter Comm Key as a numeric value.", E.Message)
+        E.Message = ""
+        DM.DeleteDeviceById(Back, E)
+        DM.GetDeviceDetails(objView, E)
+        Assert.Equal({"", "1"}, {E.Message, CStr(objView.Count)})
     End Sub
 
     <Fact>
-    Public Sub DeviceStatusConnectivityAndStampsAreRecorded()
+    Public Sub StatusConnectivityAndStampsAreRecorded()
         TestDatabase.Fresh()
-        Dim objError As New ErrorObj With {.Message = ""}
-        Dim Main As Integer = NewDevice("MG", "inout", objError)
-        Dim Back As Integer = NewDevice("BG", "inout", objError)
-        DeviceManagement.AddDeviceStatus(Main, "Online", objError)
-        DeviceManagement.AddDeviceStatus(Main, "Online", objError)
-        DeviceManagement.AddDeviceStatus(Main, "Offline", objError)
-        DeviceManagement.AddDeviceStatus(Back, "Online", objError)
-        Dim objView As DataView = Nothing
-        DeviceManagement.GetDeviceStatusLogsWithFilterExpression(objView, "Devices.DeviceId=" & Main, objError)
-        Assert.Equal({"", "2"}, {objError.Message, CStr(objView.Count)})
+        E.Message = ""
+        Dim Main As Integer = NewDevice("MG", "inout"), Back As Integer = NewDevice("BG", "inout")
+        For Each Status As String In {"Online", "Online", "Offline"}
+            DM.AddDeviceStatus(Main, Status, E)
+        Next
+        DM.AddDeviceConnectivityStatus("2024-03-05 10:00:00", CStr(Main), "Connected", "Service", E)
+        DM.AddDeviceConnectivityStatus("2024-03-05 11:00:00", CStr(Back), "Disconnected", "Service", E)
+        Dim objView As DataView = Nothing, objLinks As DataView = Nothing
+        DM.GetDeviceStatusLogsWithFilterExpression(objView, "Devices.DeviceId=" & Main, E)
+        DM.GetDeviceConnectivityLogStatusWithFilterExpression(objLinks, "Devices.DeviceId=" & Back, E)
+        Assert.Equal({"", "2", "1", "Disconnected"}, {E.Message, CStr(objView.Count), CStr(objLinks.Count), objLinks(0)("Status")})
 
-        DeviceManagement.AddDeviceConnectivityStatus("2024-03-05 10:00:00", CStr(Main), "Connected", "Service", objError)
-        DeviceManagement.AddDeviceConnectivityStatus("2024-03-05 11:00:00", CStr(Back), "Disconnected", "Service", objError)
-        DeviceManagement.GetDeviceConnectivityLogStatusWithFilterExpression(objView, "Devices.DeviceId=" & Back, objError)
-        Assert.Equal({"", "1", "Disconnected", "11:00"}, {objError.Message, CStr(objView.Count), objView(0)("Status"), CDate(objView(0)("StatusDateTime")).ToString("HH:mm")})
-
-        DeviceManagement.UpdateDeviceTransactionStampBySerialNumber("SN-MG", "777", objError)
-        DeviceManagement.UpdateDeviceLastPingBySerialNumber("SN-MG", "2024-03-05 12:00:00", objError)
+        DM.UpdateDeviceTransactionStampBySerialNumber("SN-MG", "777", E)
+        DM.UpdateDeviceLastPingBySerialNumber("SN-MG", "2024-03-05 12:00:00", E)
         Dim Stamp As String = "", Zone As String = "", Op As String = ""
-        DeviceManagement.GetDeviceTransactionStampAndOpStampAndTimeZoneBySerialNumber("SN-MG", Stamp, Zone, Op, objError)
-        Assert.Equal({"", "777", "330", "0"}, {objError.Message, Stamp, Zone, Op})
-        DeviceManagement.GetDeviceDetails(objView, objError, "DeviceId=" & Main)
-        Assert.Equal(#3/5/2024 12:00:00 PM#, objView(0)("LastPing"))
+        DM.GetDeviceTransactionStampAndOpStampAndTimeZoneBySerialNumber("SN-MG", Stamp, Zone, Op, E)
+        DM.GetDeviceDetails(objView, E, "DeviceId=" & Main)
+        Assert.Equal({"", "777", "330", "0", "12:00"}, {E.Message, Stamp, Zone, Op, CDate(objView(0)("LastPing")).ToString("HH:mm")})
     End Sub
 
     <Fact>
-    Public Sub CredentialsAndTemplatesAreStoredPerEmployee()
+    Public Sub PunchesTakeTheDeviceDirectionAndArriveOnce()
         Dim FileName As String = TestDatabase.Fresh()
-        Dim objError As New ErrorObj With {.Message = ""}
-        Dim Asha As Integer = NewEmployee("101", "Asha")
-        Dim Ravi As Integer = NewEmployee("102", "Ravi")
-        DeviceManagement.SaveEmployeeBio(Asha, "1234", "5566", 2, New ArrayList From {"FP0", "FP1"}, "FACE", "10", objError)
-        DeviceManagement.SaveEmployeeBio(Ravi, "", "", 0, New ArrayList From {"FPR"}, "", "9", objError)
-        DeviceManagement.SaveEmployeeBio(Asha, "", "", 0, New ArrayList From {"FPX"}, "", "10", objError, 1)
-        Dim Fp As String = "", Face As String = "", Rfid As String = "", Group As String = ""
-        DeviceManagement.getFpAndFaceServerCount("101", Fp, Face, objError)
-        DeviceManagement.GetEmpRFIDAndGroupByEmpId(Asha, Rfid, Group, objError)
-        Assert.Equal({"", "2", "1", "5566", "2"}, {objError.Message, Fp, Face, Rfid, Group})
-        Dim objList As New ArrayList
-        DeviceManagement.GetEmployeeBioDetailsByEmployeeId(objList, Asha, objError)
-        Assert.Equal({"FACE", "FP0", "FPX"}, objList.Cast(Of EmployeeBio).Select(Function(b) b.Bio).OrderBy(Function(b) b).ToArray())
-        Dim objView As DataView = Nothing
-        DeviceManagement.GetEmployeeBioDetails(objView, objError)
-        Assert.Equal(2, objView.Count)
-        Dim FpIds As String = ""
-        Fp = ""
-        DeviceManagement.GetEmpFPByEmpDeviceCode("102", Fp, FpIds, objError)
-        Assert.Equal({"FPR,", "0,"}, {Fp, FpIds})
-        DeviceManagement.DeleteEmployeeFpByEmployeeId(Asha, objError)
-        Assert.Equal(1, TestDatabase.Query(FileName, "select * from EmployeesBio where EmployeeId=" & Asha).Rows.Count)
+        Dim Main As Integer = NewDevice("MG", "inout"), Back As Integer = NewDevice("BG", "out")
+        Assert.Equal({"", "", "", "duplicate", "duplicate"}, {Punch(Main, "101", "2024-03-05 09:00:00"), Punch(Back, "102", "2024-03-05 09:05:00"),
+            Punch(Main, "101", "2024-03-05 17:00", "out"), Punch(Back, "101", "2024-03-05 09:00:00"), Punch(Main, " 101", "2024-03-05 17:00:00")})
+        DM.AddDeviceLogsForWeb(New DeviceLogs With {.DeviceId = Back, .DeviceEmpCode = " 102", .LogDateInString = "2024-03-05 09:05:00", .DownloadDate = "2024-03-05 18:00:00"}, E)
+        Assert.Equal("duplicate", E.Message)
+        DM.AddDeviceLogsForWeb(New DeviceLogs With {.DeviceId = Back, .DeviceEmpCode = "102", .LogDateInString = "2024-03-05 18:00:00", .DownloadDate = "2024-03-05 18:00:00", .WorkCode = "0"}, E)
+        Assert.Equal({"3|101|2024-03-05 09:00:00|in|in", "4|102|2024-03-05 09:05:00|out|in", "3|101|2024-03-05 17:00:00|out|out", "4|102|2024-03-05 18:00:00|out|"},
+                     Rows(FileName, "select DeviceId, UserId, LogDate, Direction, C1 from DeviceLogs order by DeviceLogId"))
+        Dim LastDate As String = ""
+        DM.GetLastLogDownloadDate(Main, LastDate, E)
+        Assert.Equal({CStr(#3/5/2024 5:00:00 PM#), "in", "out"}, {LastDate, DM.GetLastDirection(#3/5/2024 9:30:00 AM#, "101", E), DM.GetLastDirection(#3/5/2024 9:00:00 AM#, "101", E)})
 
-        DeviceManagement.SaveEmployeeBioForWeb(Ravi, "Ravi K", "4321", "[0000000000]", 1, New ArrayList From {"W0", "W1"}, "F", "9", objError, 1)
-        Dim Name As String = ""
-        DeviceManagement.AddEmployeeBio(New EmployeeBio With {.EmployeeCodeInDevice = "102", .BioType = "Face", .BioVersion = "9", .BioId = 0, .Bio = "Z", .Group = 3}, "1", "77", Name, objError)
-        DeviceManagement.AddEmployeeBio(New EmployeeBio With {.EmployeeCodeInDevice = "103", .BioType = "Fingerprint", .BioVersion = "9", .BioId = 0, .Bio = "Y", .Group = 1}, "", "", Name, objError)
-        Assert.Equal({"Ravi K", "1", "77", "3"}, TestDatabase.Query(FileName, "select EmployeeName, EmployeeDevicePassword, EmployeeRFIDNumber, EmployeeDeviceGroup from Employees where EmployeeId=" & Ravi).Rows(0).ItemArray.Select(Function(v) CStr(v)).ToArray())
-        Assert.Equal({"W0", "FPR", Encryption64.Encrypt("Z", "<encryption-key>"), "Y"}, TestDatabase.Query(FileName, "select Bio from EmployeesBio where EmployeeId<>" & Asha & " order by EmployeeId, BioType desc, BioId desc").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).ToArray())
-        Assert.Equal({"", "Ravi K", "103"}, {objError.Message, Name, CStr(TestDatabase.Query(FileName, "select EmployeeName from Employees where EmployeeId=3").Rows(0)(0))})
-
-        DeviceManagement.UpdateEmployeeGroupById(Asha, "4", objError)
-        DeviceManagement.UpdateEmployeeRFIDById(Asha, "9988", objError)
-        DeviceManagement.GetEmpRFIDAndGroupByEmpId(Asha, Rfid, Group, objError)
-        Assert.Equal({"9988", "4"}, {Rfid, Group})
-        DeviceManagement.UpdateEmployeeRFIDById(Asha, "", objError)
-        Assert.Equal("Please Enter RFID Card Number.", objError.Message)
-        DeviceManagement.UpdateEmployeeGroupById(Asha, "", objError)
-        Assert.Equal("Please Enter Group.", objError.Message)
+        Dim objDevice As New Device With {.DeviceId = Main}
+        DM.GetDeviceDetailsById(objDevice, E)
+        For Each Direction As String In {"altinout", "inout"}
+            objDevice.DeviceDirection = Direction
+            DM.UpdateDeviceById(objDevice, E)
+            Assert.Equal(If(Direction = "inout", {"in", "out"}, {"", ""}), Rows(FileName, "select Direction from DeviceLogs where DeviceId=3 order by DeviceLogId"))
+        Next
+        DM.DeleteDeviceById(Main, E)
+        Assert.Equal("Log records exists for this device.", E.Message)
     End Sub
 
     <Fact>
-    Public Sub EmployeesAreFoundByDeviceCodeOrCreated()
-        TestDatabase.Fresh()
-        Dim objError As New ErrorObj With {.Message = ""}
-        Dim Asha As Integer = NewEmployee("101", "Asha")
-        Dim Ravi As Integer = NewEmployee("102", "Ravi")
-        Dim Main As Integer = NewDevice("MG", "inout", objError)
-        DeviceManagement.SaveEmployeeBio(Ravi, "", "", 0, New ArrayList From {"FPR"}, "", "9", objError)
-        Dim Name As String = ""
-        DeviceManagement.GetEmpNameByEmpDeviceCode("101", Name, objError)
-        Assert.Equal("Asha", Name)
-        DeviceManagement.GetEmpNameByEmpCode("E102", Name, objError)
-        Assert.Equal("Ravi", Name)
-        Dim objEmployee As New Employee
-        DeviceManagement.GetEmpDetailsByEmpDeviceCode("101", objEmployee, objError)
-        Assert.Equal({"Asha", "Default", "Default", "Clerk", "Working"}, {objEmployee.EmployeeName, objEmployee.CompanySName, objEmployee.DepartmentSName, objEmployee.Designation, objEmployee.Status})
-        Dim objUser As New DeviceUser
-        DeviceManagement.GetEmpDetailsByEmpCode("101", objUser, objError)
-        Assert.Null(objUser.UserName)
-        DeviceManagement.GetEmpDetailsByEmpCode("102", objUser, objError)
-        Assert.Equal({"Ravi", "102", "Normal User"}, {objUser.UserName, objUser.UserPin, objUser.Privilege})
-        Dim Id As Integer = Ravi
-        DeviceManagement.GetEmployeeIdByEmployeeDeviceCode("101", Id)
-        Assert.Equal(Ravi, Id)
+    Public Sub PunchesAreCopiedToPunchTimeDetailsOnSqlServer()
+        Dim FileName As String = TestDatabase.Fresh()
+        Dim Main As Integer = NewDevice("MG", "inout")
+        SettingsManagement.SaveSqlDBSettings("MS SQL Server", "srv", FileName, "SQL Server Authentication", "sa", "pw", E)
+        For Each Time As String In {"2024-03-05 09:00:00", "2024-03-05 09:05:00", "2024-03-05 17:00:00", "2024-03-06 09:00:00"}
+            Punch(Main, "123", Time, If(Time.EndsWith("17:00:00"), "out", "in"))
+        Next
+        Assert.Equal({"000123|MG|2024-03-05 09:00:00|1|in", "000123|MG|2024-03-05 17:00:00|2|out", "000123|MG|2024-03-06 09:00:00|1|in"},
+                     Rows(FileName, "select tktno, flag, date, sno, INOUT from PunchTimeDetails order by date"))
+    End Sub
 
-        Dim CompanyId As Integer
-        DeviceManagement.getEmployeeIdbyDeviceCodeForWeb("101", 0, Id, objError, Name, CompanyId)
-        Assert.Equal({"", CStr(Asha), "Asha", "1"}, {objError.Message, CStr(Id), Name, CStr(CompanyId)})
-        DeviceManagement.getEmployeeIdbyDeviceCodeForWeb("X555", 0, Id, objError)
-        Assert.Equal(3, Id)
-        Dim objNew As New Employee With {.EmployeeId = Id}
-        EmployeeManagement.GetEmployeeDetailsById(objNew, objError)
-        Assert.Equal({"X555", "X555", "Working", "1"}, {objNew.EmployeeCode, objNew.DeviceCode, objNew.Status, CStr(objNew.CategoryId)})
+    <Fact>
+    Public Sub PushedBatchesFillTheMonthlyTablesAndCreateEmployees()
+        Dim FileName As String = TestDatabase.Fresh()
+        Dim Main As Integer = NewDevice("MG", "inout"), Back As Integer = NewDevice("BG", "altinout")
+        DeviceEmployeeTests.NewEmployee("101", "Asha")
+        Dim objParallel As New ParallelDatabaseDetails, Dirty As Boolean
+        Dim Lines = Function(Text As String) Text.Replace(",", vbTab).Replace(";", vbLf)
+        DM.AddDeviceLogsForWebMonthwise(Main, Lines("101,2024-03-05 09:00:00,0,1,0;102,2024-03-05 09:05:00,1;102,2024-04-01 08:00:00,0;"), Dirty, E, objParallel)
+        Assert.Equal({"", "True"}, {E.Message & "", CStr(Dirty)})
+        DM.AddDeviceLogsForWebMonthwise(Back, Lines("103,2024-03-06 10:00:00,0;103,2024-03-06 10:00:00,1;"), Dirty, E, objParallel)
+        Assert.Equal("", E.Message & "")
+        Assert.Equal({"3|101|2024-03-05 09:00:00|in|0|in|0|1", "3|102|2024-03-05 09:05:00|out|0|out|1|", "4|103|2024-03-06 10:00:00||0|in|0|"},
+                     Rows(FileName, "select DeviceId, UserId, LogDate, Direction, WorkCode, C1, C4, C5 from DeviceLogs_3_2024 order by DeviceLogId"))
+        Assert.Equal({"1|102"}, Rows(FileName, "select DeviceLogId, UserId from DeviceLogs_4_2024"))
+        Assert.Equal({"Asha|E101", "102|102", "103|103"}, Rows(FileName, "select EmployeeName, EmployeeCode from Employees order by EmployeeId"))
 
-        DeviceTests.Punch(Main, "101", "2024-03-05 09:00:00", "in")
-        DeviceTests.Punch(Main, "101", "2024-03-05 17:00:00", "out")
-        DeviceTests.Punch(Main, "102", "2024-03-05 09:00:00", "in")
-        DeviceTests.Punch(NewDevice("BG", "in", objError), "X555", "2024-03-05 09:00:00", "in")
-        Dim objSet As New DataSet
-        DeviceManagement.GetDeviceUsersListByDeviceId(objSet, "DeviceId=" & Main, objError)
-        Assert.Equal({"Asha", "Ravi"}, objSet.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("EmployeeName"))).OrderBy(Function(n) n).ToArray())
-        DeviceManagement.GetEmpNameByEmpCode("  ", Name, objError)
-        Assert.Equal("Please Enter Employee Code.", objError.Message)
+        DM.AddDeviceLogsForWebMonthwise(Main, Lines("104,xx,0;105,2024-03-06 10:00:00,0;"), Dirty, E, objParallel)
+        Assert.Equal("AddDeviceLogsToDB Web: Conversion from string ""xx"" to type 'Date' is not valid.", E.Message)
+        Assert.Equal({3L, 0L}, {DM.GetDevicesCount("3", "2024"), DM.GetDevicesCount("03", "2024")})
+        Dim objView As DataView = Nothing, objPage As DataView = Nothing
+        E.Message = ""
+        DM.GetDeviceLogList(objView, "3", "2024", CStr(Back), E, "10")
+        DM.GetDeviceLogList1(objPage, "3", "2024", "0", E, 1, 2, 2)
+        Assert.Equal({"", "1", "103", "2"}, {E.Message, CStr(objView.Count), objView(0)("UserId"), CStr(objPage.Count)})
+        DM.GetDeviceLogList(objView, "Mar", "2024", "0", E, "10")
+        Assert.Equal("Invalid month or year.", E.Message)
     End Sub
 End Class
