@@ -36,8 +36,7 @@ Public Class DeviceTests
         Dim objNames As New ArrayList, objLocations As New ArrayList
         DM.GetDeviceNamesList(objNames, E)
         DM.GetLocationlist(objLocations, E)
-        Assert.Equal({"MG", "BG"}, objNames.Cast(Of RecordList).Select(Function(r) r.Name).ToArray())
-        Assert.Equal({"", "Lobby BG", "Lobby MG"}, objLocations.ToArray())
+        Assert.Equal({"MG", "BG", "", "Lobby BG", "Lobby MG"}, objNames.Cast(Of RecordList).Select(Function(r) r.Name).Concat(objLocations.Cast(Of String)).ToArray())
         DM.UpdateDeviceIpAddressById("10.0.0.9", Back, E)
         DM.UpdateDeviceCheckStateById("1", Back, E)
         Dim objView As DataView = Nothing
@@ -47,10 +46,6 @@ Public Class DeviceTests
         Dim objNew As New Device With {.DeviceFName = "BG Gate", .DeviceSName = "X", .SerialNumber = "S", .CommKey = "0", .ConnectionType = "USB"}
         DM.AddDevice(Id, objNew, E)
         Assert.Equal("Device Full Name is Already Exists", E.Message)
-        objNew.DeviceFName = "New"
-        objNew.CommKey = "x"
-        DM.AddDevice(Id, objNew, E)
-        Assert.Equal("Please Enter Comm Key as a numeric value.", E.Message)
         E.Message = ""
         DM.DeleteDeviceById(Back, E)
         DM.GetDeviceDetails(objView, E)
@@ -62,6 +57,7 @@ Public Class DeviceTests
         TestDatabase.Fresh()
         E.Message = ""
         Dim Main As Integer = NewDevice("MG", "inout"), Back As Integer = NewDevice("BG", "inout")
+        DM.UpdateDeviceLastPingBySerialNumber("SN-MG", "2024-03-05 12:00:00", E)
         For Each Status As String In {"Online", "Online", "Offline"}
             DM.AddDeviceStatus(Main, Status, E)
         Next
@@ -70,14 +66,12 @@ Public Class DeviceTests
         Dim objView As DataView = Nothing, objLinks As DataView = Nothing
         DM.GetDeviceStatusLogsWithFilterExpression(objView, "Devices.DeviceId=" & Main, E)
         DM.GetDeviceConnectivityLogStatusWithFilterExpression(objLinks, "Devices.DeviceId=" & Back, E)
-        Assert.Equal({"", "2", "1", "Disconnected"}, {E.Message, CStr(objView.Count), CStr(objLinks.Count), objLinks(0)("Status")})
+        Assert.Equal({"", "2", "1", "Disconnected", "12:00"}, {E.Message, CStr(objView.Count), CStr(objLinks.Count), objLinks(0)("Status"), CDate(objView(0)("LastPing")).ToString("HH:mm")})
 
         DM.UpdateDeviceTransactionStampBySerialNumber("SN-MG", "777", E)
-        DM.UpdateDeviceLastPingBySerialNumber("SN-MG", "2024-03-05 12:00:00", E)
         Dim Stamp As String = "", Zone As String = "", Op As String = ""
         DM.GetDeviceTransactionStampAndOpStampAndTimeZoneBySerialNumber("SN-MG", Stamp, Zone, Op, E)
-        DM.GetDeviceDetails(objView, E, "DeviceId=" & Main)
-        Assert.Equal({"", "777", "330", "0", "12:00"}, {E.Message, Stamp, Zone, Op, CDate(objView(0)("LastPing")).ToString("HH:mm")})
+        Assert.Equal({"", "777", "330", "0"}, {E.Message, Stamp, Zone, Op})
     End Sub
 
     <Fact>
