@@ -43,7 +43,9 @@ Namespace Global.System.Data.OleDb
 
         ''' <summary>Turns the Jet text that the library sends into SQLite's.</summary>
         Friend Function Translate(ByVal Sql As String, ByVal Provider As String) As String
-            Sql = ConvertPattern.Replace(Sql & "", "substr($2,1,$1)")
+            ' SQL Server's Convert(varchar(n), date, 120) on sqloledb (Jet has none): the first n characters,
+            ' compared without trailing spaces, and held as a date when they are one, as a date parameter is.
+            If String.Equals(Provider, "sqloledb", StringComparison.OrdinalIgnoreCase) Then Sql = ConvertPattern.Replace(Sql & "", "coalesce(datetime(rtrim(substr($2,1,$1))),rtrim(substr($2,1,$1)))")
             If Regex.IsMatch(Sql, "^\s*create\s+table", RegexOptions.IgnoreCase) Then Return TranslateCreateTable(Sql)
             Dim Tokens As New List(Of String)
             For Each objMatch As Match In TokenPattern.Matches(Sql)
