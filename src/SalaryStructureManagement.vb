@@ -277,6 +277,7 @@ Public Class SalaryStructureManagement
             End If
         Else
             objSalaryStructure.PF = 0
+            objSalaryStructure.PFEmployerContribution = 0
         End If
         'Validate ESIC
         If objSalaryStructure.ESICApplicable Then
@@ -291,6 +292,7 @@ Public Class SalaryStructureManagement
             End If
         Else
             objSalaryStructure.ESIC = 0
+            objSalaryStructure.ESICEmployerContribution = 0
         End If
         'Validate OTPerHour
         If objSalaryStructure.OTApplicable Then
@@ -300,6 +302,8 @@ Public Class SalaryStructureManagement
             If Not CommonFunctions.ValidateNumeric(objSalaryStructure.OTPerHour) Then
                 Return "OTPerHour should be Numeric only."
             End If
+        Else
+            objSalaryStructure.OTPerHour = 0
         End If
         'Validate LOPPerHour
         If objSalaryStructure.LOPApplicable Then
@@ -309,6 +313,8 @@ Public Class SalaryStructureManagement
             If Not CommonFunctions.ValidateNumeric(objSalaryStructure.LOPPerHour) Then
                 Return "LOP should be Numeric only."
             End If
+        Else
+            objSalaryStructure.LOPPerHour = 0
         End If
         'Validate LTA
         If Not CommonFunctions.ValidateNumeric(objSalaryStructure.LTA) And objSalaryStructure.LTA <> "" Then
@@ -708,6 +714,7 @@ Public Class SalaryStructureManagement
             DatabaseConnection.setupDB()
             Dim objError As New ErrorObj
             objSalaryStructure.EmployeeId = 0
+            objSalaryStructure.SalaryStructureId = 0
 
             Dim objCommand As New OleDbCommand("Select EmployeeId From Employees Where  EmployeeCode=  '" & Replace(Trim(objSalaryStructure.Employee), "'", "''") & "'")
             Dim Dr As OleDbDataReader = DatabaseConnection.MyExecuteReader(objCommand)
