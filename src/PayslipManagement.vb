@@ -40,7 +40,7 @@ Public Class PayslipManagement
 
             setupDB()
             Dim objDbCommand As OleDbCommand
-            objDbCommand = New OleDbCommand("Update PayslipRecords Set EmployeeId=" & objPayslip.EmployeeId & ",IsFreezed=" & CInt(objPayslip.IsFreezed) & ",PaySlipDate='" & Replace(objPayslip.PaySlipDate, "'", "''") & "', Basic=" & CDbl(objPayslip.Basic) & ", HRA=" & CDbl(objPayslip.HRA) & ", DA=" & CDbl(objPayslip.DA) & ", Conveyance=" & CDbl(objPayslip.Conveyance) & ", TDS=" & CDbl(objPayslip.TDS) & ", PF=" & CDbl(objPayslip.PF) & ", ESIC=" & CDbl(objPayslip.ESIC) & ",PT=" & CDbl(objPayslip.PT) & ", OTHours= '" & Replace(objPayslip.OTHours, "'", "''") & "', OTPerHour= " & CDbl(objPayslip.OTPerHour) & " , TotalOT= " & CDbl(objPayslip.TotalOT) & ", AbsentDays=" & CDbl(objPayslip.AbsentDays) & " , LWOPDays=" & CDbl(objPayslip.LWOPDays) & " , LOPPerDay=" & CDbl(objPayslip.LOPPerDay) & " , TotalLOP=" & CDbl(objPayslip.TotalLOP) & "  where PaySlipRecordId=  " & objPayslip.PaySlipRecordId & "")
+            objDbCommand = New OleDbCommand("Update PayslipRecords Set EmployeeId=" & objPayslip.EmployeeId & ",IsFreezed=" & CInt(objPayslip.IsFreezed) & ",PaySlipDate='" & Replace(objPayslip.PaySlipDate, "'", "''") & "', Basic=" & CDbl(objPayslip.Basic) & ", HRA=" & CDbl(objPayslip.HRA) & ", DA=" & CDbl(objPayslip.DA) & ", Conveyance=" & CDbl(objPayslip.Conveyance) & ", TDS=" & CDbl(objPayslip.TDS) & ", PF=" & CDbl(objPayslip.PF) & ", ESIC=" & CDbl(objPayslip.ESIC) & ",PT=" & CDbl(objPayslip.PT) & ", OTHours= '" & Replace(objPayslip.OTHours, "'", "''") & "', OTPerHour= " & CDbl(objPayslip.OTPerHour) & " , TotalOT= " & CDbl(objPayslip.TotalOT) & ", AbsentDays=" & CDbl(objPayslip.AbsentDays) & " , LWOPDays=" & CDbl(objPayslip.LWOPDays) & " , LOPPerDay=" & CDbl(objPayslip.LOPPerDay) & " , TotalLOP=" & CDbl(objPayslip.TotalLOP) & ", PFEmployerContribution=" & CDbl(objPayslip.PFEmployerContribution) & ", ESICEmployerContribution=" & CDbl(objPayslip.ESICEmployerContribution) & "  where PaySlipRecordId=  " & objPayslip.PaySlipRecordId & "")
             MyExecuteNonQuery(objDbCommand)
         Catch Ex As Exception
             objError.Message = Ex.Message
@@ -184,7 +184,7 @@ Public Class PayslipManagement
             objDbCommand1 = New OleDbCommand("Select max(PaySlipDeductionId) From PaySlipDeductions")
             objDbDataReader = MyExecuteReader(objDbCommand1)
             If objDbDataReader.Read Then
-                objDeductableDetails.SalaryStructureDeductionId = CType(objDbDataReader(0), Integer)
+                objDeductableDetails.PaySlipDeductionId = CType(objDbDataReader(0), Integer)
 
             End If
 
