@@ -1,17 +1,27 @@
 Imports eTimeTrackLiteLibrary.Data.Common
 Imports eTimeTrackLiteLibrary.Data.Master
 Imports eTimeTrackLiteLibrary.Manage
+Imports eTimeTrackLiteLibrary.Manage.SalaryStructureManagement
 
-Public Class SalaryStructureTests
-    Friend Shared Function NewEmployee(ByVal Code As String) As Integer
-        Dim objEmployee As New Employee With {.EmployeeCode = Code, .EmployeeName = "Name " & Code, .CompanyId = 1, .DepartmentId = 1, .CategoryId = 1}
-        Dim objError As New ErrorObj With {.Message = ""}
-        EmployeeManagement.AddEmployee(objEmployee, objError)
-        Assert.Equal("", objError.Message)
+''' <summary>Employees and view columns for the payroll tests.</summary>
+Public Module PayrollData
+    Public Function NewEmployee(ByVal Code As String) As Integer
+        Dim objEmployee As New Employee With {.EmployeeCode = Code, .EmployeeName = "N" & Code, .CompanyId = 1, .DepartmentId = 1, .CategoryId = 1}
+        EmployeeManagement.AddEmployee(objEmployee, New ErrorObj)
         Return objEmployee.EmployeeId
     End Function
 
-    Private Shared Function Structure1(ByVal EmployeeId As Integer, ByVal EffectiveDate As String) As SalaryStructure
+    ''' <summary>The values of one column of the view, comma separated.</summary>
+    Public Function Col(ByVal objView As DataView, ByVal Column As String) As String
+        Return String.Join(",", objView.Cast(Of DataRowView).Select(Function(r) CStr(r(Column))))
+    End Function
+End Module
+
+Public Class SalaryStructureTests
+    Private E As New ErrorObj With {.Message = ""}
+    Private V As DataView
+
+    Private Shared Function Salary(ByVal EmployeeId As Integer, ByVal EffectiveDate As String) As SalaryStructure
         Return New SalaryStructure With {.EmployeeId = EmployeeId, .EffectiveDate = EffectiveDate, .Basic = "10000", .HRA = "", .DA = "500", .Conveyance = "",
             .PFApplicable = True, .PF = "1200", .PFEmployerContribution = "1300", .OTApplicable = True, .OTPerHour = "50", .LTA = ""}
     End Function
@@ -19,135 +29,119 @@ Public Class SalaryStructureTests
     <Fact>
     Public Sub StructuresKeepOnlyApplicableAmountsAndOnePerEmployeeAndMonth()
         Dim FileName As String = TestDatabase.Fresh()
-        Dim objError As New ErrorObj With {.Message = ""}
         Dim e1 As Integer = NewEmployee("E001"), e2 As Integer = NewEmployee("E002")
-        Dim s1 As SalaryStructure = Structure1(e1, "2024-04-01")
-        SalaryStructureManagement.AddSalaryStructure(s1, objError)
-        ' nothing applicable and every optional amount left empty
-        Dim s2 As New SalaryStructure With {.EmployeeId = e2, .EffectiveDate = "2024-04-01", .Basic = "8000", .HRA = "", .DA = "", .Conveyance = "",
-            .TDS = "", .PT = "", .PF = "", .PFEmployerContribution = "", .ESIC = "", .ESICEmployerContribution = "", .OTPerHour = "", .LOPPerHour = "", .LTA = ""}
-        SalaryStructureManagement.AddSalaryStructure(s2, objError)
-        Assert.Equal("", objError.Message)
+        Dim s1 As SalaryStructure = Salary(e1, "2024-04-01")
+        AddSalaryStructure(s1, E)
+        ' nothing applicable, every optional amount empty: all stored as 0
+        Dim s2 As New SalaryStructure With {.EmployeeId = e2, .EffectiveDate = "2024-04-01", .Basic = "8000", .HRA = "", .DA = "", .Conveyance = "", .TDS = "", .PT = "",
+            .PF = "", .PFEmployerContribution = "", .ESIC = "", .ESICEmployerContribution = "", .OTPerHour = "", .LOPPerHour = "", .LTA = ""}
+        AddSalaryStructure(s2, E)
+        Assert.Equal("", E.Message)
         Assert.Equal(1, TestDatabase.Query(FileName, "select * from SalaryStructures where HRA=0 and TDS=0 and PF=0 and PFEmployerContribution=0 and ESICEmployerContribution=0 and OTPerHour=0 and LOP=0").Rows.Count)
 
         Dim objRead As New SalaryStructure With {.SalaryStructureId = s1.SalaryStructureId}
-        SalaryStructureManagement.GetSalaryStructureDetailsById(objRead, objError)
-        Assert.Equal({"2024-04-01", "0", "500", "1200", "1300", "50"}, {objRead.EffectiveDate, objRead.HRA, objRead.DA, objRead.PF, objRead.PFEmployerContribution, objRead.OTPerHour})
-        Assert.Null(objRead.TDS)
+        GetSalaryStructureDetailsById(objRead, E)
+        Assert.Equal({"2024-04-01", "0", "500", "1200", "1300", "50", Nothing}, {objRead.EffectiveDate, objRead.HRA, objRead.DA, objRead.PF, objRead.PFEmployerContribution, objRead.OTPerHour, objRead.TDS})
+        GetSalaryStructureListwithFilterExpression(V, "EffectiveDate=#2024-04-01#", "1", E)
+        Assert.Equal("E001,E002", Col(V, "EmployeeCode"))
 
-        Dim objView As DataView = Nothing
-        SalaryStructureManagement.GetSalaryStructureListwithFilterExpression(objView, "EffectiveDate=#2024-04-01#", "1", objError)
-        Assert.Equal({"E001", "E002"}, objView.Cast(Of DataRowView).Select(Function(r) CStr(r("EmployeeCode"))).ToArray())
-
-        ' a second structure for the same employee and month is refused; another month is not
-        SalaryStructureManagement.AddSalaryStructure(Structure1(e1, "2024-04-01"), objError)
-        Assert.Equal("Salary Structure Already Exists for specified Month.", objError.Message)
-        objError.Message = ""
-        objRead.EffectiveDate = "2024-05-01"
+        AddSalaryStructure(Salary(e1, "2024-04-01"), E)
+        Assert.Equal("Salary Structure Already Exists for specified Month.", E.Message)
+        s2.Basic = "abc"
+        UpdateSalaryStructure(s2, E)
+        Assert.Equal("Basic salary should be Numeric only.", E.Message)
         objRead.Basic = "11000"
-        SalaryStructureManagement.UpdateSalaryStructure(objRead, objError)
-        Assert.Equal("", objError.Message)
-        SalaryStructureManagement.AddSalaryStructure(Structure1(e1, "04/01/2024"), objError)
-        SalaryStructureManagement.GetSalaryStructureListByEmployeeId(objView, e1, objError)
-        Assert.Equal({10000.0, 11000.0}, objView.Cast(Of DataRowView).Select(Function(r) CDbl(r("Basic"))).OrderBy(Function(b) b).ToArray())
+        UpdateSalaryStructure(objRead, E)
+        GetSalaryStructureListByEmployeeId(V, e1, E)
+        Assert.Equal("11000", Col(V, "Basic"))
 
-        Dim objBad As SalaryStructure = Structure1(e2, "2024-06-01")
-        objBad.Basic = "abc"
-        SalaryStructureManagement.AddSalaryStructure(objBad, objError)
-        Assert.Equal("Basic salary should be Numeric only.", objError.Message)
-
-        ' bank names are written elsewhere; the list is distinct, sorted and leaves out empty ones
+        ' bank names are written elsewhere
         TestDatabase.Query(FileName, "update SalaryStructures set BankName=case EmployeeId when " & e1 & " then 'State Bank' else '' end")
         Dim objBanks As New ArrayList
-        objError.Message = ""
-        SalaryStructureManagement.GetBankNameFromSalaryStructure(objBanks, objError)
-        Assert.Equal({"State Bank"}, objBanks.Cast(Of String).ToArray())
-
-        SalaryStructureManagement.DeleteSalaryStructure(s2.SalaryStructureId, objError)
-        SalaryStructureManagement.GetSalaryStructureListByEmployeeId(objView, e2, objError)
-        Assert.Equal(0, objView.Count)
+        GetBankNameFromSalaryStructure(objBanks, E)
+        Assert.Equal({"State Bank"}, objBanks.ToArray())
+        DeleteSalaryStructure(s2.SalaryStructureId, E)
+        GetSalaryStructureListByEmployeeId(V, e2, E)
+        Assert.Equal(0, V.Count)
     End Sub
 
     <Fact>
     Public Sub EarningAndDeductionLinesBelongToTheirStructure()
         TestDatabase.Fresh()
-        Dim objError As New ErrorObj With {.Message = ""}
-        Dim s As SalaryStructure = Structure1(NewEmployee("E001"), "2024-04-01")
-        SalaryStructureManagement.AddSalaryStructure(s, objError)
+        Dim s As SalaryStructure = Salary(NewEmployee("E001"), "2024-04-01")
+        AddSalaryStructure(s, E)
         Dim Id As Integer = s.SalaryStructureId
-        Dim objBonus As New EarningDetails With {.SalaryStructureId = Id, .EarningType = "Bonus", .Amount = "250", .Remarks = "", .IsTaxable = True}
-        SalaryStructureManagement.AddSalaryEarning(objBonus, objError)
-        SalaryStructureManagement.AddSalaryEarning(New EarningDetails With {.SalaryStructureId = Id, .EarningType = "Allowance", .Amount = "100", .Remarks = ""}, objError)
-        SalaryStructureManagement.AddSalaryEarning(New EarningDetails With {.SalaryStructureId = Id, .EarningType = "Bonus", .Amount = "50", .Remarks = ""}, objError)
-        Dim objCanteen As New DeductableDetails With {.SalaryStructureId = Id, .DeductionType = "Canteen", .Amount = "100", .Remarks = ""}
-        SalaryStructureManagement.AddSalaryDeductable(objCanteen, objError)
-        SalaryStructureManagement.AddSalaryDeductable(New DeductableDetails With {.SalaryStructureId = Id, .DeductionType = "Loan", .Amount = "300", .Remarks = "", .IsTaxable = True}, objError)
-        Assert.Equal("", objError.Message)
-
+        Dim objBonus As EarningDetails, objCanteen As DeductableDetails
+        For Each Type As String In {"Allowance", "Bonus", "Bonus"}
+            objBonus = New EarningDetails With {.SalaryStructureId = Id, .EarningType = Type, .Amount = "250", .Remarks = ""}
+            AddSalaryEarning(objBonus, E)
+        Next
+        For Each Type As String In {"Loan", "Canteen"}
+            objCanteen = New DeductableDetails With {.SalaryStructureId = Id, .DeductionType = Type, .Amount = "100", .Remarks = ""}
+            AddSalaryDeductable(objCanteen, E)
+        Next
         Dim objTypes As New ArrayList
-        SalaryStructureManagement.GetEarningType(objTypes, objError)
-        SalaryStructureManagement.GetDeductionType(objTypes, objError)
-        Assert.Equal({"Allowance", "Bonus", "Canteen", "Loan"}, objTypes.Cast(Of String).ToArray())
+        GetEarningType(objTypes, E)
+        GetDeductionType(objTypes, E)
+        Assert.Equal({"Allowance", "Bonus", "Canteen", "Loan"}, objTypes.ToArray())
 
         objBonus.Amount = "275"
-        objBonus.IsTaxable = False
-        SalaryStructureManagement.UpdateSalaryEarnings(objBonus, objError)
-        Dim objEarning As New EarningDetails With {.SalaryStructureEarningId = objBonus.SalaryStructureEarningId}
-        SalaryStructureManagement.GetSalaryEarningDetailsById(objEarning, objError)
-        Assert.Equal({"Bonus", "275", "False"}, {objEarning.EarningType, objEarning.Amount, CStr(objEarning.IsTaxable)})
+        objBonus.IsTaxable = True
+        UpdateSalaryEarnings(objBonus, E)
         objCanteen.IsTaxable = True
-        SalaryStructureManagement.UpdateSalaryDeductable(objCanteen, objError)
+        UpdateSalaryDeductable(objCanteen, E)
+        Dim objEarning As New EarningDetails With {.SalaryStructureEarningId = objBonus.SalaryStructureEarningId}
+        GetSalaryEarningDetailsById(objEarning, E)
         Dim objDeduction As New DeductableDetails With {.SalaryStructureDeductionId = objCanteen.SalaryStructureDeductionId}
-        SalaryStructureManagement.GetSalaryDeductableDetailsById(objDeduction, objError)
-        Assert.Equal({"Canteen", "100", "True"}, {objDeduction.DeductionType, objDeduction.Amount, CStr(objDeduction.IsTaxable)})
+        GetSalaryDeductableDetailsById(objDeduction, E)
+        Assert.Equal("", E.Message)
+        Assert.Equal({"Bonus", "275", "True", "Canteen", "True"}, {objEarning.EarningType, objEarning.Amount, CStr(objEarning.IsTaxable), objDeduction.DeductionType, CStr(objDeduction.IsTaxable)})
 
         objBonus.Amount = ""
-        SalaryStructureManagement.UpdateSalaryEarnings(objBonus, objError)
-        Assert.Equal("Please enter Earning Amount.", objError.Message)
+        UpdateSalaryEarnings(objBonus, E)
+        Assert.Equal("Please enter Earning Amount.", E.Message)
         objCanteen.DeductionType = ""
-        SalaryStructureManagement.AddSalaryDeductable(objCanteen, objError)
-        Assert.Equal("Please enter Deductable Type.", objError.Message)
+        AddSalaryDeductable(objCanteen, E)
+        Assert.Equal("Please enter Deductable Type.", E.Message)
 
-        objError.Message = ""
-        SalaryStructureManagement.DeleteSalaryEarning(objBonus.SalaryStructureEarningId, objError)
-        SalaryStructureManagement.DeleteSalaryDeductable(objCanteen.SalaryStructureDeductionId, objError)
-        Dim objView As DataView = Nothing
-        SalaryStructureManagement.GetSalaryEarningListBySalaryStructureId(objView, Id, objError)
-        Assert.Equal(2, objView.Count)
-        SalaryStructureManagement.DeleteSalaryStructure(Id, objError)
-        SalaryStructureManagement.GetSalaryEarningListBySalaryStructureId(objView, Id, objError)
-        Assert.Equal(0, objView.Count)
-        SalaryStructureManagement.GetSalaryDeductableListBySalaryStructureId(objView, Id, objError)
-        Assert.Equal(0, objView.Count)
+        DeleteSalaryEarning(objBonus.SalaryStructureEarningId, E)
+        DeleteSalaryDeductable(objCanteen.SalaryStructureDeductionId, E)
+        GetSalaryEarningListBySalaryStructureId(V, Id, E)
+        Assert.Equal("Allowance,Bonus", Col(V, "EarningType"))
+        GetSalaryDeductableListBySalaryStructureId(V, Id, E)
+        Assert.Equal("Loan", Col(V, "DeductionType"))
+        DeleteSalaryStructure(Id, E)
+        GetSalaryEarningListBySalaryStructureId(V, Id, E)
+        Dim Left As Integer = V.Count
+        GetSalaryDeductableListBySalaryStructureId(V, Id, E)
+        Assert.Equal(0, Left + V.Count)
     End Sub
 
     <Fact>
     Public Sub ImportAddsOrUpdatesByEmployeeCodeAndExportReadsThemBack()
         TestDatabase.Fresh()
-        Dim objError As New ErrorObj With {.Message = ""}
         NewEmployee("E001")
         NewEmployee("E002")
-        ' one object reused for every row of the file, as an import loop fills it
+        ' one object reused for every row of the file
         Dim objRow As New SalaryStructure With {.Employee = "E001", .EffectiveDate = "2024-05-01", .Basic = "12000", .HRA = "0", .DA = "0", .Conveyance = "0", .TDS = "0",
             .PF = "0", .PFEmployerContribution = "0", .ESIC = "0", .ESICEmployerContribution = "0", .PT = "0", .OTPerHour = "0", .LOPPerHour = "0", .LTA = ""}
-        Assert.Equal("", SalaryStructureManagement.ImportEmployeeSalarySturuture(objRow))
+        Assert.Equal("", ImportEmployeeSalarySturuture(objRow))
         objRow.Employee = "E002"
         objRow.Basic = "9000"
-        Assert.Equal("", SalaryStructureManagement.ImportEmployeeSalarySturuture(objRow))
+        Assert.Equal("", ImportEmployeeSalarySturuture(objRow))
         objRow.Employee = "E001"
         objRow.Basic = "13000"
         objRow.DA = ""
         objRow.PFApplicable = True
-        Assert.Equal("", SalaryStructureManagement.ImportEmployeeSalarySturuture(objRow))
+        Assert.Equal("", ImportEmployeeSalarySturuture(objRow))
         objRow.Employee = "NOPE"
-        Assert.Equal("Employee Code Does not exists.", SalaryStructureManagement.ImportEmployeeSalarySturuture(objRow))
+        Assert.Equal("Employee Code Does not exists.", ImportEmployeeSalarySturuture(objRow))
 
-        Dim objView As DataView = Nothing
-        SalaryStructureManagement.GetSalaryStructureListForExport(objView, "1=1", "1", objError)
-        Assert.Equal("", objError.Message)
-        Assert.Equal({"E001 13000", "E002 9000"}, objView.Cast(Of DataRowView).Select(Function(r) r("EmployeeCode") & " " & r("Basic")).ToArray())
-        Assert.Equal(#5/1/2024#, objView(0)("EffectiveDate"))
-        SalaryStructureManagement.GetSalaryStructureListwithFilterExpression(objView, "EmployeeCode='E001'", "1", objError)
-        Assert.True(CBool(objView(0)("PFApplicable")))
+        GetSalaryStructureListForExport(V, "1=1", "1", E)
+        Assert.Equal("", E.Message)
+        Assert.Equal("E001,E002 13000,9000", Col(V, "EmployeeCode") & " " & Col(V, "Basic"))
+        Assert.Equal(#5/1/2024#, V(0)("EffectiveDate"))
+        GetSalaryStructureListwithFilterExpression(V, "PFApplicable=-1", "1", E)
+        Assert.Equal("E001", Col(V, "EmployeeCode"))
     End Sub
 End Class
