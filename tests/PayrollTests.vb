@@ -11,7 +11,7 @@ Public Class PayrollTests
     Private V As DataView
 
     Private Shared Function Payslip(ByVal Code As String) As PaySlip
-        Return New PaySlip With {.EmployeeId = NewEmployee(Code), .PaySlipDate = "2024-04-30", .Basic = "10000", .HRA = "", .DA = "500",
+        Return New PaySlip With {.EmployeeId = PayrollEmployee(Code), .PaySlipDate = "2024-04-30", .Basic = "10000", .HRA = "", .DA = "500",
             .PF = "1200", .OTHours = "05:30", .OTPerHour = "50", .AbsentDays = "1", .PFEmployerContribution = "1300"}
     End Function
 
@@ -32,7 +32,7 @@ Public Class PayrollTests
 
         UpdatePayslipStatus(True, p1.PaySlipRecordId & "," & p2.PaySlipRecordId, E)
         GetPayslipListwithFilterExpression(V, "PaySlipDate=#04/30/2024# and IsFreezed=-1", "1", E)
-        Assert.Equal("E001,E002", Col(V, "EmployeeCode"))
+        Assert.Equal("E001,E002", PayrollColumn(V, "EmployeeCode"))
 
         p2.AbsentDays = ""
         UpdatePayslip(p2, E)
@@ -67,9 +67,9 @@ Public Class PayrollTests
 
         DeletePaySlipDeductable(objLoan.PaySlipDeductionId, E)
         GetPaySlipEarningListByPaySlipId(V, Id, E)
-        Dim Earnings As String = Col(V, "EarningType")
+        Dim Earnings As String = PayrollColumn(V, "EarningType")
         GetPaySlipDeductableListByPaySlipId(V, Id, E)
-        Assert.Equal("Arrears,Bonus 2/Arrears Loan", Earnings & "/" & Col(V, "DeductionType"))
+        Assert.Equal("Arrears,Bonus 2/Arrears Loan", Earnings & "/" & PayrollColumn(V, "DeductionType"))
         DeletePaySlipEarning(objBonus.PaySlipEarningId, E)
         DeletePayslip(Id, E)
         GetPaySlipEarningListByPaySlipId(V, Id, E)
@@ -79,9 +79,9 @@ Public Class PayrollTests
     <Fact>
     Public Sub LoansAndTheirRepaymentsAreRecordedAndDeletedTogether()
         TestDatabase.Fresh()
-        Dim e1 As Integer = NewEmployee("E001")
+        Dim e1 As Integer = PayrollEmployee("E001")
         Dim l1 As New Loan With {.EmployeeId = e1, .LoanDate = "2024-04-01", .LoanType = "Personal", .LoanAmount = "10000", .InterestRate = "5", .TotalAmount = "10500"}
-        Dim l2 As New Loan With {.EmployeeId = NewEmployee("E002"), .LoanDate = "2024-04-15", .LoanType = "Advance", .LoanAmount = "2000", .InterestRate = "0", .TotalAmount = "2000", .IsSalaryAdvance = True}
+        Dim l2 As New Loan With {.EmployeeId = PayrollEmployee("E002"), .LoanDate = "2024-04-15", .LoanType = "Advance", .LoanAmount = "2000", .InterestRate = "0", .TotalAmount = "2000", .IsSalaryAdvance = True}
         AddLoan(l1, E)
         AddLoan(l2, E)
         Dim r1 As New LoanRepayment With {.LoanId = l1.LoanId, .RepaymentMonth = "5", .RepaymentYear = "2024", .TotalAmount = "875", .IsAutoDeduct = True}
@@ -98,7 +98,7 @@ Public Class PayrollTests
         GetLoanDetailsById(objLoan, E)
         Assert.Equal({"E001:NE001", CStr(#4/1/2024#), "Personal", "10600", "False"}, {objLoan.Employee, objLoan.LoanDate, objLoan.LoanType, objLoan.TotalAmount, CStr(objLoan.IsSalaryAdvance)})
         GetLoanListwithFilterExpression(V, "IsSalaryAdvance=-1", "1", E)
-        Assert.Equal("E002", Col(V, "EmployeeCode"))
+        Assert.Equal("E002", PayrollColumn(V, "EmployeeCode"))
 
         r2.TotalAmount = "900"
         UpdateLoanRepayment(r2, E)
@@ -106,7 +106,7 @@ Public Class PayrollTests
         GetLoanRepaymentDetailsById(objRead, E)
         Assert.Equal({"6", "900", "False"}, {objRead.RepaymentMonth, objRead.TotalAmount, CStr(objRead.IsAutoDeduct)})
         GetLoanRepaymentsWithFilterExpression(V, "EmployeeId=" & e1 & " and IsAutoDeduct=-1", E)
-        Assert.Equal("875", Col(V, "TotalAmount"))
+        Assert.Equal("875", PayrollColumn(V, "TotalAmount"))
         Assert.Equal("", E.Message)
 
         r1.TotalAmount = "x"
@@ -127,8 +127,8 @@ Public Class PayrollTests
     <Fact>
     Public Sub ReimbursementsAreRecordedWithTheirReasons()
         TestDatabase.Fresh()
-        Dim r1 As New Reimbursement With {.EmployeeId = NewEmployee("E001"), .ReimbursementDate = "2024-04-10", .ReimbursementReason = "Travel", .ReimbursementAmount = "1500"}
-        Dim r2 As New Reimbursement With {.EmployeeId = NewEmployee("E002"), .ReimbursementDate = "2024-04-12", .ReimbursementReason = "Medical", .ReimbursementAmount = "700"}
+        Dim r1 As New Reimbursement With {.EmployeeId = PayrollEmployee("E001"), .ReimbursementDate = "2024-04-10", .ReimbursementReason = "Travel", .ReimbursementAmount = "1500"}
+        Dim r2 As New Reimbursement With {.EmployeeId = PayrollEmployee("E002"), .ReimbursementDate = "2024-04-12", .ReimbursementReason = "Medical", .ReimbursementAmount = "700"}
         AddReimbursement(r1, E)
         AddReimbursement(r2, E)
         r1.IsApproved = True
@@ -147,6 +147,6 @@ Public Class PayrollTests
         Assert.Equal("Please enter Reimbursement Amount should be Numeric only.", E.Message)
         DeleteReimbursement(r2.ReimbursementId, E)
         GetReimbursementList(V, "ReimbursementDate between #2024-04-01# and #2024-04-30#", "1", E)
-        Assert.Equal("E001 1600", Col(V, "EmployeeCode") & " " & Col(V, "ReimbursementAmount"))
+        Assert.Equal("E001 1600", PayrollColumn(V, "EmployeeCode") & " " & PayrollColumn(V, "ReimbursementAmount"))
     End Sub
 End Class

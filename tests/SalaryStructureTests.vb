@@ -4,13 +4,13 @@ Imports eTimeTrackLiteLibrary.Manage
 Imports eTimeTrackLiteLibrary.Manage.SalaryStructureManagement
 
 Public Module PayrollData
-    Public Function NewEmployee(ByVal Code As String) As Integer
+    Public Function PayrollEmployee(ByVal Code As String) As Integer
         Dim objEmployee As New Employee With {.EmployeeCode = Code, .EmployeeName = "N" & Code, .CompanyId = 1, .DepartmentId = 1, .CategoryId = 1}
         EmployeeManagement.AddEmployee(objEmployee, New ErrorObj)
         Return objEmployee.EmployeeId
     End Function
 
-    Public Function Col(ByVal objView As DataView, ByVal Column As String) As String
+    Public Function PayrollColumn(ByVal objView As DataView, ByVal Column As String) As String
         Return String.Join(",", objView.Cast(Of DataRowView).Select(Function(r) CStr(r(Column))))
     End Function
 End Module
@@ -27,7 +27,7 @@ Public Class SalaryStructureTests
     <Fact>
     Public Sub StructuresKeepOnlyApplicableAmountsAndOnePerEmployeeAndMonth()
         Dim FileName As String = TestDatabase.Fresh()
-        Dim e1 As Integer = NewEmployee("E001"), e2 As Integer = NewEmployee("E002")
+        Dim e1 As Integer = PayrollEmployee("E001"), e2 As Integer = PayrollEmployee("E002")
         Dim s1 As SalaryStructure = Salary(e1, "2024-04-01")
         AddSalaryStructure(s1, E)
         ' nothing applicable, amounts left empty: stored as 0
@@ -41,7 +41,7 @@ Public Class SalaryStructureTests
         GetSalaryStructureDetailsById(objRead, E)
         Assert.Equal({"2024-04-01", "0", "500", "1200", "1300", "50", Nothing}, {objRead.EffectiveDate, objRead.HRA, objRead.DA, objRead.PF, objRead.PFEmployerContribution, objRead.OTPerHour, objRead.TDS})
         GetSalaryStructureListwithFilterExpression(V, "EffectiveDate=#2024-04-01#", "1", E)
-        Assert.Equal("E001,E002", Col(V, "EmployeeCode"))
+        Assert.Equal("E001,E002", PayrollColumn(V, "EmployeeCode"))
 
         AddSalaryStructure(Salary(e1, "2024-04-01"), E)
         Assert.Equal("Salary Structure Already Exists for specified Month.", E.Message)
@@ -51,7 +51,7 @@ Public Class SalaryStructureTests
         objRead.Basic = "11000"
         UpdateSalaryStructure(objRead, E)
         GetSalaryStructureListByEmployeeId(V, e1, E)
-        Assert.Equal("11000", Col(V, "Basic"))
+        Assert.Equal("11000", PayrollColumn(V, "Basic"))
 
         ' no Manage method writes bank names
         TestDatabase.Query(FileName, "update SalaryStructures set BankName=case EmployeeId when " & e1 & " then 'State Bank' else '' end")
@@ -63,7 +63,7 @@ Public Class SalaryStructureTests
     <Fact>
     Public Sub EarningAndDeductionLinesBelongToTheirStructure()
         TestDatabase.Fresh()
-        Dim s As SalaryStructure = Salary(NewEmployee("E001"), "2024-04-01")
+        Dim s As SalaryStructure = Salary(PayrollEmployee("E001"), "2024-04-01")
         AddSalaryStructure(s, E)
         Dim Id As Integer = s.SalaryStructureId
         Dim objBonus As EarningDetails, objCanteen As DeductableDetails
@@ -99,9 +99,9 @@ Public Class SalaryStructureTests
         DeleteSalaryEarning(objBonus.SalaryStructureEarningId, E)
         DeleteSalaryDeductable(objCanteen.SalaryStructureDeductionId, E)
         GetSalaryEarningListBySalaryStructureId(V, Id, E)
-        Assert.Equal("Allowance,Bonus", Col(V, "EarningType"))
+        Assert.Equal("Allowance,Bonus", PayrollColumn(V, "EarningType"))
         GetSalaryDeductableListBySalaryStructureId(V, Id, E)
-        Assert.Equal("Loan", Col(V, "DeductionType"))
+        Assert.Equal("Loan", PayrollColumn(V, "DeductionType"))
         DeleteSalaryStructure(Id, E)
         GetSalaryDeductableListBySalaryStructureId(V, Id, E)
         Assert.Equal(0, V.Count)
@@ -110,8 +110,8 @@ Public Class SalaryStructureTests
     <Fact>
     Public Sub ImportAddsOrUpdatesByEmployeeCodeAndExportReadsThemBack()
         TestDatabase.Fresh()
-        NewEmployee("E001")
-        NewEmployee("E002")
+        PayrollEmployee("E001")
+        PayrollEmployee("E002")
         ' one object reused for every row of the file
         Dim objRow As New SalaryStructure With {.Employee = "E001", .EffectiveDate = "2024-05-01", .Basic = "12000"}
         Assert.Equal("", ImportEmployeeSalarySturuture(objRow))
@@ -127,9 +127,9 @@ Public Class SalaryStructureTests
 
         GetSalaryStructureListForExport(V, "1=1", "1", E)
         Assert.Equal("", E.Message)
-        Assert.Equal("E001,E002 13000,9000", Col(V, "EmployeeCode") & " " & Col(V, "Basic"))
+        Assert.Equal("E001,E002 13000,9000", PayrollColumn(V, "EmployeeCode") & " " & PayrollColumn(V, "Basic"))
         Assert.Equal(#5/1/2024#, V(0)("EffectiveDate"))
         GetSalaryStructureListwithFilterExpression(V, "PFApplicable=-1", "1", E)
-        Assert.Equal("E001", Col(V, "EmployeeCode"))
+        Assert.Equal("E001", PayrollColumn(V, "EmployeeCode"))
     End Sub
 End Class
