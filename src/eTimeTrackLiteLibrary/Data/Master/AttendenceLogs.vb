@@ -45,7 +45,7 @@ Namespace Global.eTimeTrackLiteLibrary.Data.Master
         Public Property PunchRecords As String
         Public Property ShiftDuration As Integer
         Public Property ShiftId As Integer
-        Public Property SpecialOffDuration As String
+        Public Property SpecialOffDuration As String = "0"
         Public Property SpecialOffRemark As String
         Public Property SpecialOffType As String
         Public Property Status As String
