@@ -1094,7 +1094,7 @@ Public Class CalculateAttendenceManagement
                 End If
                 If objAttendenceLogs.IsonSpecialOff = True Then
                     objAttendenceLogs.Status = objAttendenceLogs.Status + "(On OD)"
-                    objAttendenceLogs.StatusCode = objAttendenceLogs.Status + "(OD)"
+                    objAttendenceLogs.StatusCode = objAttendenceLogs.StatusCode + "(OD)"
                 End If
                 objAttendenceLogs.Status = objAttendenceLogs.Status + "(Due to Continous Late)"
                 ' Only the threshold is subtracted, so counts above it carry over toward the next
@@ -1384,7 +1384,7 @@ Public Class CalculateAttendenceManagement
         End If
 
         If IsDBNull(LocalDataset.Tables("Employee&CategoryDetails").Rows(0).Item("HalfDayLateByMins")) Then
-            objCategory.ChkMarkEarlyGoing = 0
+            objCategory.ChkMarkHalfDayLate = 0
         Else
             objCategory.MarkHalfDayLateMins = CInt(LocalDataset.Tables("Employee&CategoryDetails").Rows(0).Item("HalfDayLateByMins"))
         End If
@@ -1826,8 +1826,8 @@ SearchNextPunchout:
                             NewLogRecord.Direction = "in"
                             NewLogRecord.DeviceSName = "SE"
                             arrAfterShiftEndLogs.Add(NewLogRecord)
-                            arrAfterShiftEndLogs.Add(objAttendanceLog.LogRecords(i))
                         End If
+                        arrAfterShiftEndLogs.Add(objAttendanceLog.LogRecords(i))
                     End If
                 Else
                     arrAfterShiftEndLogs.Add(objAttendanceLog.LogRecords(i))
@@ -2286,6 +2286,7 @@ SearchNextPunchout1:
             While contLoop
                 Dim Objcmd As New OleDbCommand("delete FROM DeviceLogs WHERE DeviceLogId   in (SELECT     Min(b.DeviceLogId) FROM   (SELECT     UserId, LogDate FROM(SELECT     COUNT(1) AS S, UserId, LogDate FROM          DeviceLogs where " + FilterExpression + "  GROUP BY UserId, LogDate  ) a WHERE      S <> 1) a LEFT OUTER JOIN DeviceLogs b ON a.UserId = b.UserId AND a.LogDate = b.LogDate GROUP BY b.UserId,b.LogDate)")
                 Dim result As OleDbDataReader = MyExecuteReader(Objcmd)
+                Dim Affected As Integer = result.RecordsAffected
 
                 'comman device log for all month
                 Dim dtMonth As Date = FromDate
@@ -2294,13 +2295,14 @@ SearchNextPunchout1:
                     Dim rsYear As Integer = Convert.ToDateTime(dtMonth).Year
                     Dim Tablename As String = rsMonth & "_" & rsYear
                     Tablename = "DeviceLogs_" & Tablename
-                    Objcmd = New OleDbCommand("delete FROM " + Tablename + " WHERE DeviceLogId   in (SELECT     Min(b.DeviceLogId) FROM   (SELECT     UserId, LogDate FROM(SELECT     COUNT(1) AS S, UserId, LogDate FROM          DeviceLogs where " + FilterExpression + "  GROUP BY UserId, LogDate  ) a WHERE      S <> 1) a LEFT OUTER JOIN " + Tablename + " b ON a.UserId = b.UserId AND a.LogDate = b.LogDate GROUP BY b.UserId,b.LogDate)")
+                    Objcmd = New OleDbCommand("delete FROM " + Tablename + " WHERE DeviceLogId   in (SELECT     Min(b.DeviceLogId) FROM   (SELECT     UserId, LogDate FROM(SELECT     COUNT(1) AS S, UserId, LogDate FROM          " + Tablename + " where " + FilterExpression + "  GROUP BY UserId, LogDate  ) a WHERE      S <> 1) a LEFT OUTER JOIN " + Tablename + " b ON a.UserId = b.UserId AND a.LogDate = b.LogDate GROUP BY b.UserId,b.LogDate)")
                     result = MyExecuteReader(Objcmd)
+                    Affected += result.RecordsAffected
                     dtMonth = dtMonth.AddMonths(1)
                 Loop
 
                 'If No Records afftected then exit the loop
-                If (result.RecordsAffected = 0) Then
+                If (Affected = 0) Then
                     contLoop = False
                 End If
             End While
