@@ -103,4 +103,108 @@ Public Class AttendanceTests
         Assert.NotEqual("", CalculateAttendenceManagement.CalculateEmployeeAttendance(B + 1, #1/13/2024#, #1/21/2024#, GlobalDataSet, "", True, False))
         Assert.Equal(18L, TestDatabase.Query(FileName, "select count(*) from AttendanceLogs").Rows(0)(0))
     End Sub
+    <Fact>
+    Public Sub WritesTheInferredDirectionBackToEachPunch()
+        NewDatabase()
+        Dim A As Integer = AddEmployee("101")
+        Dim B As Integer = AddEmployee("102")
+        Punch("101", "2024-01-15 09:00", "2024-01-15 13:00", "2024-01-15 13:30")
+        Punch("102", "2024-01-15 09:10")
+        Exec("INSERT INTO DeviceLogs_1_2024 (DeviceLogId, DeviceId, UserId, LogDate, Direction) VALUES (1, 1, '101', '2024-01-15 18:00:00', '')")
+        Dim GlobalDataSet As DataSet = Nothing
+        For Each Id As Integer In {A, B}
+            Assert.Equal("", CalculateAttendenceManagement.CalculateEmployeeAttendance(Id, #1/15/2024#, #1/15/2024#, GlobalDataSet, "", True, True))
+        Next
+        Dim Directions As New List(Of String)
+        For Each objRow As DataRow In TestDatabase.Query(FileName, "select UserId || ' ' || AttDirection from DeviceLogs union all select 'M' || UserId || ' ' || AttDirection from DeviceLogs_1_2024").Rows
+            Directions.Add(CStr(objRow(0)))
+        Next
+        Assert.Equal({"101 in", "101 out", "101 in", "102 in", "M101 out"}, Directions)
+        Assert.Equal(0L, TestDatabase.Query(FileName, "select count(*) from AttendanceLogs").Rows(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub PurgesDuplicatePunchesAndAttendanceRows()
+        NewDatabase()
+        Exec("INSERT INTO DeviceLogs (DeviceId, UserId, LogDate, Direction) VALUES (1, '101', '2024-01-15 09:00:00', ''), (1, '101', '2024-01-15 09:00:00', ''), (1, '101', '2024-01-15 09:00:00', ''), (1, '102', '2024-01-15 09:00:00', ''), (1, '102', '2024-01-16 09:00:00', ''), (1, '102', '2024-01-16 09:00:00', '');" &
+             "INSERT INTO DeviceLogs_1_2024 (DeviceLogId, DeviceId, UserId, LogDate) VALUES (1, 1, '101', '2024-01-15 09:00:00');" &
+             "INSERT INTO AttendanceLogs (AttendanceDate, EmployeeId, Status) VALUES ('2024-01-15 00:00:00', 1, 'old'), ('2024-01-15 00:00:00', 1, 'new'), ('2024-01-15 00:00:00', 2, 'only')")
+        Dim objError As New ErrorObj With {.Message = ""}
+        Dim Filter As String = CalculateAttendenceManagement.DatewiseFilterExpressionwithLogdate("", #1/15/2024#, #1/16/2024#)
+        CalculateAttendenceManagement.DeleteDuplicateDeviceLogs("DeviceLogId > 0 " & Filter, objError, #1/15/2024#, #1/16/2024#)
+        CalculateAttendenceManagement.DeleteDuplicateAttendanceLogs("AttendanceLogId > 0 " & CalculateAttendenceManagement.DatewiseFilterExpressionwithAttdate("", #1/15/2024#, #1/15/2024#), objError)
+        Assert.Equal("", objError.Message)
+        ' One row each is left, the latest; the month table's own copy stays.
+        Assert.Equal("3,4,6,M1", String.Join(",", TestDatabase.Query(FileName, "select group_concat(DeviceLogId) from (select DeviceLogId from DeviceLogs order by 1) union all select 'M' || DeviceLogId from DeviceLogs_1_2024").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))))
+        Assert.Equal("new,only", TestDatabase.Query(FileName, "select group_concat(Status) from (select Status from AttendanceLogs order by 1)").Rows(0)(0))
+
+        CalculateAttendenceManagement.DeleteDuplicateDeviceLogs("NoSuchColumn > 0", objError, #1/15/2024#, #1/16/2024#)
+        Assert.Contains("NoSuchColumn", objError.Message)
+    End Sub
+
+    <Fact>
+    Public Sub ReadsAndExportsCalculatedAttendance()
+        NewDatabase()
+        Dim A As Integer = AddEmployee("101")
+        Dim B As Integer = AddEmployee("102")
+        Punch("101", "2024-01-15 09:00", "2024-01-15 18:00", "2024-01-16 09:30", "2024-01-16 18:00")
+        Punch("102", "2024-01-16 10:00", "2024-01-16 18:00")
+        Dim GlobalDataSet As DataSet = Nothing
+        For Each Id As Integer In {A, B}
+            Assert.Equal("", CalculateAttendenceManagement.CalculateEmployeeAttendance(Id, #1/15/2024#, #1/16/2024#, GlobalDataSet, "", True, False))
+        Next
+        Dim objError As New ErrorObj With {.Message = ""}
+        Dim objView As DataView = Nothing
+        AttendenceManagement.GetEmployeeAttendenceDetails(#1/15/2024#, #1/16/2024#, objView, "1", "EmployeeId > 0", False, objError)
+        Assert.Equal("", objError.Message)
+        Assert.Equal({"2024-01-16 101 P 30", "2024-01-16 102 P 60", "2024-01-15 101 P 0", "2024-01-15 102 A 0"}, objView.Cast(Of DataRowView).Select(Function(r) CDate(r("AttendanceDate")).ToString("yyyy-MM-dd") & " " & CStr(r("EmployeeCode")) & " " & CStr(r("StatusCode")) & " " & CStr(r("LateBy"))).ToArray())
+
+        Dim Id16 As Integer = AttendenceManagement.GetAttLogIdByEmployeeIdAndAttDate(B, #1/16/2024#, objError)
+        Assert.Equal("P", Day(B, "2024-01-16").StatusCode)
+        Assert.Equal(Day(B, "2024-01-16").AttendanceLogId, Id16)
+        Assert.Equal(0, AttendenceManagement.GetAttLogIdByEmployeeIdAndAttDate(B, #1/17/2024#, objError))
+
+        Dim objDataSet As DataSet = Nothing
+        AttendenceManagement.LoadPayrollExportData("2024-01-16", "2024-01-16", objDataSet, objError)
+        Assert.Equal("", objError.Message)
+        Assert.Equal({"101 09:30 18:00", "102 10:00 18:00"}, objDataSet.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) r("EmployeeCode") & " " & CDate(r("InTime")).ToString("HH:mm") & " " & CDate(r("OutTime")).ToString("HH:mm")).ToArray())
+
+        ' The filter is required: an empty one leaves "where ... and  and (".
+        AttendenceManagement.GetEmployeeAttendenceDetails(#1/15/2024#, #1/16/2024#, objView, "1", "", False, objError)
+        Assert.NotEqual("", objError.Message)
+    End Sub
+
+    <Fact>
+    Public Sub OvertimeAndRemarksAreCorrectedByHand()
+        NewDatabase()
+        Exec("UPDATE Categories SET OTFormula='Out Punch - Shift End Time', ConsiderLatePunch=-1")
+        Dim A As Integer = AddEmployee("101")
+        Dim B As Integer = AddEmployee("102")
+        Punch("101", "2024-01-15 09:00", "2024-01-15 19:00")
+        Punch("102", "2024-01-15 09:00", "2024-01-15 18:30")
+        Assert.Equal("", Calculate(A, #1/15/2024#, #1/15/2024#))
+        Assert.Equal("", Calculate(B, #1/15/2024#, #1/15/2024#))
+        Dim Ids As New ArrayList From {Day(A, "2024-01-15").AttendanceLogId, Day(B, "2024-01-15").AttendanceLogId}
+        Dim objError As New ErrorObj With {.Message = ""}
+
+        AttendenceManagement.UpdateOverTime(Ids, " 45 ", True, objError)
+        AttendenceManagement.UpdateAttRemarks(Ids, "Doctor's visit", objError)
+        Assert.Equal("", objError.Message)
+        Assert.Equal("", Calculate(A, #1/15/2024#, #1/15/2024#))
+        Assert.Equal({45, 45}, {Day(A, "2024-01-15").OverTime, Day(B, "2024-01-15").OverTime})
+        Assert.Equal("Doctor's visit", TestDatabase.Query(FileName, "select Remarks from AttendanceLogs where AttendanceLogId=" & Ids(1)).Rows(0)(0))
+
+        ' Not preserved: the next calculation computes overtime again; so after the preserved value is dropped.
+        AttendenceManagement.UpdateOverTime(New ArrayList From {Ids(0)}, "50", False, objError)
+        Assert.Equal(50, Day(A, "2024-01-15").OverTime)
+        AttendenceManagement.DeletePreservedOverTime(New ArrayList From {Ids(1)}, objError)
+        Assert.Equal("", objError.Message)
+        Assert.Equal("", Calculate(A, #1/15/2024#, #1/15/2024#))
+        Assert.Equal("", Calculate(B, #1/15/2024#, #1/15/2024#))
+        Assert.Equal({60, 30}, {Day(A, "2024-01-15").OverTime, Day(B, "2024-01-15").OverTime})
+
+        AttendenceManagement.UpdateOverTime(Ids, "1h", True, objError)
+        Assert.Equal("Please enter OverTime Minutes as a Numeric value only.", objError.Message)
+        Assert.Equal(60, Day(A, "2024-01-15").OverTime)
+    End Sub
 End Class
