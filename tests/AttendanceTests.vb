@@ -207,4 +207,32 @@ Public Class AttendanceTests
         Assert.Equal("Please enter OverTime Minutes as a Numeric value only.", objError.Message)
         Assert.Equal(60, Day(A, "2024-01-15").OverTime)
     End Sub
+    <Fact>
+    Public Sub ShiftIsRosteredAssignedOrNearestToTheFirstPunch()
+        NewDatabase("IsFixedShift=0, IsAutoShift=-1, PunchBeginDuration=60")
+        Dim M As Integer = NewShift("Morning", "06:00", "14:00")
+        Dim G As Integer = NewShift("Day", "09:00", "18:00")
+        Dim A As Integer = AddEmployee("101")
+        Dim B As Integer = AddEmployee("102")
+        Dim objError As New ErrorObj With {.Message = ""}
+        EmployeeShiftManagement.AddEmployeeShift(New EmployeeShift With {.ShiftId = G, .FromDate = #1/15/2024#, .ToDate = #1/17/2024#, .ShiftType = "Shift", .LastModifiedBy = "", .EmployeeList = New ArrayList From {B}}, objError)
+        Assert.Equal("", objError.Message)
+        Exec("INSERT INTO EmpShiftFromRosters (ShiftRosterId, EmployeeId, ShiftId, ShiftDate) VALUES (1, " & B & ", " & M & ", '2024-01-17 00:00:00')")
+        Punch("101", "2024-01-15 06:05", "2024-01-15 14:00", "2024-01-16 08:50", "2024-01-16 18:00")
+        Punch("102", "2024-01-15 09:00", "2024-01-15 17:00", "2024-01-17 06:05", "2024-01-17 14:00")
+        Dim GlobalDataSet As DataSet = Nothing
+        For Each Id As Integer In {A, B}
+            Assert.Equal("", CalculateAttendenceManagement.CalculateEmployeeAttendance(Id, #1/15/2024#, #1/17/2024#, GlobalDataSet, "", True, False))
+        Next
+        Dim Shifts As New List(Of String)
+        For Each Id As Integer In {A, B}
+            For d As Integer = 15 To 17
+                Dim objLog As AttendenceLogs = Day(Id, "2024-01-" & d)
+                Shifts.Add(objLog.ShiftId & " " & objLog.LateBy & " " & objLog.EarlyBy)
+            Next
+        Next
+        ' Auto: the shift opening nearest before the first punch; none without punches (3, unknown).
+        ' Assigned: the employee's shift, replaced by the roster on its day.
+        Assert.Equal({M & " 5 0", G & " 0 0", "3 0 0", G & " 0 60", G & " 0 0", M & " 5 0"}, Shifts)
+    End Sub
 End Class
