@@ -235,4 +235,32 @@ Public Class AttendanceTests
         ' Assigned: the employee's shift, replaced by the roster on its day.
         Assert.Equal({M & " 5 0", G & " 0 0", "3 0 0", G & " 0 60", G & " 0 0", M & " 5 0"}, Shifts)
     End Sub
+    <Fact>
+    Public Sub LeaveOutdoorDutyLatenessAndHalfDayRulesMarkTheDay()
+        NewDatabase()
+        Exec("UPDATE Categories SET MarkAsAbsentForLate=-1, ContiousLateDay=2, AbsentDayType='Half Day', MarkWOandHAsPreDayAbsent=-1, MarkHalfDayForLate=-1, HalfDayLateByMins=NULL, MarkHalfDayForEarlyGoing=-1, HalfDayEarlyGoingMins=30;" &
+             "INSERT INTO LeaveTypes (LeaveTypeId, LeaveTypeSName) VALUES (1, 'CL');" &
+             "INSERT INTO LeaveEntries (LeaveTypeId, LeaveStatus, EmployeeId, FromDate, ToDate, IsApproved, Remarks) VALUES (1, 'FullDay', 1, '2024-01-15 00:00:00', '2024-01-15 00:00:00', -1, 'fever'), (1, 'HalfDay', 1, '2024-01-16 00:00:00', '2024-01-16 00:00:00', -1, ''), (1, 'FullDay', 1, '2024-01-17 00:00:00', '2024-01-17 00:00:00', 0, '');" &
+             "INSERT INTO SpecialEntries (EmployeeId, FromDate, ToDate, SpecialType, BeginTime, EndTime, IsApproved, Remarks) VALUES (2, '2024-01-19 00:00:00', '2024-01-19 00:00:00', 'OD', '09:00', '18:00', -1, 'client')")
+        Dim A As Integer = AddEmployee("101")
+        Dim B As Integer = AddEmployee("102")
+        Punch("101", "2024-01-16 09:00", "2024-01-16 13:00", "2024-01-18 09:05", "2024-01-18 18:00", "2024-01-19 09:00", "2024-01-19 17:00")
+        Punch("102", "2024-01-15 09:00", "2024-01-15 18:00", "2024-01-17 09:30", "2024-01-17 18:00", "2024-01-18 09:30", "2024-01-18 18:00")
+        Dim GlobalDataSet As DataSet = Nothing
+        For Each Id As Integer In {A, B}
+            Assert.Equal("", CalculateAttendenceManagement.CalculateEmployeeAttendance(Id, #1/14/2024#, #1/22/2024#, GlobalDataSet, "", True, False))
+        Next
+        Dim Codes As New List(Of String)
+        For Each Id As Integer In {A, B}
+            For d As Integer = 14 To 22
+                Dim objLog As AttendenceLogs = Day(Id, "2024-01-" & d)
+                Codes.Add(objLog.StatusCode & " " & objLog.Absent)
+            Next
+        Next
+        ' A: full-day leave, half-day leave, unapproved leave, late 5 without a set limit, leaving 60 early.
+        ' B: two late days make the OD day a half day; the Sunday before an absent Monday turns absent.
+        Assert.Equal({"WO 0", "CL 0", "½CLP 0", "A 1", "P 0", "½P 0.5", "A 1", "A 1", "A 1",
+                      "WO 0", "P 0", "A 1", "P 0", "P 0", "½P(OD) 0.5", "A 1", "A 1", "A 1"}, Codes)
+        Assert.Equal({"fever", "½Present(On OD)(Due to Continous Late)"}, {Day(A, "2024-01-15").LeaveRemarks, Day(B, "2024-01-19").Status})
+    End Sub
 End Class
