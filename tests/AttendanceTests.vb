@@ -5,69 +5,63 @@ Imports eTimeTrackLiteLibrary.Manage
 
 Public Class AttendanceTests
     Private FileName As String
+    Private objError As New ErrorObj With {.Message = ""}
 
-    ''' <summary>Rows that no library job writes (settings, categories, leave, OD, rosters, month tables).</summary>
+    ''' <summary>Rows no library job writes: settings, categories, leave, OD, rosters, duplicates.</summary>
     Private Sub Exec(ByVal Sql As String)
         Using objConnection As New SqliteConnection("Data Source=" & FileName & ";Version=3")
             objConnection.Open()
-            Using objCommand As New SqliteCommand(Sql, objConnection)
-                objCommand.ExecuteNonQuery()
-            End Using
+            Call New SqliteCommand(Sql, objConnection).ExecuteNonQuery()
         End Using
     End Sub
+
+    Private Function Scalar(ByVal Sql As String) As Object
+        Return TestDatabase.Query(FileName, Sql).Rows(0)(0)
+    End Function
 
     ''' <summary>A fresh database with January 2024's month table, as a device download makes it.</summary>
     Private Sub NewDatabase(Optional ByVal Settings As String = "IsFixedShift=-1")
         FileName = TestDatabase.Fresh()
-        Exec("CREATE TABLE DeviceLogs_1_2024 (DeviceLogId INTEGER, DownloadDate DATETIME, DeviceId INT, UserId TEXT COLLATE NOCASE NOT NULL, LogDate DATETIME NOT NULL, Direction TEXT COLLATE NOCASE, AttDirection TEXT COLLATE NOCASE, C1 TEXT, C2 TEXT, C3 TEXT, C4 TEXT, C5 TEXT, C6 TEXT, C7 TEXT, WorkCode TEXT, PRIMARY KEY (UserId, LogDate));" &
-             "UPDATE MasterSettings SET " & Settings)
+        Exec("CREATE TABLE DeviceLogs_1_2024 (DeviceLogId INTEGER, DeviceId INT, UserId TEXT COLLATE NOCASE NOT NULL, LogDate DATETIME NOT NULL, Direction TEXT, AttDirection TEXT, PRIMARY KEY (UserId, LogDate));UPDATE MasterSettings SET " & Settings)
     End Sub
 
-    Private Shared Function AddEmployee(ByVal Code As String) As Integer
-        Dim objError As New ErrorObj With {.Message = ""}
-        Dim objEmployee As New Employee With {.EmployeeCode = Code, .EmployeeName = "E" & Code, .DeviceCode = Code, .CompanyId = 1, .DepartmentId = 1, .CategoryId = 1, .Gender = "Male", .Status = "Working", .HolidayGroup = -1, .DOJ = #1/1/2020#, .DOR = #1/1/3000#}
+    Private Function AddEmployee(ByVal Code As String) As Integer
+        Dim objEmployee As New Employee With {.EmployeeCode = Code, .EmployeeName = "E" & Code, .DeviceCode = Code, .CompanyId = 1, .DepartmentId = 1, .CategoryId = 1, .Gender = "Male", .Status = "Working", .HolidayGroup = -1, .DOJ = #1/1/2020#}
         EmployeeManagement.AddEmployee(objEmployee, objError)
-        Assert.Equal("", objError.Message)
         Return objEmployee.EmployeeId
     End Function
 
-    ''' <summary>Manual punches for one device code, "yyyy-MM-dd HH:mm" each, no direction.</summary>
-    Private Shared Sub Punch(ByVal Code As String, ByVal ParamArray Times() As String)
+    ''' <summary>Manual punches of one device code, without direction.</summary>
+    Private Sub Punch(ByVal Code As String, ByVal ParamArray Times() As String)
         For Each Time As String In Times
-            Dim objError As New ErrorObj With {.Message = ""}
-            Dim objEntry As New ManualEntry With {.DeviceId = 1, .Direction = "", .ManualEntryDate = CDate(Time)}
-            objEntry.EmployeeList.Add(Code)
-            ManualEntryManagement.AddManualEntry(objEntry, objError)
-            Assert.Equal("", objError.Message)
+            ManualEntryManagement.AddManualEntry(New ManualEntry With {.DeviceId = 1, .Direction = "", .ManualEntryDate = CDate(Time), .EmployeeList = New ArrayList From {Code}}, objError)
         Next
+        Assert.Equal("", objError.Message)
     End Sub
 
-    Private Shared Function Calculate(ByVal EmployeeId As Integer, ByVal FromDate As Date, ByVal ToDate As Date, Optional ByVal RandomCheck As Boolean = False) As String
-        Return CalculateAttendenceManagement.CalculateEmployeeAttendance(EmployeeId, FromDate, ToDate, Nothing, "", True, RandomCheck)
+    ''' <summary>Calculates the employees one after another on the data loaded once, as a caller does.</summary>
+    Private Shared Function CalculateAll(ByVal RandomCheck As Boolean, ByVal FromDate As Date, ByVal ToDate As Date, ByVal ParamArray Ids() As Integer) As DataSet
+        Dim GlobalDataSet As DataSet = Nothing
+        For Each Id As Integer In Ids
+            Assert.Equal("", CalculateAttendenceManagement.CalculateEmployeeAttendance(Id, FromDate, ToDate, GlobalDataSet, "", True, RandomCheck))
+        Next
+        Return GlobalDataSet
     End Function
 
     ''' <summary>The day's row as the library reads it back.</summary>
-    Private Shared Function Day(ByVal EmployeeId As Integer, ByVal AttDate As String) As AttendenceLogs
-        Dim objError As New ErrorObj With {.Message = ""}
+    Private Function Day(ByVal EmployeeId As Integer, ByVal AttDate As String) As AttendenceLogs
         Dim objList As New ArrayList
         AttendenceManagement.GetAttendanceLogDetailsByAttDate(AttDate, objList, objError)
         Assert.Equal("", objError.Message)
-        For Each objLog As AttendenceLogs In objList
-            If objLog.EmployeeId = EmployeeId Then Return objLog
-        Next
-        Return Nothing
+        Return objList.Cast(Of AttendenceLogs).FirstOrDefault(Function(l) l.EmployeeId = EmployeeId)
+    End Function
+
+    Private Function Days(ByVal Ids() As Integer, ByVal FromDay As Integer, ByVal ToDay As Integer, ByVal Show As Func(Of AttendenceLogs, String)) As String()
+        Return Ids.SelectMany(Function(Id) Enumerable.Range(FromDay, ToDay - FromDay + 1).Select(Function(d) Show(Day(Id, "2024-01-" & d)))).ToArray()
     End Function
 
     Private Shared Function Summary(ByVal objLog As AttendenceLogs) As String
         Return String.Join("|", objLog.StatusCode, objLog.Duration, objLog.LateBy, objLog.EarlyBy, objLog.OverTime, objLog.Present, objLog.Absent)
-    End Function
-
-    Private Shared Function NewShift(ByVal Name As String, ByVal BeginTime As String, ByVal EndTime As String) As Integer
-        Dim objError As New ErrorObj With {.Message = ""}
-        Dim objShift As New Shift With {.ShiftFullName = Name, .ShiftShortName = Name, .ShiftBeginTime = BeginTime, .ShiftEndTime = EndTime, .ShiftType = "Shift"}
-        ShiftManagement.AddShift(objShift, objError)
-        Assert.Equal("", objError.Message)
-        Return objShift.ShiftId
     End Function
 
     <Fact>
@@ -78,31 +72,26 @@ Public Class AttendanceTests
         Dim B As Integer = AddEmployee("102")
         Punch("101", "2024-01-15 09:20", "2024-01-15 18:30", "2024-01-16 09:05", "2024-01-19 09:00", "2024-01-19 18:00", "2024-01-19 19:00", "2024-01-19 21:00")
         Punch("102", "2024-01-15 08:55", "2024-01-15 13:00")
-        Dim objError As New ErrorObj With {.Message = ""}
         HolidayManagement.AddHoliday(New Holiday With {.HolidayName = "Fest", .CompanyId = 0, .HolidayDate = "2024-01-17", .Description = "", .HolidayGroups = ""}, objError)
-        Assert.Equal("", objError.Message)
-
-        Dim GlobalDataSet As DataSet = Nothing
-        Assert.Equal("", CalculateAttendenceManagement.CalculateEmployeeAttendance(A, #1/13/2024#, #1/21/2024#, GlobalDataSet, "", True, False))
-        Assert.Equal("", CalculateAttendenceManagement.CalculateEmployeeAttendance(B, #1/13/2024#, #1/21/2024#, GlobalDataSet, "", True, False))
-        ' Late 20 past a 10-minute grace, 30 minutes after shift end as overtime.
+        Dim GlobalDataSet As DataSet = CalculateAll(False, #1/13/2024#, #1/21/2024#, A, B)
+        ' Late 20 past a 10-minute grace, 30 minutes after shift end as overtime; B below half-day minutes.
         Assert.Equal("P|520|20|0|30|1|0", Summary(Day(A, "2024-01-15")))
         Assert.Equal("½P|240|0|300|0|0.5|0.5", Summary(Day(B, "2024-01-15")))
         ' One punch: the missing out is put at shift end.
         Dim objLog As AttendenceLogs = Day(A, "2024-01-16")
-        Assert.Equal("P|535|0|0|0|1|0", Summary(objLog))
-        Assert.Equal({"09:05:in(ME),18:00:out(SE),", "True"}, {objLog.PunchRecords, CStr(TestDatabase.Query(FileName, "select MissedOutPunch from AttendanceLogs where AttendanceLogId=" & objLog.AttendanceLogId).Rows(0)(0))})
+        Assert.Equal({"P|535|0|0|0|1|0", "09:05:in(ME),18:00:out(SE),", "1"}, {Summary(objLog), objLog.PunchRecords, CStr(Scalar("select -MissedOutPunch from AttendanceLogs where AttendanceLogId=" & objLog.AttendanceLogId))})
         Assert.Equal("H|0|0|0|0|0|0", Summary(Day(A, "2024-01-17")))
         Assert.Equal("A|0|0|0|0|0|1", Summary(Day(A, "2024-01-18")))
-        ' Every pair after shift end counts as overtime, also after an out at shift end.
+        ' Every pair after shift end is overtime, also after an out at shift end.
         Assert.Equal("P|540|0|0|120|1|0", Summary(Day(A, "2024-01-19")))
-        ' The second Saturday and Sunday are weekly offs; the third Saturday is not.
-        Assert.Equal({"WO", "WO", "A", "WO"}, {Day(B, "2024-01-13").StatusCode, Day(B, "2024-01-14").StatusCode, Day(B, "2024-01-20").StatusCode, Day(B, "2024-01-21").StatusCode})
+        ' The second Saturday and Sundays are weekly offs; the third Saturday is not.
+        Assert.Equal({"WO", "WO", "A", "WO"}, Days({B}, 13, 21, Function(l) l.StatusCode).Where(Function(c, i) i < 2 Or i > 6))
 
-        ' An employee that was not loaded (left, or outside the filter) stops the run with a message.
+        ' An employee not loaded (left, or outside the filter) stops the run with a message.
         Assert.NotEqual("", CalculateAttendenceManagement.CalculateEmployeeAttendance(B + 1, #1/13/2024#, #1/21/2024#, GlobalDataSet, "", True, False))
-        Assert.Equal(18L, TestDatabase.Query(FileName, "select count(*) from AttendanceLogs").Rows(0)(0))
+        Assert.Equal(18L, Scalar("select count(*) from AttendanceLogs"))
     End Sub
+
     <Fact>
     Public Sub WritesTheInferredDirectionBackToEachPunch()
         NewDatabase()
@@ -110,33 +99,24 @@ Public Class AttendanceTests
         Dim B As Integer = AddEmployee("102")
         Punch("101", "2024-01-15 09:00", "2024-01-15 13:00", "2024-01-15 13:30")
         Punch("102", "2024-01-15 09:10")
-        Exec("INSERT INTO DeviceLogs_1_2024 (DeviceLogId, DeviceId, UserId, LogDate, Direction) VALUES (1, 1, '101', '2024-01-15 18:00:00', '')")
-        Dim GlobalDataSet As DataSet = Nothing
-        For Each Id As Integer In {A, B}
-            Assert.Equal("", CalculateAttendenceManagement.CalculateEmployeeAttendance(Id, #1/15/2024#, #1/15/2024#, GlobalDataSet, "", True, True))
-        Next
-        Dim Directions As New List(Of String)
-        For Each objRow As DataRow In TestDatabase.Query(FileName, "select UserId || ' ' || AttDirection from DeviceLogs union all select 'M' || UserId || ' ' || AttDirection from DeviceLogs_1_2024").Rows
-            Directions.Add(CStr(objRow(0)))
-        Next
-        Assert.Equal({"101 in", "101 out", "101 in", "102 in", "M101 out"}, Directions)
-        Assert.Equal(0L, TestDatabase.Query(FileName, "select count(*) from AttendanceLogs").Rows(0)(0))
+        Exec("INSERT INTO DeviceLogs_1_2024 VALUES (1, 1, '101', '2024-01-15 18:00:00', '', NULL)")
+        CalculateAll(True, #1/15/2024#, #1/15/2024#, A, B)
+        Assert.Equal("101 in,101 out,101 in,102 in,M101 out", Scalar("select group_concat(d) from (select UserId || ' ' || AttDirection d from DeviceLogs union all select 'M' || UserId || ' ' || AttDirection from DeviceLogs_1_2024)"))
+        Assert.Equal(0L, Scalar("select count(*) from AttendanceLogs"))
     End Sub
 
     <Fact>
     Public Sub PurgesDuplicatePunchesAndAttendanceRows()
         NewDatabase()
-        Exec("INSERT INTO DeviceLogs (DeviceId, UserId, LogDate, Direction) VALUES (1, '101', '2024-01-15 09:00:00', ''), (1, '101', '2024-01-15 09:00:00', ''), (1, '101', '2024-01-15 09:00:00', ''), (1, '102', '2024-01-15 09:00:00', ''), (1, '102', '2024-01-16 09:00:00', ''), (1, '102', '2024-01-16 09:00:00', '');" &
+        Exec("INSERT INTO DeviceLogs (DeviceId, UserId, LogDate) VALUES (1, '101', '2024-01-15 09:00:00'), (1, '101', '2024-01-15 09:00:00'), (1, '101', '2024-01-15 09:00:00'), (1, '102', '2024-01-15 09:00:00'), (1, '102', '2024-01-16 09:00:00'), (1, '102', '2024-01-16 09:00:00');" &
              "INSERT INTO DeviceLogs_1_2024 (DeviceLogId, DeviceId, UserId, LogDate) VALUES (1, 1, '101', '2024-01-15 09:00:00');" &
              "INSERT INTO AttendanceLogs (AttendanceDate, EmployeeId, Status) VALUES ('2024-01-15 00:00:00', 1, 'old'), ('2024-01-15 00:00:00', 1, 'new'), ('2024-01-15 00:00:00', 2, 'only')")
-        Dim objError As New ErrorObj With {.Message = ""}
-        Dim Filter As String = CalculateAttendenceManagement.DatewiseFilterExpressionwithLogdate("", #1/15/2024#, #1/16/2024#)
-        CalculateAttendenceManagement.DeleteDuplicateDeviceLogs("DeviceLogId > 0 " & Filter, objError, #1/15/2024#, #1/16/2024#)
+        CalculateAttendenceManagement.DeleteDuplicateDeviceLogs("DeviceLogId > 0 " & CalculateAttendenceManagement.DatewiseFilterExpressionwithLogdate("", #1/15/2024#, #1/16/2024#), objError, #1/15/2024#, #1/16/2024#)
         CalculateAttendenceManagement.DeleteDuplicateAttendanceLogs("AttendanceLogId > 0 " & CalculateAttendenceManagement.DatewiseFilterExpressionwithAttdate("", #1/15/2024#, #1/15/2024#), objError)
         Assert.Equal("", objError.Message)
         ' One row each is left, the latest; the month table's own copy stays.
-        Assert.Equal("3,4,6,M1", String.Join(",", TestDatabase.Query(FileName, "select group_concat(DeviceLogId) from (select DeviceLogId from DeviceLogs order by 1) union all select 'M' || DeviceLogId from DeviceLogs_1_2024").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))))
-        Assert.Equal("new,only", TestDatabase.Query(FileName, "select group_concat(Status) from (select Status from AttendanceLogs order by 1)").Rows(0)(0))
+        Assert.Equal("3,4,6,M1", Scalar("select group_concat(Id) from (select DeviceLogId Id from DeviceLogs union all select 'M' || DeviceLogId from DeviceLogs_1_2024)"))
+        Assert.Equal("new,only", Scalar("select group_concat(Status) from AttendanceLogs"))
 
         CalculateAttendenceManagement.DeleteDuplicateDeviceLogs("NoSuchColumn > 0", objError, #1/15/2024#, #1/16/2024#)
         Assert.Contains("NoSuchColumn", objError.Message)
@@ -149,27 +129,20 @@ Public Class AttendanceTests
         Dim B As Integer = AddEmployee("102")
         Punch("101", "2024-01-15 09:00", "2024-01-15 18:00", "2024-01-16 09:30", "2024-01-16 18:00")
         Punch("102", "2024-01-16 10:00", "2024-01-16 18:00")
-        Dim GlobalDataSet As DataSet = Nothing
-        For Each Id As Integer In {A, B}
-            Assert.Equal("", CalculateAttendenceManagement.CalculateEmployeeAttendance(Id, #1/15/2024#, #1/16/2024#, GlobalDataSet, "", True, False))
-        Next
-        Dim objError As New ErrorObj With {.Message = ""}
+        CalculateAll(False, #1/15/2024#, #1/16/2024#, A, B)
         Dim objView As DataView = Nothing
         AttendenceManagement.GetEmployeeAttendenceDetails(#1/15/2024#, #1/16/2024#, objView, "1", "EmployeeId > 0", False, objError)
-        Assert.Equal("", objError.Message)
-        Assert.Equal({"2024-01-16 101 P 30", "2024-01-16 102 P 60", "2024-01-15 101 P 0", "2024-01-15 102 A 0"}, objView.Cast(Of DataRowView).Select(Function(r) CDate(r("AttendanceDate")).ToString("yyyy-MM-dd") & " " & CStr(r("EmployeeCode")) & " " & CStr(r("StatusCode")) & " " & CStr(r("LateBy"))).ToArray())
+        Assert.Equal({"2024-01-16 101 P 30", "2024-01-16 102 P 60", "2024-01-15 101 P 0", "2024-01-15 102 A 0"}, objView.Cast(Of DataRowView).Select(Function(r) CDate(r("AttendanceDate")).ToString("yyyy-MM-dd") & " " & CStr(r("EmployeeCode")) & " " & CStr(r("StatusCode")) & " " & CStr(r("LateBy"))))
 
-        Dim Id16 As Integer = AttendenceManagement.GetAttLogIdByEmployeeIdAndAttDate(B, #1/16/2024#, objError)
-        Assert.Equal("P", Day(B, "2024-01-16").StatusCode)
-        Assert.Equal(Day(B, "2024-01-16").AttendanceLogId, Id16)
+        Assert.Equal(Day(B, "2024-01-16").AttendanceLogId, AttendenceManagement.GetAttLogIdByEmployeeIdAndAttDate(B, #1/16/2024#, objError))
         Assert.Equal(0, AttendenceManagement.GetAttLogIdByEmployeeIdAndAttDate(B, #1/17/2024#, objError))
 
         Dim objDataSet As DataSet = Nothing
         AttendenceManagement.LoadPayrollExportData("2024-01-16", "2024-01-16", objDataSet, objError)
         Assert.Equal("", objError.Message)
-        Assert.Equal({"101 09:30 18:00", "102 10:00 18:00"}, objDataSet.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) r("EmployeeCode") & " " & CDate(r("InTime")).ToString("HH:mm") & " " & CDate(r("OutTime")).ToString("HH:mm")).ToArray())
+        Assert.Equal({"101 09:30 18:00", "102 10:00 18:00"}, objDataSet.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("EmployeeCode") & CDate(r("InTime")).ToString(" HH:mm") & CDate(r("OutTime")).ToString(" HH:mm")))
 
-        ' The filter is required: an empty one leaves "where ... and  and (".
+        ' The filter is required: an empty one leaves "and  and (".
         AttendenceManagement.GetEmployeeAttendenceDetails(#1/15/2024#, #1/16/2024#, objView, "1", "", False, objError)
         Assert.NotEqual("", objError.Message)
     End Sub
@@ -182,59 +155,50 @@ Public Class AttendanceTests
         Dim B As Integer = AddEmployee("102")
         Punch("101", "2024-01-15 09:00", "2024-01-15 19:00")
         Punch("102", "2024-01-15 09:00", "2024-01-15 18:30")
-        Assert.Equal("", Calculate(A, #1/15/2024#, #1/15/2024#))
-        Assert.Equal("", Calculate(B, #1/15/2024#, #1/15/2024#))
+        CalculateAll(False, #1/15/2024#, #1/15/2024#, A, B)
         Dim Ids As New ArrayList From {Day(A, "2024-01-15").AttendanceLogId, Day(B, "2024-01-15").AttendanceLogId}
-        Dim objError As New ErrorObj With {.Message = ""}
 
+        ' Preserved: a recalculation keeps it.
         AttendenceManagement.UpdateOverTime(Ids, " 45 ", True, objError)
         AttendenceManagement.UpdateAttRemarks(Ids, "Doctor's visit", objError)
-        Assert.Equal("", objError.Message)
-        Assert.Equal("", Calculate(A, #1/15/2024#, #1/15/2024#))
-        Assert.Equal({45, 45}, {Day(A, "2024-01-15").OverTime, Day(B, "2024-01-15").OverTime})
-        Assert.Equal("Doctor's visit", TestDatabase.Query(FileName, "select Remarks from AttendanceLogs where AttendanceLogId=" & Ids(1)).Rows(0)(0))
+        CalculateAll(False, #1/15/2024#, #1/15/2024#, A)
+        Assert.Equal({"45", "45", "Doctor's visit"}, {CStr(Day(A, "2024-01-15").OverTime), CStr(Day(B, "2024-01-15").OverTime), Scalar("select Remarks from AttendanceLogs where AttendanceLogId=" & Ids(1))})
 
-        ' Not preserved: the next calculation computes overtime again; so after the preserved value is dropped.
+        ' Not preserved, or no longer preserved: a recalculation computes it again.
         AttendenceManagement.UpdateOverTime(New ArrayList From {Ids(0)}, "50", False, objError)
         Assert.Equal(50, Day(A, "2024-01-15").OverTime)
         AttendenceManagement.DeletePreservedOverTime(New ArrayList From {Ids(1)}, objError)
         Assert.Equal("", objError.Message)
-        Assert.Equal("", Calculate(A, #1/15/2024#, #1/15/2024#))
-        Assert.Equal("", Calculate(B, #1/15/2024#, #1/15/2024#))
+        CalculateAll(False, #1/15/2024#, #1/15/2024#, A, B)
         Assert.Equal({60, 30}, {Day(A, "2024-01-15").OverTime, Day(B, "2024-01-15").OverTime})
 
         AttendenceManagement.UpdateOverTime(Ids, "1h", True, objError)
         Assert.Equal("Please enter OverTime Minutes as a Numeric value only.", objError.Message)
-        Assert.Equal(60, Day(A, "2024-01-15").OverTime)
+        Assert.Equal(60.0, Scalar("select OverTime from AttendanceLogs where AttendanceLogId=" & Ids(0)))
     End Sub
+
     <Fact>
     Public Sub ShiftIsRosteredAssignedOrNearestToTheFirstPunch()
         NewDatabase("IsFixedShift=0, IsAutoShift=-1, PunchBeginDuration=60")
-        Dim M As Integer = NewShift("Morning", "06:00", "14:00")
-        Dim G As Integer = NewShift("Day", "09:00", "18:00")
+        Dim Shifts As New Dictionary(Of String, Integer)
+        For Each Times As String() In {({"06:00", "14:00"}), ({"09:00", "18:00"})}
+            Dim objShift As New Shift With {.ShiftFullName = Times(0), .ShiftShortName = Times(0), .ShiftBeginTime = Times(0), .ShiftEndTime = Times(1), .ShiftType = "Shift"}
+            ShiftManagement.AddShift(objShift, objError)
+            Shifts(Times(0)) = objShift.ShiftId
+        Next
+        Dim M As Integer = Shifts("06:00"), G As Integer = Shifts("09:00")
         Dim A As Integer = AddEmployee("101")
         Dim B As Integer = AddEmployee("102")
-        Dim objError As New ErrorObj With {.Message = ""}
         EmployeeShiftManagement.AddEmployeeShift(New EmployeeShift With {.ShiftId = G, .FromDate = #1/15/2024#, .ToDate = #1/17/2024#, .ShiftType = "Shift", .LastModifiedBy = "", .EmployeeList = New ArrayList From {B}}, objError)
-        Assert.Equal("", objError.Message)
         Exec("INSERT INTO EmpShiftFromRosters (ShiftRosterId, EmployeeId, ShiftId, ShiftDate) VALUES (1, " & B & ", " & M & ", '2024-01-17 00:00:00')")
         Punch("101", "2024-01-15 06:05", "2024-01-15 14:00", "2024-01-16 08:50", "2024-01-16 18:00")
         Punch("102", "2024-01-15 09:00", "2024-01-15 17:00", "2024-01-17 06:05", "2024-01-17 14:00")
-        Dim GlobalDataSet As DataSet = Nothing
-        For Each Id As Integer In {A, B}
-            Assert.Equal("", CalculateAttendenceManagement.CalculateEmployeeAttendance(Id, #1/15/2024#, #1/17/2024#, GlobalDataSet, "", True, False))
-        Next
-        Dim Shifts As New List(Of String)
-        For Each Id As Integer In {A, B}
-            For d As Integer = 15 To 17
-                Dim objLog As AttendenceLogs = Day(Id, "2024-01-" & d)
-                Shifts.Add(objLog.ShiftId & " " & objLog.LateBy & " " & objLog.EarlyBy)
-            Next
-        Next
-        ' Auto: the shift opening nearest before the first punch; none without punches (3, unknown).
+        CalculateAll(False, #1/15/2024#, #1/17/2024#, A, B)
+        ' Auto: the shift opening (begin less 60) nearest before the first punch; none without punches (3, unknown).
         ' Assigned: the employee's shift, replaced by the roster on its day.
-        Assert.Equal({M & " 5 0", G & " 0 0", "3 0 0", G & " 0 60", G & " 0 0", M & " 5 0"}, Shifts)
+        Assert.Equal({M & " 5 0", G & " 0 0", "3 0 0", G & " 0 60", G & " 0 0", M & " 5 0"}, Days({A, B}, 15, 17, Function(l) l.ShiftId & " " & l.LateBy & " " & l.EarlyBy))
     End Sub
+
     <Fact>
     Public Sub LeaveOutdoorDutyLatenessAndHalfDayRulesMarkTheDay()
         NewDatabase()
@@ -246,21 +210,11 @@ Public Class AttendanceTests
         Dim B As Integer = AddEmployee("102")
         Punch("101", "2024-01-16 09:00", "2024-01-16 13:00", "2024-01-18 09:05", "2024-01-18 18:00", "2024-01-19 09:00", "2024-01-19 17:00")
         Punch("102", "2024-01-15 09:00", "2024-01-15 18:00", "2024-01-17 09:30", "2024-01-17 18:00", "2024-01-18 09:30", "2024-01-18 18:00")
-        Dim GlobalDataSet As DataSet = Nothing
-        For Each Id As Integer In {A, B}
-            Assert.Equal("", CalculateAttendenceManagement.CalculateEmployeeAttendance(Id, #1/14/2024#, #1/22/2024#, GlobalDataSet, "", True, False))
-        Next
-        Dim Codes As New List(Of String)
-        For Each Id As Integer In {A, B}
-            For d As Integer = 14 To 22
-                Dim objLog As AttendenceLogs = Day(Id, "2024-01-" & d)
-                Codes.Add(objLog.StatusCode & " " & objLog.Absent)
-            Next
-        Next
+        CalculateAll(False, #1/14/2024#, #1/22/2024#, A, B)
         ' A: full-day leave, half-day leave, unapproved leave, late 5 without a set limit, leaving 60 early.
         ' B: two late days make the OD day a half day; the Sunday before an absent Monday turns absent.
         Assert.Equal({"WO 0", "CL 0", "½CLP 0", "A 1", "P 0", "½P 0.5", "A 1", "A 1", "A 1",
-                      "WO 0", "P 0", "A 1", "P 0", "P 0", "½P(OD) 0.5", "A 1", "A 1", "A 1"}, Codes)
+                      "WO 0", "P 0", "A 1", "P 0", "P 0", "½P(OD) 0.5", "A 1", "A 1", "A 1"}, Days({A, B}, 14, 22, Function(l) l.StatusCode & " " & l.Absent))
         Assert.Equal({"fever", "½Present(On OD)(Due to Continous Late)"}, {Day(A, "2024-01-15").LeaveRemarks, Day(B, "2024-01-19").Status})
     End Sub
 End Class
