@@ -7,7 +7,7 @@ Public Class AttendanceTests
     Private FileName As String
     Private objError As New ErrorObj With {.Message = ""}
 
-    ''' <summary>Rows no library job writes: settings, categories, leave, OD, rosters, duplicates.</summary>
+    ''' <summary>Rows no library job writes (settings, categories, leave, OD, rosters, duplicates).</summary>
     Private Sub Exec(ByVal Sql As String)
         Using objConnection As New SqliteConnection("Data Source=" & FileName & ";Version=3")
             objConnection.Open()
@@ -31,7 +31,6 @@ Public Class AttendanceTests
         Return objEmployee.EmployeeId
     End Function
 
-    ''' <summary>Manual punches of one device code, without direction.</summary>
     Private Sub Punch(ByVal Code As String, ByVal ParamArray Times() As String)
         For Each Time As String In Times
             ManualEntryManagement.AddManualEntry(New ManualEntry With {.DeviceId = 1, .Direction = "", .ManualEntryDate = CDate(Time), .EmployeeList = New ArrayList From {Code}}, objError)
@@ -39,7 +38,7 @@ Public Class AttendanceTests
         Assert.Equal("", objError.Message)
     End Sub
 
-    ''' <summary>Calculates the employees one after another on the data loaded once, as a caller does.</summary>
+    ''' <summary>Employees one after another on the data loaded once, as a caller does.</summary>
     Private Shared Function CalculateAll(ByVal RandomCheck As Boolean, ByVal FromDate As Date, ByVal ToDate As Date, ByVal ParamArray Ids() As Integer) As DataSet
         Dim GlobalDataSet As DataSet = Nothing
         For Each Id As Integer In Ids
@@ -48,7 +47,6 @@ Public Class AttendanceTests
         Return GlobalDataSet
     End Function
 
-    ''' <summary>The day's row as the library reads it back.</summary>
     Private Function Day(ByVal EmployeeId As Integer, ByVal AttDate As String) As AttendenceLogs
         Dim objList As New ArrayList
         AttendenceManagement.GetAttendanceLogDetailsByAttDate(AttDate, objList, objError)
@@ -80,8 +78,7 @@ Public Class AttendanceTests
         ' One punch: the missing out is put at shift end.
         Dim objLog As AttendenceLogs = Day(A, "2024-01-16")
         Assert.Equal({"P|535|0|0|0|1|0", "09:05:in(ME),18:00:out(SE),", "1"}, {Summary(objLog), objLog.PunchRecords, CStr(Scalar("select -MissedOutPunch from AttendanceLogs where AttendanceLogId=" & objLog.AttendanceLogId))})
-        Assert.Equal("H|0|0|0|0|0|0", Summary(Day(A, "2024-01-17")))
-        Assert.Equal("A|0|0|0|0|0|1", Summary(Day(A, "2024-01-18")))
+        Assert.Equal({"H|0|0|0|0|0|0", "A|0|0|0|0|0|1"}, Days({A}, 17, 18, AddressOf Summary))
         ' Every pair after shift end is overtime, also after an out at shift end.
         Assert.Equal("P|540|0|0|120|1|0", Summary(Day(A, "2024-01-19")))
         ' The second Saturday and Sundays are weekly offs; the third Saturday is not.
@@ -132,7 +129,7 @@ Public Class AttendanceTests
         CalculateAll(False, #1/15/2024#, #1/16/2024#, A, B)
         Dim objView As DataView = Nothing
         AttendenceManagement.GetEmployeeAttendenceDetails(#1/15/2024#, #1/16/2024#, objView, "1", "EmployeeId > 0", False, objError)
-        Assert.Equal({"2024-01-16 101 P 30", "2024-01-16 102 P 60", "2024-01-15 101 P 0", "2024-01-15 102 A 0"}, objView.Cast(Of DataRowView).Select(Function(r) CDate(r("AttendanceDate")).ToString("yyyy-MM-dd") & " " & CStr(r("EmployeeCode")) & " " & CStr(r("StatusCode")) & " " & CStr(r("LateBy"))))
+        Assert.Equal({"16 101 P 30", "16 102 P 60", "15 101 P 0", "15 102 A 0"}, objView.Cast(Of DataRowView).Select(Function(r) CDate(r("AttendanceDate")).Day & " " & r("EmployeeCode") & " " & r("StatusCode") & " " & r("LateBy")))
 
         Assert.Equal(Day(B, "2024-01-16").AttendanceLogId, AttendenceManagement.GetAttLogIdByEmployeeIdAndAttDate(B, #1/16/2024#, objError))
         Assert.Equal(0, AttendenceManagement.GetAttLogIdByEmployeeIdAndAttDate(B, #1/17/2024#, objError))
@@ -180,23 +177,20 @@ Public Class AttendanceTests
     <Fact>
     Public Sub ShiftIsRosteredAssignedOrNearestToTheFirstPunch()
         NewDatabase("IsFixedShift=0, IsAutoShift=-1, PunchBeginDuration=60")
-        Dim Shifts As New Dictionary(Of String, Integer)
-        For Each Times As String() In {({"06:00", "14:00"}), ({"09:00", "18:00"})}
-            Dim objShift As New Shift With {.ShiftFullName = Times(0), .ShiftShortName = Times(0), .ShiftBeginTime = Times(0), .ShiftEndTime = Times(1), .ShiftType = "Shift"}
-            ShiftManagement.AddShift(objShift, objError)
-            Shifts(Times(0)) = objShift.ShiftId
-        Next
-        Dim M As Integer = Shifts("06:00"), G As Integer = Shifts("09:00")
+        Dim M As New Shift With {.ShiftFullName = "M", .ShiftShortName = "M", .ShiftBeginTime = "06:00", .ShiftEndTime = "14:00"}
+        Dim G As New Shift With {.ShiftFullName = "G", .ShiftShortName = "G", .ShiftBeginTime = "09:00", .ShiftEndTime = "18:00"}
+        ShiftManagement.AddShift(M, objError)
+        ShiftManagement.AddShift(G, objError)
         Dim A As Integer = AddEmployee("101")
         Dim B As Integer = AddEmployee("102")
-        EmployeeShiftManagement.AddEmployeeShift(New EmployeeShift With {.ShiftId = G, .FromDate = #1/15/2024#, .ToDate = #1/17/2024#, .ShiftType = "Shift", .LastModifiedBy = "", .EmployeeList = New ArrayList From {B}}, objError)
-        Exec("INSERT INTO EmpShiftFromRosters (ShiftRosterId, EmployeeId, ShiftId, ShiftDate) VALUES (1, " & B & ", " & M & ", '2024-01-17 00:00:00')")
+        EmployeeShiftManagement.AddEmployeeShift(New EmployeeShift With {.ShiftId = G.ShiftId, .FromDate = #1/15/2024#, .ToDate = #1/17/2024#, .ShiftType = "Shift", .LastModifiedBy = "", .EmployeeList = New ArrayList From {B}}, objError)
+        Exec("INSERT INTO EmpShiftFromRosters (ShiftRosterId, EmployeeId, ShiftId, ShiftDate) VALUES (1, " & B & ", " & M.ShiftId & ", '2024-01-17 00:00:00')")
         Punch("101", "2024-01-15 06:05", "2024-01-15 14:00", "2024-01-16 08:50", "2024-01-16 18:00")
         Punch("102", "2024-01-15 09:00", "2024-01-15 17:00", "2024-01-17 06:05", "2024-01-17 14:00")
         CalculateAll(False, #1/15/2024#, #1/17/2024#, A, B)
-        ' Auto: the shift opening (begin less 60) nearest before the first punch; none without punches (3, unknown).
-        ' Assigned: the employee's shift, replaced by the roster on its day.
-        Assert.Equal({M & " 5 0", G & " 0 0", "3 0 0", G & " 0 60", G & " 0 0", M & " 5 0"}, Days({A, B}, 15, 17, Function(l) l.ShiftId & " " & l.LateBy & " " & l.EarlyBy))
+        ' Auto (A): the shift opening nearest before the first punch, else 3 (unknown). B: the
+        ' assigned shift (6), replaced by the roster (5) on its day.
+        Assert.Equal({"5 5 0", "6 0 0", "3 0 0", "6 0 60", "6 0 0", "5 5 0"}, Days({A, B}, 15, 17, Function(l) l.ShiftId & " " & l.LateBy & " " & l.EarlyBy))
     End Sub
 
     <Fact>
