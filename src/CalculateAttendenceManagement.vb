@@ -35,8 +35,8 @@ Public Class CalculateAttendenceManagement
                 ' Duplicates are removed before loading, because setting the (UserId, LogDate) and
                 ' (EmployeeId, AttendanceDate) primary keys later throws when duplicate rows are
                 ' present. The filter helpers start with " and", hence the "Id > 0" prefix.
-                DeleteDuplicateAttendanceLogs("AttendanceLogId > 0 " + DatewiseFilterExpressionwithAttdate(errorMessage, FromDate, ToDate), objEerror)
-                DeleteDuplicateDeviceLogs("DeviceLogId > 0 " + DatewiseFilterExpressionwithLogdate(errorMessage, FromDate, ToDate), objEerror, FromDate, ToDate)
+                DeleteDuplicateAttendanceLogs("AttendanceLogId > 0 " + DatewiseFilterExpressionwithAttdate(errorMessage, FromDate.AddDays(-1), ToDate.AddDays(1)), objEerror)
+                DeleteDuplicateDeviceLogs("DeviceLogId > 0 " + DatewiseFilterExpressionwithLogdate(errorMessage, FromDate, ToDate.AddDays(1)), objEerror, FromDate, ToDate.AddDays(1))
 
                 ' Either purge may set the message; the calculation then stops before loading
                 ' anything.

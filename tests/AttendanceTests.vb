@@ -115,6 +115,11 @@ Public Class AttendanceTests
         Assert.Equal("3,4,6,M1", Scalar("select group_concat(Id) from (select DeviceLogId Id from DeviceLogs union all select 'M' || DeviceLogId from DeviceLogs_1_2024)"))
         Assert.Equal("new,only", Scalar("select group_concat(Status) from AttendanceLogs"))
 
+        ' The calculation purges the days it loads: the one before and after the range too.
+        Exec("INSERT INTO DeviceLogs (DeviceId, UserId, LogDate) VALUES (1, '102', '2024-01-18 09:00:00'), (1, '102', '2024-01-18 09:00:00');INSERT INTO AttendanceLogs (AttendanceDate, EmployeeId) VALUES ('2024-01-16 00:00:00', 9), ('2024-01-16 00:00:00', 9)")
+        CalculateAll(False, #1/17/2024#, #1/17/2024#, AddEmployee("101"), AddEmployee("102"))
+        Assert.Equal(7L, Scalar("select count(*) from DeviceLogs") + Scalar("select count(*) from AttendanceLogs where AttendanceDate < '2024-01-17'"))
+
         CalculateAttendenceManagement.DeleteDuplicateDeviceLogs("NoSuchColumn > 0", objError, #1/15/2024#, #1/16/2024#)
         Assert.Contains("NoSuchColumn", objError.Message)
     End Sub
