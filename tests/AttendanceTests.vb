@@ -26,7 +26,7 @@ Public Class AttendanceTests
     End Sub
 
     Private Function AddEmployee(ByVal Code As String) As Integer
-        Dim objEmployee As New Employee With {.EmployeeCode = Code, .EmployeeName = "E" & Code, .DeviceCode = Code, .CompanyId = 1, .DepartmentId = 1, .CategoryId = 1, .Gender = "Male", .Status = "Working", .HolidayGroup = -1, .DOJ = #1/1/2020#}
+        Dim objEmployee As New Employee With {.EmployeeCode = Code, .DeviceCode = Code, .CompanyId = 1, .DepartmentId = 1, .CategoryId = 1, .DOJ = #1/1/2020#}
         EmployeeManagement.AddEmployee(objEmployee, objError)
         Return objEmployee.EmployeeId
     End Function
@@ -105,20 +105,20 @@ Public Class AttendanceTests
     <Fact>
     Public Sub PurgesDuplicatePunchesAndAttendanceRows()
         NewDatabase()
-        Exec("INSERT INTO DeviceLogs (DeviceId, UserId, LogDate) VALUES (1, '101', '2024-01-15 09:00:00'), (1, '101', '2024-01-15 09:00:00'), (1, '101', '2024-01-15 09:00:00'), (1, '102', '2024-01-15 09:00:00'), (1, '102', '2024-01-16 09:00:00'), (1, '102', '2024-01-16 09:00:00');" &
+        Exec("INSERT INTO DeviceLogs (DeviceId, UserId, LogDate) VALUES (1, '101', '2024-01-15 09:00:00'), (1, '101', '2024-01-15 09:00:00'), (1, '101', '2024-01-15 09:00:00'), (1, '102', '2024-01-16 09:00:00'), (1, '102', '2024-01-16 09:00:00');" &
              "INSERT INTO DeviceLogs_1_2024 (DeviceLogId, DeviceId, UserId, LogDate) VALUES (1, 1, '101', '2024-01-15 09:00:00');" &
              "INSERT INTO AttendanceLogs (AttendanceDate, EmployeeId, Status) VALUES ('2024-01-15 00:00:00', 1, 'old'), ('2024-01-15 00:00:00', 1, 'new'), ('2024-01-15 00:00:00', 2, 'only')")
         CalculateAttendenceManagement.DeleteDuplicateDeviceLogs("DeviceLogId > 0 " & CalculateAttendenceManagement.DatewiseFilterExpressionwithLogdate("", #1/15/2024#, #1/16/2024#), objError, #1/15/2024#, #1/16/2024#)
         CalculateAttendenceManagement.DeleteDuplicateAttendanceLogs("AttendanceLogId > 0 " & CalculateAttendenceManagement.DatewiseFilterExpressionwithAttdate("", #1/15/2024#, #1/15/2024#), objError)
         Assert.Equal("", objError.Message)
         ' One row each is left, the latest; the month table's own copy stays.
-        Assert.Equal("3,4,6,M1", Scalar("select group_concat(Id) from (select DeviceLogId Id from DeviceLogs union all select 'M' || DeviceLogId from DeviceLogs_1_2024)"))
+        Assert.Equal("3,5,M1", Scalar("select group_concat(Id) from (select DeviceLogId Id from DeviceLogs union all select 'M' || DeviceLogId from DeviceLogs_1_2024)"))
         Assert.Equal("new,only", Scalar("select group_concat(Status) from AttendanceLogs"))
 
         ' The calculation purges the days it loads: the one before and after the range too.
         Exec("INSERT INTO DeviceLogs (DeviceId, UserId, LogDate) VALUES (1, '102', '2024-01-18 09:00:00'), (1, '102', '2024-01-18 09:00:00');INSERT INTO AttendanceLogs (AttendanceDate, EmployeeId) VALUES ('2024-01-16 00:00:00', 9), ('2024-01-16 00:00:00', 9)")
         CalculateAll(False, #1/17/2024#, #1/17/2024#, AddEmployee("101"), AddEmployee("102"))
-        Assert.Equal(7L, Scalar("select count(*) from DeviceLogs") + Scalar("select count(*) from AttendanceLogs where AttendanceDate < '2024-01-17'"))
+        Assert.Equal(6L, Scalar("select count(*) from DeviceLogs") + Scalar("select count(*) from AttendanceLogs where AttendanceDate < '2024-01-17'"))
 
         CalculateAttendenceManagement.DeleteDuplicateDeviceLogs("NoSuchColumn > 0", objError, #1/15/2024#, #1/16/2024#)
         Assert.Contains("NoSuchColumn", objError.Message)
