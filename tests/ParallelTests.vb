@@ -14,8 +14,8 @@ Public Class ParallelTests
 
     Private Shared Function Settings(ByVal DatabaseType As String) As ParallelDatabaseDetails
         Return New ParallelDatabaseDetails With {.IsParallelDatabaseDowload = True, .DatabaseType = DatabaseType, .ServerName = "127.0.0.1", .Port = "3306",
-            .DatabaseName = If(DatabaseType = "My Sql", "parallel", SqlServerFile), .DatabaseUserName = "attendance",
-            .DatabasePassword = Encryption64.Encrypt("attendance", "ENCRYPTION_KEY_PLACEHOLDER"), .TableName = "Punches",
+            .DatabaseName = If(DatabaseType = "My Sql", "parallel", SqlServerFile), .DatabaseUserName = If(DatabaseType = "My Sql", "attendance", ""),
+            .DatabasePassword = If(DatabaseType = "My Sql", Encryption64.Encrypt("attendance", "ENCRYPTION_KEY_PLACEHOLDER"), ""), .TableName = "Punches",
             .EmployeeCode = "EmpCode", .LogDate = "PunchDate", .LogDateFormat = "dd.MM.yyyy", .LogTime = "PunchTime", .LogTimeFormat = "HH:mm",
             .Direction = "Dir", .InValue = "I", .OutValue = "O", .WorkCode = "Wc", .IsReservedField1 = True, .ReservedField1 = "Site", .ReservedField1Value = "'HQ'"}
     End Function
@@ -52,6 +52,10 @@ Public Class ParallelTests
         End If
     End Sub
 
+    ''' <summary>
+    ''' Punches of two employees over two days, pushed through both services, twice over (the service
+    ''' batch repeats one device punch): each lands once. A code that is not all digits is not copied.
+    ''' </summary>
     Private Shared Sub PushTwice(ByVal DatabaseType As String)
         TestDatabase.Fresh()
         CreateParallelTable(DatabaseType)
@@ -63,13 +67,59 @@ Public Class ParallelTests
         ServiceManagement.GetParallelDatabaseDetailsForWeb(objParallel, E, Source)
         Dim Lines = Function(Text As String) Text.Replace(",", vbTab).Replace(";", vbLf)
         For Repeat As Integer = 1 To 2
-            DM.AddDeviceLogsForWebMonthwise(Gate, Lines("101,2024-03-05 09:00:00,0,1,7;102,2024-03-05 09:05:00,0;101,2024-03-05 17:30:00,1;"), Dirty, E, objParallel)
+            DM.AddDeviceLogsForWebMonthwise(Gate, Lines("101,2024-03-05 09:00:00,0,1,7;102,2024-03-05 09:05:00,0;101,2024-03-05 17:30:00,1;A7,2024-03-05 10:00:00,0;"), Dirty, E, objParallel)
             Assert.Equal("", E.Message & "")
-            ServiceManagement.AddDeviceLogsForWebMonthwise(Gate, Lines("101,2024-03-06 08:55:00,0;102,2024-03-06 18:00:00,1;102,2024-03-05 09:05:00,0;"), Dirty, E, objParallel, Source)
+            ServiceManagement.AddDeviceLogsForWebMonthwise(Gate, Lines("101,2024-03-06 08:55:00,0;102,2024-03-06 18:00:00,1;102,2024-03-05 09:05:00,0;A7,2024-03-06 10:00:00,1;"), Dirty, E, objParallel, Source)
             Assert.Equal("", E.Message & "")
         Next
         Assert.Equal({"101|05.03.2024|09:00|I|7|HQ", "101|05.03.2024|17:30|O|0|HQ", "101|06.03.2024|08:55|I|0|HQ",
                       "102|05.03.2024|09:05|I|0|HQ", "102|06.03.2024|18:00|O|0|HQ"}, ParallelRows(DatabaseType))
+    End Sub
+
+    <Fact>
+    Public Sub SettingsAreSavedReadBackAndChecked()
+        Dim FileName As String = TestDatabase.Fresh()
+        Dim E As New ErrorObj With {.Message = ""}
+        ' The first save of the connection alone makes the row; the columns it leaves out read back empty.
+        DM.UpdateIsParrelDatabaseDownloadEnabled(New ParallelDatabaseDetails With {.IsParallelDatabaseDowload = True, .DatabaseType = "Oracle", .ServerName = "db1"}, E)
+        Dim objFirst As New ParallelDatabaseDetails
+        DM.GetParallelDatabaseDetails(objFirst, E)
+        Assert.Equal({"", "Oracle", "db1", "", "True"}, {E.Message, objFirst.DatabaseType, objFirst.ServerName, objFirst.LogTimeFormat, CStr(objFirst.IsParallelDatabaseDowload)})
+
+        ' A full save overwrites that row, and so does a second; switching the copy off keeps the columns.
+        Dim objSettings As ParallelDatabaseDetails = Settings("My Sql")
+        DM.UpdateParallelDatabaseDetails(objSettings, E)
+        objSettings.ServerName = "localhost"
+        DM.UpdateParallelDatabaseDetails(objSettings, E)
+        objSettings.IsParallelDatabaseDowload = False
+        DM.UpdateIsParrelDatabaseDownloadEnabled(objSettings, E)
+        Assert.Equal(1L, TestDatabase.Query(FileName, "select count(*) from ParallelDatabaseDetails").Rows(0)(0))
+        Dim objDevice As New ParallelDatabaseDetails, objWeb As New ParallelDatabaseDetails, objService As New ParallelDatabaseDetails
+        DM.GetParallelDatabaseDetails(objDevice, E)
+        DM.GetParallelDatabaseDetailsForWeb(objWeb, E)
+        ServiceManagement.GetParallelDatabaseDetailsForWeb(objService, E, Source)
+        Assert.Equal("", E.Message)
+        For Each objRead As ParallelDatabaseDetails In {objDevice, objWeb, objService}
+            Assert.Equal("My Sql|localhost|3306|parallel|attendance|attendance|Punches|EmpCode|dd.MM.yyyy|HH:mm|Dir|I|O|Wc|True|Site|'HQ'|False|False",
+                String.Join("|", objRead.DatabaseType, objRead.ServerName, objRead.Port, objRead.DatabaseName, objRead.DatabaseUserName,
+                    Encryption64.Decrypt(objRead.DatabasePassword, "ENCRYPTION_KEY_PLACEHOLDER"), objRead.TableName, objRead.EmployeeCode, objRead.LogDateFormat,
+                    objRead.LogTimeFormat, objRead.Direction, objRead.InValue, objRead.OutValue, objRead.WorkCode, objRead.IsReservedField1, objRead.ReservedField1,
+                    objRead.ReservedField1Value, objRead.IsReservedField2, objRead.IsParallelDatabaseDowload))
+        Next
+
+        ' With the copy on, a mistake is refused with its message and the stored row stays as it was.
+        objSettings.IsParallelDatabaseDowload = True
+        objSettings.TableName = ""
+        DM.UpdateParallelDatabaseDetails(objSettings, E)
+        Assert.Equal({"Please Enter Table Name.", "Punches"}, {E.Message, CStr(TestDatabase.Query(FileName, "select TableName from ParallelDatabaseDetails").Rows(0)(0))})
+        Dim Check = Function(DatabaseType As String, Change As Action(Of ParallelDatabaseDetails)) As String
+                        Dim objChanged As ParallelDatabaseDetails = Settings(DatabaseType)
+                        Change(objChanged)
+                        Return DM.ValidateParallelDatabaseDetails(objChanged)
+                    End Function
+        Assert.Equal({"Please Select Database Type.", "Please Enter Server Name.", "Please Enter Database Name.", "", "Please Enter ReservedField1 Name.", ""},
+            {Check("My Sql", Sub(p) p.DatabaseType = " "), Check("My Sql", Sub(p) p.ServerName = ""), Check("My Sql", Sub(p) p.DatabaseName = ""),
+             Check("Oracle", Sub(p) p.DatabaseName = ""), Check("My Sql", Sub(p) p.ReservedField1 = ""), DM.ValidateParallelDatabaseDetails(New ParallelDatabaseDetails)})
     End Sub
 
     <Fact>
@@ -80,5 +130,31 @@ Public Class ParallelTests
     <Fact>
     Public Sub PunchesAreCopiedOnceToMySql()
         PushTwice("My Sql")
+    End Sub
+
+    <Fact>
+    Public Sub FailedCopiesAreReportedAndOracleIsRefused()
+        Dim FileName As String = TestDatabase.Fresh()
+        CreateParallelTable("My Sql")
+        Dim E As New ErrorObj With {.Message = ""}
+        ' Called directly, a copy inserts only when its check finds no row, and reports what fails.
+        Const Insert As String = "Insert Into Punches(EmpCode,Dir) Values(5,'I') ", Check As String = "Select 1 from Punches where EmpCode=5"
+        DM.AddDeviceLogsToParallelMySqlDatabase(Insert, Check, MySql, E)
+        DM.AddDeviceLogsToParallelMySqlDatabase(Insert, Check, MySql, E)
+        Assert.Equal({"", "5|||I||"}, {E.Message}.Concat(ParallelRows("My Sql")).ToArray())
+        DM.AddDeviceLogsToParallelMySqlDatabase(Insert, Check, MySql.Replace("PASSWORD=attendance", "PASSWORD=wrong"), E)
+        Assert.Contains("Access denied", E.Message)
+        DM.AddDeviceLogsToParallelDatabase(Insert, Check, "Provider=sqloledb;Server=x;database=" & FileName & ";Integrated Security = true", E)
+        Assert.Contains("no such table: Punches", E.Message)
+        DM.AddDeviceLogsToParallelDatabase(Insert, Check, "Provider=OraOLEDB.Oracle;User ID= a;password= b;Data Source= (DESCRIPTION=)", E)
+        Assert.Equal("The 'OraOLEDB.Oracle' provider is not registered on the local machine.", E.Message)
+
+        ' Pushed with Oracle settings, the punch is stored and the copy that cannot run is passed over.
+        Dim Gate As Integer = DeviceTests.NewDevice("MG", "inout")
+        Dim objOracle As ParallelDatabaseDetails = Settings("Oracle")
+        DM.UpdateParallelDatabaseDetails(objOracle, E)
+        Dim Dirty As Boolean, Data As String = "101" & vbTab & "2024-03-05 09:00:00" & vbTab & "0" & vbLf
+        ServiceManagement.AddDeviceLogsForWebMonthwise(Gate, Data, Dirty, E, objOracle, Source)
+        Assert.Equal({"", "True", "101"}, {E.Message & "", CStr(Dirty), CStr(TestDatabase.Query(FileName, "select UserId from DeviceLogs_3_2024").Rows(0)(0))})
     End Sub
 End Class

@@ -530,8 +530,6 @@ CREATE TABLE ParallelAttLogExportDetails (
     ReservedField3 TEXT COLLATE NOCASE,
     ReservedField3Value TEXT COLLATE NOCASE
 );
-INSERT INTO ParallelDatabaseDetails (DatabaseName, DatabasePassword, DatabaseType, DatabaseUserName, Direction, EmployeeCode, LogDate, Port, ReservedField1, ReservedField1Value, ReservedField2, ReservedField2Value, Service, ServerName, TableName, WorkCode, LogTime, LogDateTime, LogTimeFormat, LogDateTimeFormat, LogDateFormat, InValue, OutValue, IsReservedField1, IsReservedField2, IsParallelDatabaseDowload)
-    VALUES ('', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', 0, 0, 0);
 INSERT INTO ParallelAttLogExportDetails (IsParallelDatabaseDowload, DatabaseType, Service, Port, ServerName, DatabaseName, DatabaseUserName, DatabasePassword, TableName, DBPath, AttendanceDate, AttendanceDateFormat, EmployeeCode, Company, Category, Department, Designation, EmployementType, InDate, InDateFormat, InTime, InTimeFormat, InDevice, InLocation, OutDate, OutDateFormat, OutTime, OutTimeFormat, OutDevice, OutLocation, Status, StatusCode, Duration, LateBy, EarlyBy, OverTime, IsOnLeave, LeaveType, IsOnOD, ODDuration, PunchRecords, ShiftName, IsReservedField1, IsReservedField2, IsReservedField3, ReservedField1, ReservedField1Value, ReservedField2, ReservedField2Value, ReservedField3, ReservedField3Value)
     VALUES ('', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '', '');
 

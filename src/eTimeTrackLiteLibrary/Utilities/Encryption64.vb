@@ -27,6 +27,8 @@ Namespace Global.eTimeTrackLiteLibrary.Utilities
 
         Public Shared Function Decrypt(ByVal Text As String, ByVal Key As String) As String
             Dim Input() As Byte = Convert.FromBase64String(Text & "")
+            ' An empty value is no password (settings store "" for one not given).
+            If Input.Length = 0 Then Return ""
             Using objAlgorithm As TripleDESCryptoServiceProvider = CreateAlgorithm(Key)
                 Return Encoding.UTF8.GetString(objAlgorithm.CreateDecryptor().TransformFinalBlock(Input, 0, Input.Length))
             End Using
