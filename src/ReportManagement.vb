@@ -146,7 +146,7 @@ Public Class ReportManagement
             setupDB()
             Dim objComm As OleDbCommand = New OleDbCommand
 
-            objComm.CommandText = "select * from (select LeaveTypes.LeaveTypeSName, LeaveEntries.LeaveStatus, LeaveEntries.FromDate, LeaveEntries.ToDate, LeaveEntries.Remarks as LeaveRemarks,LeaveEntries.IsApproved,LeaveEntries.ApprovedBy,Employees.* " & "FROM ((Employees INNER JOIN LeaveEntries ON Employees.EmployeeId = LeaveEntries.EmployeeId) INNER JOIN LeaveTypes ON LeaveEntries.LeaveTypeId = LeaveTypes.LeaveTypeId) )  a  where RecordStatus=1 and" & FilterExpression & " order by FromDate DESC,ToDate DESC"
+            objComm.CommandText = "select * from (select LeaveTypes.LeaveTypeSName, LeaveEntries.LeaveStatus, LeaveEntries.FromDate, LeaveEntries.ToDate, LeaveEntries.Remarks as LeaveRemarks,LeaveEntries.IsApproved,LeaveEntries.ApprovedBy,Employees.* " & "FROM ((Employees INNER JOIN LeaveEntries ON Employees.EmployeeId = LeaveEntries.EmployeeId) INNER JOIN LeaveTypes ON LeaveEntries.LeaveTypeId = LeaveTypes.LeaveTypeId) )  a  where RecordStatus=1 and " & FilterExpression & " order by FromDate DESC,ToDate DESC"
             MyFill(objComm, SourceDataSet)
         Catch ex As Exception
             varErrorObj.Message = ex.ToString
