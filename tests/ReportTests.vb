@@ -99,4 +99,91 @@ Public Class ReportTests
         ReportManagement.GetLeaveEntryDetailsWithFilterExperession("EmployeId=1", E, ds)
         Assert.Contains("EmployeId", E.Message)
     End Sub
+
+    <Fact>
+    Public Sub ShiftScheduleReportLoadsTheShiftsInTheRange()
+        Dim A As Integer = AddEmployee("Asha", "101"), B As Integer = AddEmployee("Ravi", "102")
+        For Each Assignment As String In {"2 2024-03-01 2024-03-05", "3 2024-03-06 2024-03-31", "4 2024-04-01 2024-04-30"}
+            Dim Part() As String = Assignment.Split(" "c)
+            Dim objShift As New EmployeeShift With {.ShiftId = Part(0), .FromDate = CDate(Part(1)), .ToDate = CDate(Part(2)), .ShiftType = "F", .LastModifiedBy = "admin"}
+            objShift.EmployeeList.AddRange({A, B})
+            EmployeeShiftManagement.AddEmployeeShift(objShift, E)
+        Next
+        For Each Day As String In {"2024-03-08", "2024-03-20"}
+            HolidayManagement.AddHoliday(New Holiday With {.HolidayName = "H" & Day, .CompanyId = 0, .HolidayDate = Day, .Description = "", .HolidayGroups = ""}, E)
+        Next
+        ShiftCalendarManagement.AddShiftCalendarShifts(New ShiftCalendar With {.ShiftCalendarId = 1, .ShiftId = 2, .Shiftdatelist = "2024-03-03,2024-03-09,2024-03-12,"}, E)
+        TestDatabase.Query(FileName, "INSERT INTO CompanyDepartmentShifts (CompanyId, DepartmentId, ShiftId, FromDate, ToDate) VALUES (1, 1, 4, '2024-02-01 00:00:00', '2024-02-28 00:00:00'), (1, 1, 2, '2024-03-10 00:00:00', '2024-03-31 00:00:00')")
+        ReportManagement.GetEmployeeShiftSchedulerDetails("EmployeeId=2", "2024-03-04", "2024-03-10", E, ds)
+        Assert.Equal("", E.Message)
+        Assert.Equal({"2 2 01 00:00", "2 3 06 00:00"}, Rows(ds.Tables("EmployeeShift"), "EmployeeId", "ShiftId", "FromDate"))
+        Assert.Equal({"08 00:00"}, Rows(ds.Tables("HolidayDetails"), "HolidayDate"))
+        Assert.Equal({"03 00:00", "09 00:00"}, Rows(ds.Tables("ShiftCalendershift"), "ShiftDate"))
+        Assert.Equal({"1 2"}, Rows(ds.Tables("Departmentshift"), "DepartmentId", "ShiftId"))
+        Assert.Equal({"Ravi"}, Rows(ds.Tables("Employee&CategoryDetails"), "EmployeeName"))
+        Assert.Equal(4, ds.Tables("ShiftDetails").Rows.Count)
+
+        ReportManagement.GetEmployeeShiftSchedulerDetails("EmployeeId=2", "x", "2024-03-10", E, New DataSet)
+        Assert.Contains("Conversion from string ""x"" to type 'Date' is not valid.", E.Message)
+    End Sub
+
+    <Fact>
+    Public Sub PayrollReportsListPayslipsLoansAndReimbursements()
+        For Each Code As String In {"E002", "E001"}
+            Dim Id As Integer = PayrollEmployee(Code)
+            PayslipManagement.AddPayslip(New PaySlip With {.EmployeeId = Id, .PaySlipDate = "2024-04-30", .Basic = Id & "0000", .HRA = "", .DA = "500", .PF = "1200", .OTHours = "05:30", .OTPerHour = "50", .AbsentDays = "1", .PFEmployerContribution = "1300"}, E)
+            LoanManagement.AddLoan(New Loan With {.EmployeeId = Id, .LoanDate = "2024-04-0" & Id, .LoanType = "Personal", .LoanAmount = Id & "000", .InterestRate = "0", .TotalAmount = Id & "000"}, E)
+            ReimbursementManagement.AddReimbursement(New Reimbursement With {.EmployeeId = Id, .ReimbursementDate = "2024-04-1" & Id, .ReimbursementReason = "Travel", .ReimbursementAmount = Id & "00"}, E)
+        Next
+        Assert.Equal("", E.Message)
+        ReportManagement.GetEmployeePaySlipRecordInDatasset(ds, "PaySlipDate = #04/30/2024#", E)
+        Assert.Equal({"E001 20000", "E002 10000"}, Rows(ds.Tables(0), "EmployeeCode", "Basic"))
+        ds = New DataSet
+        ReportManagement.GetEmployeeLoanRecordInDatasset(ds, "LoanDate >= #2024-04-01#", E, " desc")
+        Assert.Equal({"E002 1000", "E001 2000"}, Rows(ds.Tables(0), "EmployeeCode", "LoanAmount"))
+        ds = New DataSet
+        ReportManagement.GetEmployeeReimbursementRecordInDatasset(ds, "ReimbursementDate = #2024-04-11#", E)
+        Assert.Equal({"E002 100"}, Rows(ds.Tables(0), "EmployeeCode", "ReimbursementAmount"))
+        Assert.Equal("", E.Message)
+
+        ReportManagement.GetEmployeePaySlipRecordInDatasset(ds, "PaySlipDat = #04/30/2024#", E)
+        Assert.Contains("PaySlipDat", E.Message)
+    End Sub
+
+    <Fact>
+    Public Sub VehicleLogReportListsTheLatestEntryFirst()
+        Dim A As Integer = AddEmployee("Asha", "101")
+        For Each Number As String In {"KA01", "KA02"}
+            Dim objVehicle As New Vehicle With {.VehicleNumber = Number, .VehicleOwnerName = "Owner " & Number, .VehicleOwnerPhoneNumber = "99", .VehicleType = "Truck"}
+            VehicleManagement.AddVehicle(objVehicle, E)
+            For Each Day As Integer In {4, 5}
+                VehicleLogManagement.AddVehicleLogs(New VehicleLogs With {.VehicleId = objVehicle.VehicleId, .VehicleNumber = Number, .EmployeeId = A, .EmployeeCode = "E101", .Purpose = "Delivery",
+                    .VehicleIntime = New Date(2024, 3, Day, 8 + objVehicle.VehicleId, 0, 0), .VehicleOutTime = New Date(2024, 3, Day, 17, 0, 0), .GateNumber = "1", .MaterialCarriedInside = "", .Status = "Out", .BadgeValidity = "", .BadgeRemarks = ""}, E)
+            Next
+        Next
+        Assert.Equal("", E.Message)
+        ReportManagement.LoadReportDataForVehicleLogs("VehicleIntime >= #2024-03-05#", E, ds)
+        Assert.Equal({"05 10:00 KA02 Asha", "05 09:00 KA01 Asha"}, Rows(ds.Tables(0), "VehicleIntime", "VehicleNumber", "EmployeeName"))
+
+        ReportManagement.LoadReportDataForVehicleLogs("VehicleIntime >= #2024-03-05# and", E, ds)
+        Assert.NotEqual("", E.Message)
+    End Sub
+
+    <Fact>
+    Public Sub CustomReportColumnsAreSavedAndReadInOrder()
+        Dim Columns As New ArrayList From {New RecordList With {.Name = "Code", .Valuename = "EmployeeCode"}, New RecordList With {.Name = "Name", .Valuename = "EmployeeName"}}
+        ReportManagement.SaveExportedList("O'Neil", Columns, E)
+        Columns.Reverse()
+        Columns.Add(New RecordList With {.Name = "Status", .Valuename = "StatusCode"})
+        ReportManagement.SaveExportedList("Daily", Columns, E)
+        Columns.RemoveAt(0)
+        ReportManagement.SaveExportedList("Daily", Columns, E)
+        Assert.Equal("", E.Message)
+        For Each Report As String In {"Daily", "O'Neil"}
+            Dim objList As New ArrayList
+            ReportManagement.GetCustomReportField(Report, E, objList)
+            Assert.Equal(If(Report = "Daily", {"Code:EmployeeCode", "Status:StatusCode"}, {"Code:EmployeeCode", "Name:EmployeeName"}), objList.Cast(Of RecordList).Select(Function(r) r.Name & ":" & r.Valuename).ToArray())
+        Next
+        Assert.Equal("", E.Message)
+    End Sub
 End Class
