@@ -154,11 +154,11 @@ Public Class ReportTests
     Public Sub VehicleLogReportListsTheLatestEntryFirst()
         Dim A As Integer = AddEmployee("Asha", "101")
         For Each Number As String In {"KA01", "KA02"}
-            Dim objVehicle As New Vehicle With {.VehicleNumber = Number, .VehicleOwnerName = "Owner " & Number, .VehicleOwnerPhoneNumber = "99", .VehicleType = "Truck"}
+            Dim objVehicle As New Vehicle With {.VehicleNumber = Number, .VehicleOwnerName = "Owner " & Number, .VehicleOwnerPhoneNumber = "99"}
             VehicleManagement.AddVehicle(objVehicle, E)
             For Each Day As Integer In {4, 5}
                 VehicleLogManagement.AddVehicleLogs(New VehicleLogs With {.VehicleId = objVehicle.VehicleId, .VehicleNumber = Number, .EmployeeId = A, .EmployeeCode = "E101", .Purpose = "Delivery",
-                    .VehicleIntime = New Date(2024, 3, Day, 8 + objVehicle.VehicleId, 0, 0), .VehicleOutTime = New Date(2024, 3, Day, 17, 0, 0), .GateNumber = "1", .MaterialCarriedInside = "", .Status = "Out", .BadgeValidity = "", .BadgeRemarks = ""}, E)
+                    .VehicleIntime = New Date(2024, 3, Day, 8 + objVehicle.VehicleId, 0, 0), .VehicleOutTime = New Date(2024, 3, Day, 17, 0, 0), .Status = "Out"}, E)
             Next
         Next
         Assert.Equal("", E.Message)
