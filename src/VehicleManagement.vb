@@ -165,7 +165,7 @@ Public Class VehicleManagement
         Try
             setupDB()
             Dim objCommand As New OleDbCommand()
-            objCommand.CommandText = "select * from  Vehicles where  " & FilterExperession & " order by VehicleNumber asc"
+            objCommand.CommandText = "select * from  Vehicles where  " & FilterExperession & " order by VehicleNumber " & AscDesc
             Dim objDataset As DataSet = New DataSet()
             MyFill(objCommand, objDataset)
             objdataview = objDataset.Tables(0).DefaultView
