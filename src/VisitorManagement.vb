@@ -170,7 +170,7 @@ Public Class VisitorManagement
             setupDB()
             Dim MyReader As OleDbDataReader
             Dim objCommand As New OleDbCommand
-            objCommand.CommandText = "select count(1) from (select distinct Visitorname ,VisitorCompany ,VisitorPhoneNo,VisitorEmail from  VisitorLogs)  a "
+            objCommand.CommandText = "select count(1) from (select distinct Visitorname ,VisitorCompany ,VisitorPhoneNo,VisitorEmail from  Visitors)  a "
             MyReader = MyExecuteReader(objCommand)
             If MyReader.Read Then
                 VisitorCount = MyReader.Item(0)
@@ -273,11 +273,11 @@ Public Class VisitorManagement
             ArrVisitorFP = New ArrayList
             While MyReader.Read
                 Dim objVisitors As New Visitors
-                If Not IsDBNull(MyReader.Item("FPTemplate1")) Or MyReader.Item("FPTemplate1") <> "" Then
+                If Not IsDBNull(MyReader.Item("FPTemplate1")) AndAlso MyReader.Item("FPTemplate1") <> "" Then
                     objVisitors.FpTemplate1 = MyReader.Item("FPTemplate1")
                     objVisitors.VisitorId = CInt(CStr(MyReader.Item("VisitorId")))
                 End If
-                If Not IsDBNull(MyReader.Item("FPTemplate2")) Or MyReader.Item("FPTemplate2") <> "" Then
+                If Not IsDBNull(MyReader.Item("FPTemplate2")) AndAlso MyReader.Item("FPTemplate2") <> "" Then
                     objVisitors.FpTemplate2 = MyReader.Item("FPTemplate2")
                     objVisitors.VisitorId = CInt(CStr(MyReader.Item("VisitorId")))
                 End If
