@@ -65,12 +65,6 @@ Namespace Global.System.Data.OleDb
             Return Run(Function(c) New OleDbDataReader(c))
         End Function
 
-        Public Function ExecuteScalar() As Object
-            Dim objReader As OleDbDataReader = ExecuteReader()
-            If objReader.Read() Then Return objReader(0)
-            Return Nothing
-        End Function
-
         Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
     End Class
@@ -82,7 +76,7 @@ Namespace Global.System.Data.OleDb
         Private ReadOnly Names As New List(Of String)
         Private Position As Integer = -1
         Public ReadOnly Property RecordsAffected As Integer
-        Public ReadOnly Property IsClosed As Boolean
+        Private IsClosed As Boolean
 
         Friend ReadOnly Property Table As DataTable
             Get
@@ -110,16 +104,6 @@ Namespace Global.System.Data.OleDb
             End Get
         End Property
 
-        Public ReadOnly Property FieldCount As Integer
-            Get
-                Return Names.Count
-            End Get
-        End Property
-
-        Public Function GetName(ByVal Ordinal As Integer) As String
-            Return Names(Ordinal)
-        End Function
-
         Public Function GetOrdinal(ByVal Name As String) As Integer
             For i As Integer = 0 To Names.Count - 1
                 If String.Equals(Names(i), Name, StringComparison.OrdinalIgnoreCase) Then Return i
@@ -130,10 +114,6 @@ Namespace Global.System.Data.OleDb
         Public Function GetValue(ByVal Ordinal As Integer) As Object
             If Position < 0 OrElse Position >= objTable.Rows.Count Then Throw New InvalidOperationException("No data exists for the row/column.")
             Return objTable.Rows(Position)(Ordinal)
-        End Function
-
-        Public Function IsDBNull(ByVal Ordinal As Integer) As Boolean
-            Return TypeOf GetValue(Ordinal) Is DBNull
         End Function
 
         Default Public ReadOnly Property Item(ByVal Name As String) As Object
@@ -149,7 +129,7 @@ Namespace Global.System.Data.OleDb
         End Property
 
         Public Sub Close()
-            _IsClosed = True
+            IsClosed = True
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
