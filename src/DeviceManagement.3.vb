@@ -340,12 +340,12 @@ Partial Public Class DeviceManagement
 
     ''' <summary>
     ''' This opens no connection and has no Try, so call it only while a connection from setupDB is
-    ''' open, and expect errors to reach the caller. The row must match both the incoming EmployeeId
-    ''' and the device code, so EmployeeId comes back unchanged or is left as it was.
+    ''' open, and expect errors to reach the caller. EmployeeId takes the id of the employee with that
+    ''' device code, and is left as it was when there is none.
     ''' </summary>
     Public Shared Sub GetEmployeeIdByEmployeeDeviceCode(ByVal EmployeeDeviceCode As String, ByRef EmployeeId As Integer)
 
-        Dim FPRowCmd As New OleDbCommand("Select EmployeeId  From Employees where EmployeeId= " & EmployeeId & " and EmployeeCodeInDevice=?")
+        Dim FPRowCmd As New OleDbCommand("Select EmployeeId  From Employees where EmployeeCodeInDevice=?")
         FPRowCmd.Parameters.AddWithValue("@EmployeeCodeInDevice", If(EmployeeDeviceCode, ""))
         Dim FpReader As OleDbDataReader
         FpReader = MyExecuteReader(FPRowCmd)

@@ -136,6 +136,14 @@ Public Class AccessControlTests
         Dim objRead As New Door With {.ControllerDoorId = objDoor.ControllerDoorId}
         DoorManagement.GetDoorDetailsById(objRead, objError)
         Assert.Equal("5 5 Card 1 True", String.Join(" ", objRead.PunchInterval, objRead.LockDriveDuration, objRead.VerifyMode, objRead.DoorNumber, objRead.AllPanel))
+        ' With a sensor, its delay must exceed the lock's duration, in seconds.
+        objDoor.SensorType = "NO"
+        For Each Timing As String() In {New String() {"5", "15", ""}, New String() {"20", "9", "The door sensor delay must be longer than the lock driving duration."}, New String() {"6", "20", ""}}
+            objDoor.LockDriveDuration = Timing(0) : objDoor.DoorStatusDelay = Timing(1)
+            DoorManagement.UpdateDoor(objDoor, objError)
+            Assert.Equal(Timing(2), objError.Message)
+        Next
+        Assert.Equal("6 20", Sql(FileName, "select LockDriveDuration||' '||DoorStatusDelay from ControllerDoors where ControllerDoorId=" & objDoor.ControllerDoorId))
         objDoor.DoorName = "Side-1"
         Assert.Equal("Door Name already exists.", DoorManagement.ValidateDoor(objDoor))
     End Sub
@@ -154,7 +162,7 @@ Public Class AccessControlTests
         AccessGroupManagement.GetAccessGroups(objView, objError)
         Assert.Equal("Default Staff", Rows(objView, Function(r) r("TimeZoneName") & " " & r("AccessGroupName")))
         AccessGroupManagement.GetAccessGroupControllerlistInDataview(objView, Nothing, objGroup.AccessGroupId, objError)
-        Assert.Equal("1 2,2 2,2 3", String.Join(",", objView.Cast(Of DataRowView).Select(Function(r) r("DoorNumber") & " " & r("DoorCount")).OrderBy(Function(s) s)))
+        Assert.Equal("1 2 1,2 2 1,2 3 1", String.Join(",", objView.Cast(Of DataRowView).Select(Function(r) r("DoorNumber") & " " & r("DoorCount") & " " & r("AccessGroupId")).OrderBy(Function(s) s)))
 
         For Each Members As Employee() In {New Employee() {Employees(0), Employees(2)}, New Employee() {Employees(0), Employees(1)}}
             objGroup.EmplyeeIdList = New ArrayList(Members)
@@ -222,7 +230,7 @@ Public Class AccessControlTests
         Assert.Equal("Multi Group Already assigned to some employee.", Message)
         Dim objView As DataView = Nothing
         MultiGroupManagement.GetMultiGroupMembers(objG2.MultiGroupId, objView, objError)
-        Assert.Equal("E3 G2 Default", Rows(objView, Function(r) r("EmployeeCode") & " " & r("MultiGroupName") & " " & r("CompanySName")))
+        Assert.Equal("E3 G2 Default " & objG2.MultiGroupId, Rows(objView, Function(r) r("EmployeeCode") & " " & r("MultiGroupName") & " " & r("CompanySName") & " " & r("MultiGroupId")))
 
         Dim objCombination As New MultiCardCombination With {.MultiCardCombinationName = "Two-man", .ControllerId = ControllerId, .DoorId = 1, .Group1 = objG1.MultiGroupId, .Group2 = objG2.MultiGroupId, .TotalGroupCount = 2, .PersonCount = 1}
         MultiCardCombinationManagement.AddMultiCardCombination(objCombination, objError)

@@ -65,9 +65,10 @@ Public Class DeviceEmployeeTests
         Assert.Equal({"Asha", "Ravi", "Default", "Clerk"}, {Name, Code, objEmployee.CompanySName, objEmployee.Designation})
         DM.GetEmpDetailsByEmpCode("102", objUser, E)
         Assert.Equal({"Ravi", "102", "Normal User"}, {objUser.UserName, objUser.UserPin, objUser.Privilege})
-        Dim Id As Integer = Ravi, CompanyId As Integer
+        Dim Id As Integer, Unknown As Integer, CompanyId As Integer
         DM.GetEmployeeIdByEmployeeDeviceCode("101", Id)
-        Assert.Equal(Ravi, Id)
+        DM.GetEmployeeIdByEmployeeDeviceCode("909", Unknown)
+        Assert.Equal({Asha, 0}, {Id, Unknown})
 
         DM.getEmployeeIdbyDeviceCodeForWeb("101", 0, Id, E, Name, CompanyId)
         Assert.Equal({"", CStr(Asha), "Asha", "1"}, {E.Message, CStr(Id), Name, CStr(CompanyId)})

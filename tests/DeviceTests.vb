@@ -77,7 +77,9 @@ Public Class DeviceTests
     <Fact>
     Public Sub PunchesTakeTheDeviceDirectionAndArriveOnce()
         Dim FileName As String = TestDatabase.Fresh()
-        Dim Main As Integer = NewDevice("MG", "inout"), Back As Integer = NewDevice("BG", "out")
+        Dim Main As Integer = NewDevice("MG", "inout"), Back As Integer = NewDevice("BG", "out"), LastDate As String = ""
+        DM.GetLastLogDownloadDate(Main, LastDate, E)
+        Assert.Equal({"", CStr(#1/1/1900#)}, {E.Message & "", LastDate})
         Assert.Equal({"", "", "", "duplicate", "duplicate"}, {Punch(Main, "101", "2024-03-05 09:00:00"), Punch(Back, "102", "2024-03-05 09:05:00"),
             Punch(Main, "101", "2024-03-05 17:00", "out"), Punch(Back, "101", "2024-03-05 09:00:00"), Punch(Main, " 101", "2024-03-05 17:00:00")})
         DM.AddDeviceLogsForWeb(New DeviceLogs With {.DeviceId = Back, .DeviceEmpCode = " 102", .LogDateInString = "2024-03-05 09:05:00", .DownloadDate = "2024-03-05 18:00:00"}, E)
@@ -85,7 +87,6 @@ Public Class DeviceTests
         DM.AddDeviceLogsForWeb(New DeviceLogs With {.DeviceId = Back, .DeviceEmpCode = "102", .LogDateInString = "2024-03-05 18:00:00", .DownloadDate = "2024-03-05 18:00:00", .WorkCode = "0"}, E)
         Assert.Equal({"3|101|2024-03-05 09:00:00|in|in", "4|102|2024-03-05 09:05:00|out|in", "3|101|2024-03-05 17:00:00|out|out", "4|102|2024-03-05 18:00:00|out|"},
                      Rows(FileName, "select DeviceId, UserId, LogDate, Direction, C1 from DeviceLogs order by DeviceLogId"))
-        Dim LastDate As String = ""
         DM.GetLastLogDownloadDate(Main, LastDate, E)
         Assert.Equal({CStr(#3/5/2024 5:00:00 PM#), "in", "out"}, {LastDate, DM.GetLastDirection(#3/5/2024 9:30:00 AM#, "101", E), DM.GetLastDirection(#3/5/2024 9:00:00 AM#, "101", E)})
 

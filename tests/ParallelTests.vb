@@ -53,27 +53,30 @@ Public Class ParallelTests
     End Sub
 
     ''' <summary>
-    ''' Punches of two employees over two days, pushed through both services, twice over (the service
-    ''' batch repeats one device punch): each lands once. A code that is not all digits is not copied.
+    ''' Punches of two employees over two months, pushed through both services, twice over (the service
+    ''' batch repeats one device punch): each lands once in its month's table and in the parallel
+    ''' database. A code that is not all digits is not copied.
     ''' </summary>
-    Private Shared Sub PushTwice(ByVal DatabaseType As String)
-        TestDatabase.Fresh()
+    Private Shared Sub PushTwice(ByVal DatabaseType As String, Optional ByVal MainOnSqlServer As Boolean = False)
+        Dim FileName As String = TestDatabase.Fresh()
         CreateParallelTable(DatabaseType)
         Dim E As New ErrorObj With {.Message = ""}
         Dim Gate As Integer = DeviceTests.NewDevice("MG", "inout")
         DM.UpdateParallelDatabaseDetails(Settings(DatabaseType), E)
+        If MainOnSqlServer Then SettingsManagement.SaveSqlDBSettings("MS SQL Server", "srv", FileName, "SQL Server Authentication", "sa", "pw", E)
         Assert.Equal("", E.Message)
         Dim objParallel As New ParallelDatabaseDetails, Dirty As Boolean
         ServiceManagement.GetParallelDatabaseDetailsForWeb(objParallel, E, Source)
         Dim Lines = Function(Text As String) Text.Replace(",", vbTab).Replace(";", vbLf)
         For Repeat As Integer = 1 To 2
-            DM.AddDeviceLogsForWebMonthwise(Gate, Lines("101,2024-03-05 09:00:00,0,1,7;102,2024-03-05 09:05:00,0;101,2024-03-05 17:30:00,1;A7,2024-03-05 10:00:00,0;"), Dirty, E, objParallel)
+            DM.AddDeviceLogsForWebMonthwise(Gate, Lines("101,2024-03-05 09:00:00,0,1,7;102,2024-03-05 09:05:00,0;101,2024-03-05 17:30:00,1;A7,2024-03-05 10:00:00,0;102,2024-04-01 08:00:00,0;"), Dirty, E, objParallel)
             Assert.Equal("", E.Message & "")
-            ServiceManagement.AddDeviceLogsForWebMonthwise(Gate, Lines("101,2024-03-06 08:55:00,0;102,2024-03-06 18:00:00,1;102,2024-03-05 09:05:00,0;A7,2024-03-06 10:00:00,1;"), Dirty, E, objParallel, Source)
+            ServiceManagement.AddDeviceLogsForWebMonthwise(Gate, Lines("101,2024-03-06 08:55:00,0;102,2024-03-06 18:00:00,1;102,2024-03-05 09:05:00,0;A7,2024-03-06 10:00:00,1;101,2024-04-02 09:00:00,1;"), Dirty, E, objParallel, Source)
             Assert.Equal("", E.Message & "")
         Next
-        Assert.Equal({"101|05.03.2024|09:00|I|7|HQ", "101|05.03.2024|17:30|O|0|HQ", "101|06.03.2024|08:55|I|0|HQ",
-                      "102|05.03.2024|09:05|I|0|HQ", "102|06.03.2024|18:00|O|0|HQ"}, ParallelRows(DatabaseType))
+        Assert.Equal({"7|2"}, DeviceTests.Rows(FileName, "select (select count(*) from DeviceLogs_3_2024), (select count(*) from DeviceLogs_4_2024)"))
+        Assert.Equal({"101|02.04.2024|09:00|O|0|HQ", "101|05.03.2024|09:00|I|7|HQ", "101|05.03.2024|17:30|O|0|HQ", "101|06.03.2024|08:55|I|0|HQ",
+                      "102|01.04.2024|08:00|I|0|HQ", "102|05.03.2024|09:05|I|0|HQ", "102|06.03.2024|18:00|O|0|HQ"}, ParallelRows(DatabaseType))
     End Sub
 
     <Fact>
@@ -123,8 +126,8 @@ Public Class ParallelTests
     End Sub
 
     <Fact>
-    Public Sub PunchesAreCopiedOnceToSqlServer()
-        PushTwice("MS SQL Server")
+    Public Sub PunchesPushedUnderSqlServerSettingsAreCopiedOnceToSqlServer()
+        PushTwice("MS SQL Server", True)
     End Sub
 
     <Fact>

@@ -56,14 +56,20 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub TheSchedulerLoginIsKeptWithItsPasswordEncrypted()
+        ' The file shipped beside the program has both off; the test leaves it so.
         Dim FileName As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SchedularLoginSettings.txt")
-        File.WriteAllText(FileName, "")
-        SettingsManagement.SaveSchedularLoginSettings("True", "False", "admin", "p@ss")
-        Assert.DoesNotContain("p@ss", File.ReadAllText(FileName))
         Dim IsAutoLogin, IsRememberPassword As Boolean
-        Dim UserName, Password As String
+        Dim UserName As String = "x", Password As String = "x"
         SettingsManagement.getSchedularLoginSettings(IsAutoLogin, IsRememberPassword, UserName, Password)
-        Assert.Equal({True, False}, {IsAutoLogin, IsRememberPassword})
-        Assert.Equal({"admin", "p@ss"}, {UserName, Password})
+        Assert.Equal({"False", "False", "", ""}, {CStr(IsAutoLogin), CStr(IsRememberPassword), UserName, Password})
+        Try
+            SettingsManagement.SaveSchedularLoginSettings("True", "False", "admin", "p@ss")
+            Assert.DoesNotContain("p@ss", File.ReadAllText(FileName))
+            SettingsManagement.getSchedularLoginSettings(IsAutoLogin, IsRememberPassword, UserName, Password)
+            Assert.Equal({True, False}, {IsAutoLogin, IsRememberPassword})
+            Assert.Equal({"admin", "p@ss"}, {UserName, Password})
+        Finally
+            SettingsManagement.SaveSchedularLoginSettings("False", "False", "", "")
+        End Try
     End Sub
 End Class

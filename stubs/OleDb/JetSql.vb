@@ -200,7 +200,7 @@ Namespace Global.System.Data.OleDb
             Sql = Regex.Replace(Sql, "\b(?:n?varchar|text|memo|char)\b(\s*\(\s*\w+\s*\))?", "TEXT COLLATE NOCASE", RegexOptions.IgnoreCase)
             Sql = Regex.Replace(Sql, "\b(?:number|long|byte|smallint)\b", "INT", RegexOptions.IgnoreCase)
             Sql = Regex.Replace(Sql, "\b(?:yesno|bit)\b", "YESNO", RegexOptions.IgnoreCase)
-            Sql = Regex.Replace(Sql, "\b(?:NONCLUSTERED|CLUSTERED)\b", "", RegexOptions.IgnoreCase)
+            Sql = Regex.Replace(Sql, "\b(?:NONCLUSTERED|CLUSTERED)\b|\bWITH\s*\([^)]*\)|\bON\s+\[PRIMARY\]", "", RegexOptions.IgnoreCase)
             If AutoColumn.Success AndAlso Not Regex.IsMatch(Sql, "INTEGER\s+PRIMARY\s+KEY", RegexOptions.IgnoreCase) Then
                 Dim Column As String = AutoColumn.Groups(1).Value
                 Sql &= ";CREATE TRIGGER " & TableName & "_Number AFTER INSERT ON " & TableName & " WHEN NEW." & Column & " IS NULL BEGIN UPDATE " & TableName &
@@ -229,7 +229,8 @@ Namespace Global.System.Data.OleDb
             Dim objTable As New DataTable
             Dim Types As New List(Of Type)
             For i As Integer = 0 To objReader.FieldCount - 1
-                Names.Add(objReader.GetName(i))
+                ' SQLite names a column repeated under a nested join "X:1"; Jet names it X.
+                Names.Add(Regex.Replace(objReader.GetName(i), ":\d+$", ""))
                 Types.Add(ColumnType(objReader.GetDataTypeName(i)))
             Next
             Dim Rows As New List(Of Object())

@@ -96,7 +96,7 @@ CREATE TABLE Devices (
     TransactionStamp TEXT COLLATE NOCASE,
     OpStamp TEXT COLLATE NOCASE,
     LastPing DATETIME,
-    LastLogDownloadDate DATETIME,
+    LastLogDownloadDate DATETIME DEFAULT '1900-01-01 00:00:00',
     DeviceType TEXT COLLATE NOCASE,
     DownLoadType INT,
     TimeZone TEXT COLLATE NOCASE,
@@ -134,10 +134,10 @@ INSERT INTO Companies (CompanyId, CompanySName, CompanyAddress, CompanyIsVisible
 INSERT INTO Departments (DepartmentId, DepartmentSName) VALUES (1, 'Default');
 INSERT INTO Categories (CategoryId, CategoryFName, CategorySName, ConsiderEarlyPunch, ConsiderFirstLastPunch, ConsiderLatePunch, DeductBreakHours, GraceTime, EarlyGoingGraceTime, HalfDayMins, AbsentDayMins, MinOT, MaxOT, OTFormula, CalculateHalfDay, CalculateAbsentDay, PCalculateHalfDay, PCalculateAbsentDay, PHalfDayMins, PAbsentDayMins, TransferHPintoCompOff, TransferWOPintoCompOff, ForMissedPunch, MarkWOandHAsAbsent, MarkWOandHAsPreDayAbsent, MarkWOandHAsBothDayAbsent, MarkHalfDayForLate, HalfDayLateByMins, MarkHalfDayForEarlyGoing, HalfDayEarlyGoingMins, MarkAsAbsentForLate, ContiousLateDay, AbsentDayType, WeeklyOff1, WeeklyOff2, SundayWeeklyOff, SaturdayWeeklyOff, WhichSaturday)
     VALUES (1, 'Default', 'Default', 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, '', 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0, '', 0, 6, -1, 0, '');
-INSERT INTO Devices (DeviceId, DeviceFName, DeviceSName, SerialNumber, DeviceDirection, ConnectionType, IpAddress, BaudRate, ComPort, CommKey, TransactionStamp, OpStamp, LastPing, DeviceType, DownLoadType, TimeZone, DeviceLocation, TimeOut, C1)
-    VALUES (1, 'Manual Entry', 'ME', '', 'inout', '', '', '', '', '0', '0', '0', '1900-01-01 00:00:00', 'Attendance', 0, '330', '', '', '');
-INSERT INTO Devices (DeviceId, DeviceFName, DeviceSName, SerialNumber, DeviceDirection, ConnectionType, IpAddress, BaudRate, ComPort, CommKey, TransactionStamp, OpStamp, LastPing, DeviceType, DownLoadType, TimeZone, DeviceLocation, TimeOut, C1)
-    VALUES (2, 'Outdoor Duty', 'OD', '', 'inout', '', '', '', '', '0', '0', '0', '1900-01-01 00:00:00', 'Attendance', 0, '330', '', '', '');
+INSERT INTO Devices (DeviceId, DeviceFName, DeviceSName, SerialNumber, DeviceDirection, ConnectionType, IpAddress, BaudRate, ComPort, CommKey, TransactionStamp, OpStamp, LastPing, LastLogDownloadDate, DeviceType, DownLoadType, TimeZone, DeviceLocation, TimeOut, C1)
+    VALUES (1, 'Manual Entry', 'ME', '', 'inout', '', '', '', '', '0', '0', '0', '1900-01-01 00:00:00', '1900-01-01 00:00:00', 'Attendance', 0, '330', '', '', '');
+INSERT INTO Devices (DeviceId, DeviceFName, DeviceSName, SerialNumber, DeviceDirection, ConnectionType, IpAddress, BaudRate, ComPort, CommKey, TransactionStamp, OpStamp, LastPing, LastLogDownloadDate, DeviceType, DownLoadType, TimeZone, DeviceLocation, TimeOut, C1)
+    VALUES (2, 'Outdoor Duty', 'OD', '', 'inout', '', '', '', '', '0', '0', '0', '1900-01-01 00:00:00', '1900-01-01 00:00:00', 'Attendance', 0, '330', '', '', '');
 INSERT INTO Shifts (ShiftId, ShiftFName, ShiftSName, ShiftType, BeginTime, EndTime, ShiftDuration, Break1, Break1BeginTime, Break1EndTime, Break1Duration, Break2, Break2BeginTime, Break2EndTime, Break2Duration, PunchBeginDuration, PunchEndDuration, IsGraceTimeApplicable, GraceTime, IsPartialDayApplicable, PartialDay, PartialDayBeginTime, PartialDayEndTime, RecordStatus)
     VALUES (1, 'Weekly Off', 'WO', 'Shift', '00:00', '00:00', 0, 0, '', '', 0, 0, '', '', 0, 0, 0, 0, '', 0, '', '', '', 1);
 INSERT INTO Shifts (ShiftId, ShiftFName, ShiftSName, ShiftType, BeginTime, EndTime, ShiftDuration, Break1, Break1BeginTime, Break1EndTime, Break1Duration, Break2, Break2BeginTime, Break2EndTime, Break2Duration, PunchBeginDuration, PunchEndDuration, IsGraceTimeApplicable, GraceTime, IsPartialDayApplicable, PartialDay, PartialDayBeginTime, PartialDayEndTime, RecordStatus)

@@ -8,7 +8,7 @@ Namespace Global.eTimeTrackLiteLibrary.Data.Master
         Public Property DoorId As Integer
         Public Property DoorName As String
         Public Property DoorNumber As String
-        Public Property DoorStatusDelay As String
+        Public Property DoorStatusDelay As Integer
         Public Property DuressPassword As String
         Public Property EmergencyPassword As String
         Public Property IsAttendance As Boolean
