@@ -164,7 +164,7 @@ Public Class ControllerHolidayManagement
             ' The holiday's own id is excluded, so an update does not clash with itself. Only
             ' active rows count, and a matching name gives the same message as a matching date.
             Dim cmnd As New OleDb.OleDbCommand("Select HolidayId From ControllerHolidays where ((HolidayName =?) or (HolidayDate=? )) and HolidayId<>" & objHoliday.HolidayId & " and  RecordStatus = 1")
-            cmnd.Parameters.AddWithValue("?", objHoliday.HolidayName)
+            cmnd.Parameters.AddWithValue("?", Trim(objHoliday.HolidayName))
             cmnd.Parameters.AddWithValue("?", objHoliday.HolidayDate)
             drShift = MyExecuteReader(cmnd)
 

@@ -91,7 +91,9 @@ Public Class ControllerManagement
 
             End If
         Catch ex As Exception
-
+            objError.Message = ex.Message
+        Finally
+            UnloadDB()
         End Try
 
     End Sub
@@ -195,7 +197,7 @@ Public Class ControllerManagement
             ' A controller counts as a duplicate if another active row has the same name or the
             ' same IP address. Excluding its own ControllerId lets an update keep its current name
             ' and IP. Single quotes are doubled so names containing ' stay inside the literal.
-            mycommand = New OleDbCommand("Select ControllerId From Controllers where (ControllerName='" + Replace(objController.ControllerName, "'", "''") + "' or (IpAddress ='" + Replace(objController.IPAddress, "'", "''") + "')) and ControllerId <>" & objController.ControllerId & " and " + " RecordStatus = 1")
+            mycommand = New OleDbCommand("Select ControllerId From Controllers where (ControllerName='" + Replace(Trim(objController.ControllerName), "'", "''") + "' or (IpAddress ='" + Replace(objController.IPAddress, "'", "''") + "')) and ControllerId <>" & objController.ControllerId & " and " + " RecordStatus = 1")
             myDataReader = MyExecuteReader(mycommand)
             If myDataReader.Read Then
                 Return "Controller  already exists."

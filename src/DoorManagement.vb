@@ -132,7 +132,9 @@ Public Class DoorManagement
             End While
 
         Catch ex As Exception
-
+            objError.Message = ex.Message
+        Finally
+            DatabaseConnection.UnloadDB(False)
         End Try
     End Sub
     ''' <summary>
@@ -180,7 +182,7 @@ Public Class DoorManagement
                 ' Names must be unique across all active doors, not just within one
                 ' controller. The door's own row is excluded so that it can be saved under its
                 ' current name.
-                Dim objOleDbCommand As New OleDb.OleDbCommand("Select ControllerDoorId From ControllerDoors where (DoorName='" & Replace(objDoor.DoorName, "'", "''") & "') and ControllerDoorId <>" & objDoor.ControllerDoorId & " and  RecordStatus = 1")
+                Dim objOleDbCommand As New OleDb.OleDbCommand("Select ControllerDoorId From ControllerDoors where (DoorName='" & Replace(Trim(objDoor.DoorName), "'", "''") & "') and ControllerDoorId <>" & objDoor.ControllerDoorId & " and  RecordStatus = 1")
                 objOleDbDataReader = DatabaseConnection.MyExecuteReader(objOleDbCommand)
                 If objOleDbDataReader.Read Then
                     Return "Door Name already exists."

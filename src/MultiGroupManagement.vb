@@ -176,7 +176,7 @@ Public Class MultiGroupManagement
             DatabaseConnection.setupDB()
             ' Only active groups count, and the group's own id is excluded, so an update may keep
             ' its current name.
-            x_sqlCommand = New OleDbCommand("Select MultiGroupId From MultiGroups where MultiGroupName='" & Replace(objMultiGroup.MultiGroupName, "'", "''") & "'  and MultiGroupId <>" & objMultiGroup.MultiGroupId & " and  RecordStatus = 1")
+            x_sqlCommand = New OleDbCommand("Select MultiGroupId From MultiGroups where MultiGroupName='" & Replace(Trim(objMultiGroup.MultiGroupName), "'", "''") & "'  and MultiGroupId <>" & objMultiGroup.MultiGroupId & " and  RecordStatus = 1")
             x_DataReader = DatabaseConnection.MyExecuteReader(x_sqlCommand)
             If x_DataReader.Read Then
                 Return "Multi Group already exists."

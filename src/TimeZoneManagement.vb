@@ -236,7 +236,7 @@ Public Shared Function ValidateTimeZone(ByVal objTimeZone As Master.TimeZone) As
             ' The row's own TimeZoneId is excluded, so an update may keep its current name.
             ' Only active zones count as duplicates.
             objCheck = New OleDbCommand("Select TimeZoneId From TimeZones where TimeZoneName=? and TimeZoneId <>" & objTimeZone.TimeZoneId & " and  RecordStatus = 1")
-            objCheck.Parameters.AddWithValue("@TimeZoneName", If(objTimeZone.TimeZoneName, ""))
+            objCheck.Parameters.AddWithValue("@TimeZoneName", Trim(objTimeZone.TimeZoneName))
             objOleDbReader = MyExecuteReader(objCheck)
 
             If objOleDbReader.Read() Then
@@ -320,7 +320,9 @@ Public Shared Sub GetTimeZoneList(ByRef objarrTimeZone As ArrayList, ByRef objEr
         Loop
 
     Catch ex As Exception
-
+        objError.Message = ex.Message
+    Finally
+        DatabaseConnection.UnloadDB()
     End Try
 
 End Sub
@@ -348,7 +350,9 @@ Public Shared Sub GetTimeZoneListWithoutNoneValue(ByRef objarrTimeZone As ArrayL
         Loop
 
     Catch ex As Exception
-
+        objError.Message = ex.Message
+    Finally
+        DatabaseConnection.UnloadDB()
     End Try
 
 End Sub

@@ -215,6 +215,21 @@ Public Class AccessControlTests
     End Sub
 
     <Fact>
+    Public Sub DoorAndTimeZoneListsReportADatabaseThatCannotBeOpened()
+        Fresh()
+        SettingsManagement.SaveDBSettings("MS Access", IO.Path.Combine(TestDatabase.Folder, "missing.mdb"), "False", "", objError)
+        Dim objList As New ArrayList
+        DoorManagement.GetDoorListByControllerId(1, objList, objError)
+        Assert.StartsWith("Could not find file", objError.Message)
+        objError.Message = ""
+        TimeZoneManagement.GetTimeZoneList(objList, objError)
+        Assert.StartsWith("Could not find file", objError.Message)
+        objError.Message = ""
+        TimeZoneManagement.GetTimeZoneListWithoutNoneValue(objList, objError)
+        Assert.StartsWith("Could not find file", objError.Message)
+    End Sub
+
+    <Fact>
     Public Sub MultiCardCombinationsNameMultiGroupsOfOneMemberEach()
         Fresh()
         Dim Employees As Employee() = AddEmployees("E1", "E2", "E3")
