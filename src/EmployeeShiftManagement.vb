@@ -133,7 +133,9 @@ Public Class EmployeeShiftManagement
             MyFill(cmdGetEmployeeShift, ds)
             objdataview = ds.Tables(0).DefaultView
         Catch Ex As Exception
+            objError.Message = Ex.Message
         Finally
+            UnloadDB(False)
         End Try
     End Sub
 

@@ -203,7 +203,7 @@ Public Class ExtraHourShiftManagement
             setupDB()
 
             Dim rdr As OleDb.OleDbDataReader
-            Dim oCmd1 As New OleDb.OleDbCommand("Select ExtraHourShiftId From ExtraHourShift Where MultiShiftdate  =#" & CDate(objExtraHourShift.MultiShiftdate).ToString("MM/dd/yyyy") & "# and EmployeeId=" & CInt(objExtraHourShift.EmployeeId) & " and ExtraHourShiftId<>" & objExtraHourShift.ExtraHourshiftId & "")
+            Dim oCmd1 As New OleDb.OleDbCommand("Select ExtraHourShiftId From ExtraHourShift Where MultiShiftdate  =#" & CDate(objExtraHourShift.MultiShiftdate).ToString("yyyy-MM-dd") & "# and EmployeeId=" & CInt(objExtraHourShift.EmployeeId) & " and ExtraHourShiftId<>" & objExtraHourShift.ExtraHourshiftId & "")
             rdr = MyExecuteReader(oCmd1)
 
 

@@ -581,10 +581,11 @@ Public Class ShiftManagement
                 objShift.Break2EndDateTime = CDate(CStr(DateAdd(DateInterval.Day, 1, Today)) & " " & objShift.Break2EndTime).ToString("yyyy-MM-dd HH:mm")
             End If
 
-            ' Break2 must lie strictly after Break1 ends and strictly before the shift ends.
-            If objShift.Break2BeginDateTime <= objShift.Break1EndDateTime Or objShift.Break2BeginDateTime >= objShift.ShiftEndDateTime Then
+            ' Break2 must lie strictly after Break1 ends (after the shift begins when there is no
+            ' Break1) and strictly before the shift ends.
+            If objShift.Break2BeginDateTime <= If(objShift.Break1, objShift.Break1EndDateTime, objShift.ShiftBeginDateTime) Or objShift.Break2BeginDateTime >= objShift.ShiftEndDateTime Then
                 Return "Break2 Begin Time  should be in between Break1 End Time and Shift End Time."
-            ElseIf objShift.Break2EndDateTime <= objShift.Break1EndDateTime Or objShift.Break2EndDateTime >= objShift.ShiftEndDateTime Then
+            ElseIf objShift.Break2EndDateTime <= If(objShift.Break1, objShift.Break1EndDateTime, objShift.ShiftBeginDateTime) Or objShift.Break2EndDateTime >= objShift.ShiftEndDateTime Then
                 Return "Break2 End Time should be in between Break1 End Time and Shift End Time."
             ElseIf objShift.Break2BeginDateTime >= objShift.Break2EndDateTime Then
                 Return "Break2 Begin Time  should be less Than Break2 EndTime."

@@ -1,3 +1,4 @@
+Imports eTimeTrackLiteLibrary.Data.Admin
 Imports eTimeTrackLiteLibrary.Data.Common
 Imports eTimeTrackLiteLibrary.Data.Master
 Imports eTimeTrackLiteLibrary.Manage
@@ -79,6 +80,31 @@ Public Class ShiftTests
             ShiftManagement.AddShift(objCase.Key, objError)
             Assert.Equal(objCase.Value, If(objError.Message <> "", objError.Message, objCase.Key.ShiftDuration & "," & objCase.Key.Break1Duration & "," & objCase.Key.Break2Duration))
         Next
+    End Sub
+
+    <Fact>
+    Public Sub AFailedEmployeeShiftLookupSaysWhy()
+        EntriesTests.TwoEmployees()
+        Dim objError As New ErrorObj With {.Message = ""}
+        Dim objView As DataView = Nothing
+        EmployeeShiftManagement.GetEmployeeShiftDetailsWithFilterExperession(objView, "1", False, "NoSuchColumn=2", objError)
+        Assert.NotEqual("", objError.Message)
+    End Sub
+
+    <Fact>
+    Public Sub ASecondExtraHourRecordOnTheSameDateIsRefusedUnderAnyCulture()
+        EntriesTests.TwoEmployees()
+        Dim objError As New ErrorObj With {.Message = ""}
+        Dim objCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            For Each Answer As String In {"", "Multi shift already exists on that date for Employee"}
+                ExtraHourShiftManagement.AddExtraHourshiftManagement(New ExtraHourshift With {.EmployeeId = "1", .EmployeeName = "Asha", .OnBehalfEmployeeId = "2", .OnBehalfEmployeeName = "Ravi", .MultiShiftdate = "2024-01-20", .Remarks = ""}, New MasterSettings, objError)
+                Assert.Equal(Answer, objError.Message)
+            Next
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = objCulture
+        End Try
     End Sub
 
     <Fact>
