@@ -716,7 +716,9 @@ Public Class CalculateAttendenceManagement
 
                     End Try
                     If strmsg <> "" Then
-                        If LocalDataset.Tables("HolidayDetails").Rows(i).Item("HolidayGroups").ToString.Contains(HolidayGroupId) Then
+                        ' HolidayGroups is a comma list; whole ids are matched, so group 1 does not
+                        ' match 12.
+                        If ("," & strmsg.Replace(" ", "") & ",").Contains("," & HolidayGroupId & ",") Then
                             ObjAttendanceLog.Holiday = 1
                             Exit For
                         End If

@@ -71,6 +71,9 @@ Public Class AttendanceTests
         Punch("101", "2024-01-15 09:20", "2024-01-15 18:30", "2024-01-16 09:05", "2024-01-19 09:00", "2024-01-19 18:00", "2024-01-19 19:00", "2024-01-19 21:00")
         Punch("102", "2024-01-15 08:55", "2024-01-15 13:00")
         HolidayManagement.AddHoliday(New Holiday With {.HolidayName = "Fest", .CompanyId = 0, .HolidayDate = "2024-01-17", .Description = "", .HolidayGroups = ""}, objError)
+        ' A holiday for group 12 is none for group 1.
+        Exec("UPDATE Employees SET HolidayGroup=1")
+        HolidayManagement.AddHoliday(New Holiday With {.HolidayName = "Group", .CompanyId = 0, .HolidayDate = "2024-01-18", .Description = "", .HolidayGroups = "12"}, objError)
         Dim GlobalDataSet As DataSet = CalculateAll(False, #1/13/2024#, #1/21/2024#, A, B)
         ' Late 20 past a 10-minute grace, 30 minutes after shift end as overtime; B below half-day minutes.
         Assert.Equal("P|520|20|0|30|1|0", Summary(Day(A, "2024-01-15")))
