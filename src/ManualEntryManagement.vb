@@ -20,7 +20,9 @@ Public Class ManualEntryManagement
                 Verifycmd = New OleDbCommand("Select 1 from DeviceLogs where UserId=? and LogDate=#" + objManualEntry.ManualEntryDate.ToString("yyyy-MM-dd HH:mm:ss") + "#")
                 Verifycmd.Parameters.AddWithValue("@UserId", If(CStr(objManualEntry.EmployeeList(i)), ""))
                 Verifyreader = DatabaseConnection.MyExecuteReader(Verifycmd)
-                If Not Verifyreader.HasRows Then
+                Dim IsNewPunch As Boolean = Not Verifyreader.HasRows
+                Verifyreader.Close()
+                If IsNewPunch Then
                     verifyInsertcmd = New OleDbCommand("Insert into DeviceLogs(DeviceId,LogDate,UserId,Direction,DownloadDate,WorkCode,C2,C3) values(" + CStr(objManualEntry.DeviceId) + _
                     ",'" + objManualEntry.ManualEntryDate.ToString("yyyy-MM-dd HH:mm:ss") + "',?,?,'" + Now.ToString("yyyy-MM-dd HH:mm") + "',?" + _
                     ",?,?)")
@@ -40,6 +42,7 @@ Public Class ManualEntryManagement
             If Reader.Read Then
                 objManualEntry.ManualEntryId = CInt(Reader.Item(0))
             End If
+            Reader.Close()
 
         Catch ex As Exception
             objError = New Data.Common.ErrorObj
@@ -173,8 +176,8 @@ Public Class ManualEntryManagement
                 objManualEntry.Direction = CStr(Reader("Direction"))
                 objManualEntry.UserId = CStr(Reader("UserId"))
                 objManualEntry.WorkCode = CStr(Reader("WorkCode"))
-                objManualEntry.EntryBy = CStr(Reader("C2"))
-                objManualEntry.EntryStatus = CStr(Reader("C3"))
+                objManualEntry.EntryBy = Reader("C2").ToString()
+                objManualEntry.EntryStatus = Reader("C3").ToString()
 
             End If
 
@@ -220,7 +223,7 @@ Public Class ManualEntryManagement
             reader.Close()
 
         Catch ex As Exception
-            Return ex.Message
+            Throw
         Finally
             DatabaseConnection.UnloadDB(False)
         End Try

@@ -57,6 +57,9 @@ Public Class EntriesTests
         ManualEntryManagement.UpdateManualEntryById(objLater, objError)
         ManualEntryManagement.RestoreDeviceLogs(Punch(#1/15/2024 1:00:00 PM#, "101"), objError)
         ManualEntryManagement.RestoreDeviceLogs(Punch(#1/15/2024 6:00:00 PM#, "102"), objError)
+        Dim objRestored As New ManualEntry With {.ManualEntryId = 4}
+        ManualEntryManagement.GetManualEntryDetailsById(objRestored, objError)
+        Assert.Equal({"102", ""}, {objRestored.UserId, objRestored.EntryStatus})
         ManualEntryManagement.DeleteManualEntryById(1, objError)
         Assert.Equal("", objError.Message)
         Assert.Equal({"2 102 2024-01-15 13:00:00 out admin Manual", "3 101 2024-01-15 14:30:00 in admin Manual", "4 102 2024-01-15 18:00:00 out  "},
