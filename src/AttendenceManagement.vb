@@ -117,6 +117,8 @@ Public Class AttendenceManagement
             MyFill(SelectCommand, SourceDataSet)
         Catch ex As Exception
             varErrorObj.Message = ex.Message
+        Finally
+            UnloadDB()
         End Try
     End Sub
     Public Shared Sub GetAttendanceLogDetailsByAttDate(ByVal AttDate As String, ByRef objAttendenceLogsList As ArrayList, ByRef varErrorObj As ErrorObj)
@@ -164,9 +166,12 @@ Public Class AttendenceManagement
                 objAttendanceLogs.AttendanceLogId = objDataReader("AttendanceLogId")
                 objAttendenceLogsList.Add(objAttendanceLogs)
             End While
+            objDataReader.Close()
 
         Catch ex As Exception
             varErrorObj.Message = ex.Message
+        Finally
+            UnloadDB()
         End Try
     End Sub
 End Class
