@@ -62,6 +62,10 @@ Partial Public Class DeviceManagement
 
                 'Add Employee
                 EmployeeManagement.AddEmployee(objemp, objemperror)
+                If objemperror.Message <> "" Then
+                    objError.Message = objemperror.Message
+                    Exit Sub
+                End If
 
                 setupDB()
 
@@ -143,6 +147,8 @@ Partial Public Class DeviceManagement
         Catch ex As Exception
 
             objErrorObj.Message = ex.Message
+        Finally
+            UnloadDB()
         End Try
     End Sub
 

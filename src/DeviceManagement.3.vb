@@ -300,9 +300,9 @@ Partial Public Class DeviceManagement
             Dim objRowReader As OleDbDataReader
             Dim objRowCmd As New OleDbCommand
             setupDB()
-            ' The filter is on EmployeeCodeInDevice. The inner join means an employee with no
-            ' EmployeesBio row returns nothing, and objDeviceUser is left untouched.
-            objRowCmd.CommandText = "SELECT Employees.EmployeeCodeInDevice, Employees.EmployeeName, EmployeesBio.BioId, EmployeesBio.Bio FROM Employees INNER JOIN EmployeesBio ON Employees.EmployeeId = EmployeesBio.EmployeeId where EmployeeCodeInDevice= ?"
+            ' The filter is on EmployeeCodeInDevice. The left join keeps an employee with no
+            ' EmployeesBio row; objDeviceUser is left untouched only when no employee matches.
+            objRowCmd.CommandText = "SELECT Employees.EmployeeCodeInDevice, Employees.EmployeeName, EmployeesBio.BioId, EmployeesBio.Bio FROM Employees LEFT JOIN EmployeesBio ON Employees.EmployeeId = EmployeesBio.EmployeeId where EmployeeCodeInDevice= ?"
             objRowCmd.Parameters.AddWithValue("@EmployeeCodeInDevice", If(EmpDeviceCode, ""))
 
             objRowReader = MyExecuteReader(objRowCmd)

@@ -92,9 +92,9 @@ Partial Public Class DeviceManagement
                     ' that one is kept and every older row with the same UserId and LogDate is
                     ' deleted.
                     Dim objOLEDBCommandDeviceLogsDeleteduplicate = New OleDbCommand("delete  from DeviceLogs where DeviceLogId=" & objOLEDBDIDeviceLogsDelete.Item("DeviceLogId"))
-                    objOLEDBDIDeviceLogsDelete.Close()
                     MyExecuteNonQuery(objOLEDBCommandDeviceLogsDeleteduplicate)
                 End While
+                objOLEDBDIDeviceLogsDelete.Close()
 
 
 
@@ -131,9 +131,9 @@ Partial Public Class DeviceManagement
         End Try
     End Sub
     Public Shared Sub UploadLogsToPunchTimeDetailsTable(ByVal objDeviceLogs As Data.Master.DeviceLogs, ByVal PunchDirection As String, ByRef objError As ErrorObj)
-        ' Ticket numbers are the device code left-padded with zeros to six characters, e.g.
+        ' Ticket numbers are the trimmed device code left-padded with zeros to six characters, e.g.
         ' "123" becomes "000123"; longer codes are left unchanged.
-        Dim TktNo As String = objDeviceLogs.DeviceEmpCode.PadLeft(6, "0")
+        Dim TktNo As String = Trim(objDeviceLogs.DeviceEmpCode).PadLeft(6, "0")
         Dim DeviceSname As String = ""
         Dim DateString As String = objDeviceLogs.LogDateInString
         ' CDate parses with the current culture, so LogDateInString must be in a format that
@@ -216,7 +216,7 @@ Partial Public Class DeviceManagement
 
     End Sub
     Public Shared Sub GetLastLogDownloadDate(ByVal DeviceId As Integer, ByRef LastDownloadLogDate As String, ByRef objError As ErrorObj)
-        Dim objOLEDBCommand As OleDbCommand
+        Dim objOLEDBCommand As New OleDbCommand
         Try
             setupDB()
             Dim objOLEDBDR As OleDbDataReader

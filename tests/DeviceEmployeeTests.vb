@@ -53,6 +53,16 @@ Public Class DeviceEmployeeTests
     End Sub
 
     <Fact>
+    Public Sub BioForAnEmployeeThatCannotBeAddedIsNotStored()
+        Dim FileName As String = TestDatabase.Fresh()
+        Dim Asha As Integer = NewEmployee("101", "Asha"), Name As String = "", objError As New ErrorObj With {.Message = ""}
+        TestDatabase.Query(FileName, "create unique index EmployeeCodes on Employees(EmployeeCode)")
+        DM.AddEmployeeBio(New EmployeeBio With {.EmployeeCodeInDevice = "E101", .BioType = "Fingerprint", .BioVersion = "9", .Bio = "Y", .Group = 1}, "77", "", Name, objError)
+        Assert.NotEqual("", objError.Message)
+        Assert.Equal({"|0"}, DeviceTests.Rows(FileName, "select EmployeeDevicePassword, (select count(*) from EmployeesBio) from Employees"))
+    End Sub
+
+    <Fact>
     Public Sub EmployeesAreFoundByDeviceCodeOrCreated()
         TestDatabase.Fresh()
         E.Message = ""

@@ -99,6 +99,9 @@ Public Class DeviceTests
         Next
         DM.DeleteDeviceById(Main, E)
         Assert.Equal("Log records exists for this device.", E.Message)
+        SettingsManagement.SaveDBSettings("MS Access", FileName & ".gone", "False", "", New ErrorObj With {.Message = ""})
+        DM.GetLastLogDownloadDate(Main, LastDate, E)
+        Assert.StartsWith("Could not find file", E.Message)
     End Sub
 
     <Fact>
