@@ -15,9 +15,12 @@ Public Class LoanManagement
             Dim command As OleDbCommand
             Dim commandGetMaxId As OleDbCommand
             Dim dr As OleDbDataReader
-            command = New OleDbCommand("Insert into LoanDetails(EmployeeId,LoanDate,LoanType, LoanAmount,InterestRate, TotalAmount , Remarks,IsSalaryAdvance) values(" & objLoan.EmployeeId & ",?,?," & CDbl(objLoan.LoanAmount) & " ," & CDbl(objLoan.InterestRate) & " ," & CDbl(objLoan.TotalAmount) & ",?," & CType(objLoan.IsSalaryAdvance, Integer) & ")")
+            command = New OleDbCommand("Insert into LoanDetails(EmployeeId,LoanDate,LoanType, LoanAmount,InterestRate, TotalAmount , Remarks,IsSalaryAdvance) values(" & objLoan.EmployeeId & ",?,?,?,?,?,?," & CType(objLoan.IsSalaryAdvance, Integer) & ")")
             command.Parameters.AddWithValue("@LoanDate", If(objLoan.LoanDate, ""))
             command.Parameters.AddWithValue("@LoanType", If(objLoan.LoanType, ""))
+            command.Parameters.AddWithValue("@LoanAmount", Val(objLoan.LoanAmount))
+            command.Parameters.AddWithValue("@InterestRate", Val(objLoan.InterestRate))
+            command.Parameters.AddWithValue("@TotalAmount", Val(objLoan.TotalAmount))
             command.Parameters.AddWithValue("@Remarks", If(objLoan.Remarks, ""))
             MyExecuteNonQuery(command)
             commandGetMaxId = New OleDbCommand("Select max(LoanId) From LoanDetails")
@@ -41,9 +44,12 @@ Public Class LoanManagement
             setupDB()
             Dim command As OleDbCommand
 
-            command = New OleDbCommand("Update LoanDetails set EmployeeId=" & objLoan.EmployeeId & ",IsSalaryAdvance=" & CType(objLoan.IsSalaryAdvance, Integer) & ", LoanDate=?,LoanType=?,LoanAmount=" & CDbl(objLoan.LoanAmount) & ",InterestRate=" & CDbl(objLoan.InterestRate) & ",TotalAmount=" & CDbl(objLoan.TotalAmount) & " , Remarks=? where LoanId =" & objLoan.LoanId)
+            command = New OleDbCommand("Update LoanDetails set EmployeeId=" & objLoan.EmployeeId & ",IsSalaryAdvance=" & CType(objLoan.IsSalaryAdvance, Integer) & ", LoanDate=?,LoanType=?,LoanAmount=?,InterestRate=?,TotalAmount=? , Remarks=? where LoanId =" & objLoan.LoanId)
             command.Parameters.AddWithValue("@LoanDate", If(objLoan.LoanDate, ""))
             command.Parameters.AddWithValue("@LoanType", If(objLoan.LoanType, ""))
+            command.Parameters.AddWithValue("@LoanAmount", Val(objLoan.LoanAmount))
+            command.Parameters.AddWithValue("@InterestRate", Val(objLoan.InterestRate))
+            command.Parameters.AddWithValue("@TotalAmount", Val(objLoan.TotalAmount))
             command.Parameters.AddWithValue("@Remarks", If(objLoan.Remarks, ""))
             MyExecuteNonQuery(command)
         Catch ex As Exception

@@ -15,7 +15,8 @@ Public Class LoanRepaymentManagement
             Dim command As OleDbCommand
             Dim commandGetMaxId As OleDbCommand
             Dim dr As OleDbDataReader
-            command = New OleDbCommand("Insert into LoanRepayments(LoanId,RepaymentMonth,RepaymentYear,TotalAmount,IsAutoDeduct,Remarks) values(" & objLoanRepayment.LoanId & "," & CInt(objLoanRepayment.RepaymentMonth) & "," & CInt(objLoanRepayment.RepaymentYear) & "," & CDbl(objLoanRepayment.TotalAmount) & "," & CType(objLoanRepayment.IsAutoDeduct, Integer) & ",?)")
+            command = New OleDbCommand("Insert into LoanRepayments(LoanId,RepaymentMonth,RepaymentYear,TotalAmount,IsAutoDeduct,Remarks) values(" & objLoanRepayment.LoanId & "," & CInt(objLoanRepayment.RepaymentMonth) & "," & CInt(objLoanRepayment.RepaymentYear) & ",?," & CType(objLoanRepayment.IsAutoDeduct, Integer) & ",?)")
+            command.Parameters.AddWithValue("@TotalAmount", Val(objLoanRepayment.TotalAmount))
             command.Parameters.AddWithValue("@Remarks", If(objLoanRepayment.Remarks, ""))
             MyExecuteNonQuery(command)
             commandGetMaxId = New OleDbCommand("Select max(LoanRepaymentId) From LoanRepayments")
@@ -42,9 +43,10 @@ Public Class LoanRepaymentManagement
             command = New OleDbCommand("Update LoanRepayments set LoanId=  " & objLoanRepayment.LoanId & _
             ",RepaymentMonth=" & CInt(objLoanRepayment.RepaymentMonth) & _
             ",RepaymentYear=" & CInt(objLoanRepayment.RepaymentYear) & _
-            ",TotalAmount=" & CDbl(objLoanRepayment.TotalAmount) & _
+            ",TotalAmount=?" & _
             ",IsAutoDeduct=" & CType(objLoanRepayment.IsAutoDeduct, Integer) & _
                                           ",Remarks=? where LoanRepaymentId=" & objLoanRepayment.LoanRepaymentId)
+            command.Parameters.AddWithValue("@TotalAmount", Val(objLoanRepayment.TotalAmount))
             command.Parameters.AddWithValue("@Remarks", If(objLoanRepayment.Remarks, ""))
             MyExecuteNonQuery(command)
         Catch ex As Exception

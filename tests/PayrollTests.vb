@@ -125,6 +125,29 @@ Public Class PayrollTests
     End Sub
 
     <Fact>
+    Public Sub LoanAmountsKeepTheirFractionsUnderACommaCulture()
+        Dim FileName As String = TestDatabase.Fresh()
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Dim l As New Loan With {.EmployeeId = PayrollEmployee("E001"), .LoanDate = "2024-04-01", .LoanType = "Personal", .LoanAmount = "1000.5", .InterestRate = "2.5", .TotalAmount = "1025.5"}
+        Dim r As New LoanRepayment With {.RepaymentMonth = "5", .RepaymentYear = "2024", .TotalAmount = "87.5"}
+        Dim Sql As String = "select l.LoanAmount, l.InterestRate, l.TotalAmount, r.TotalAmount as Repaid from LoanDetails l join LoanRepayments r on r.LoanId=l.LoanId"
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            AddLoan(l, E)
+            r.LoanId = l.LoanId
+            AddLoanRepayment(r, E)
+            Assert.Equal({1000.5, 2.5, 1025.5, 87.5}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
+            l.TotalAmount = "1030.25"
+            UpdateLoan(l, E)
+            r.TotalAmount = "90.75"
+            UpdateLoanRepayment(r, E)
+            Assert.Equal({1000.5, 2.5, 1030.25, 90.75}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ReimbursementsAreRecordedWithTheirReasons()
         TestDatabase.Fresh()
         Dim r1 As New Reimbursement With {.EmployeeId = PayrollEmployee("E001"), .ReimbursementDate = "2024-04-10", .ReimbursementReason = "Travel", .ReimbursementAmount = "1500"}
