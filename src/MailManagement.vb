@@ -113,6 +113,7 @@ Public Class MailManagement
         Dim ObjMailDetails As New eTimeTrackLiteLibrary.Data.Master.MailDetails
         Dim objError As New eTimeTrackLiteLibrary.Data.Common.ErrorObj
         Manage.MailManagement.GetMailDetails(ObjMailDetails, objError)
+        If objError.Message <> "" Then Return objError.Message
 
         Try
             Dim client As New SmtpClient(ObjMailDetails.SMTPHost, ObjMailDetails.Port)
@@ -122,7 +123,7 @@ Public Class MailManagement
                 client.EnableSsl = False
             End If
 
-            Dim basicauth As New NetworkCredential(ObjMailDetails.email, Decrypt(ObjMailDetails.SMTPPassword, "ENCRYPTION_KEY_PLACEHOLDER"))
+            Dim basicauth As New NetworkCredential(ObjMailDetails.SMTPUserName, Decrypt(ObjMailDetails.SMTPPassword, "ENCRYPTION_KEY_PLACEHOLDER"))
             client.Credentials = basicauth
 
             ObjMailmsg = New MailMessage(ObjMailDetails.email, toMail)

@@ -109,4 +109,32 @@ Public Class MailTests
             If Not Server.HasExited Then Server.Kill()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub TheServerIsLoggedIntoWithTheStoredUserName()
+        TestDatabase.Fresh()
+        Dim Listener As New TcpListener(IPAddress.Loopback, 0)
+        Listener.Start()
+        Try
+            Assert.Equal("", Saved(Settings(CStr(CType(Listener.LocalEndpoint, IPEndPoint).Port))))
+            Dim Sending As Task(Of String) = Task.Run(Function() MailManagement.Sendmail("x@y.com", "Late", "hi"))
+            ' the server's side of the dialog, up to the user name that the client logs in with
+            Using objClient As TcpClient = Listener.AcceptTcpClient()
+                objClient.ReceiveTimeout = 10000
+                Dim Reader As New StreamReader(objClient.GetStream())
+                Dim Writer As New StreamWriter(objClient.GetStream()) With {.AutoFlush = True, .NewLine = vbCrLf}
+                Writer.WriteLine("220 localhost")
+                Reader.ReadLine()
+                Writer.WriteLine("250-localhost" & vbCrLf & "250 AUTH LOGIN")
+                Reader.ReadLine()
+                Writer.WriteLine("334 VXNlcm5hbWU6")
+                Dim UserName As String = Text.Encoding.UTF8.GetString(Convert.FromBase64String(Reader.ReadLine()))
+                Writer.WriteLine("535 5.7.8 Authentication credentials invalid")
+                Assert.Equal("u", UserName)
+            End Using
+            Assert.NotEqual("", Sending.Result)
+        Finally
+            Listener.Stop()
+        End Try
+    End Sub
 End Class
