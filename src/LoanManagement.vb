@@ -15,12 +15,9 @@ Public Class LoanManagement
             Dim command As OleDbCommand
             Dim commandGetMaxId As OleDbCommand
             Dim dr As OleDbDataReader
-            command = New OleDbCommand("Insert into LoanDetails(EmployeeId,LoanDate,LoanType, LoanAmount,InterestRate, TotalAmount , Remarks,IsSalaryAdvance) values(" & objLoan.EmployeeId & ",?,?,?,?,?,?," & CType(objLoan.IsSalaryAdvance, Integer) & ")")
+            command = New OleDbCommand("Insert into LoanDetails(EmployeeId,LoanDate,LoanType, LoanAmount,InterestRate, TotalAmount , Remarks,IsSalaryAdvance) values(" & objLoan.EmployeeId & ",?,?," & Str(Val(objLoan.LoanAmount)) & " ," & Str(Val(objLoan.InterestRate)) & " ," & Str(Val(objLoan.TotalAmount)) & ",?," & CType(objLoan.IsSalaryAdvance, Integer) & ")")
             command.Parameters.AddWithValue("@LoanDate", If(objLoan.LoanDate, ""))
             command.Parameters.AddWithValue("@LoanType", If(objLoan.LoanType, ""))
-            command.Parameters.AddWithValue("@LoanAmount", Val(objLoan.LoanAmount))
-            command.Parameters.AddWithValue("@InterestRate", Val(objLoan.InterestRate))
-            command.Parameters.AddWithValue("@TotalAmount", Val(objLoan.TotalAmount))
             command.Parameters.AddWithValue("@Remarks", If(objLoan.Remarks, ""))
             MyExecuteNonQuery(command)
             commandGetMaxId = New OleDbCommand("Select max(LoanId) From LoanDetails")
@@ -44,12 +41,9 @@ Public Class LoanManagement
             setupDB()
             Dim command As OleDbCommand
 
-            command = New OleDbCommand("Update LoanDetails set EmployeeId=" & objLoan.EmployeeId & ",IsSalaryAdvance=" & CType(objLoan.IsSalaryAdvance, Integer) & ", LoanDate=?,LoanType=?,LoanAmount=?,InterestRate=?,TotalAmount=? , Remarks=? where LoanId =" & objLoan.LoanId)
+            command = New OleDbCommand("Update LoanDetails set EmployeeId=" & objLoan.EmployeeId & ",IsSalaryAdvance=" & CType(objLoan.IsSalaryAdvance, Integer) & ", LoanDate=?,LoanType=?,LoanAmount=" & Str(Val(objLoan.LoanAmount)) & ",InterestRate=" & Str(Val(objLoan.InterestRate)) & ",TotalAmount=" & Str(Val(objLoan.TotalAmount)) & " , Remarks=? where LoanId =" & objLoan.LoanId)
             command.Parameters.AddWithValue("@LoanDate", If(objLoan.LoanDate, ""))
             command.Parameters.AddWithValue("@LoanType", If(objLoan.LoanType, ""))
-            command.Parameters.AddWithValue("@LoanAmount", Val(objLoan.LoanAmount))
-            command.Parameters.AddWithValue("@InterestRate", Val(objLoan.InterestRate))
-            command.Parameters.AddWithValue("@TotalAmount", Val(objLoan.TotalAmount))
             command.Parameters.AddWithValue("@Remarks", If(objLoan.Remarks, ""))
             MyExecuteNonQuery(command)
         Catch ex As Exception

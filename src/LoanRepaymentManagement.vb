@@ -15,8 +15,7 @@ Public Class LoanRepaymentManagement
             Dim command As OleDbCommand
             Dim commandGetMaxId As OleDbCommand
             Dim dr As OleDbDataReader
-            command = New OleDbCommand("Insert into LoanRepayments(LoanId,RepaymentMonth,RepaymentYear,TotalAmount,IsAutoDeduct,Remarks) values(" & objLoanRepayment.LoanId & "," & CInt(objLoanRepayment.RepaymentMonth) & "," & CInt(objLoanRepayment.RepaymentYear) & ",?," & CType(objLoanRepayment.IsAutoDeduct, Integer) & ",?)")
-            command.Parameters.AddWithValue("@TotalAmount", Val(objLoanRepayment.TotalAmount))
+            command = New OleDbCommand("Insert into LoanRepayments(LoanId,RepaymentMonth,RepaymentYear,TotalAmount,IsAutoDeduct,Remarks) values(" & objLoanRepayment.LoanId & "," & CInt(objLoanRepayment.RepaymentMonth) & "," & CInt(objLoanRepayment.RepaymentYear) & "," & Str(Val(objLoanRepayment.TotalAmount)) & "," & CType(objLoanRepayment.IsAutoDeduct, Integer) & ",?)")
             command.Parameters.AddWithValue("@Remarks", If(objLoanRepayment.Remarks, ""))
             MyExecuteNonQuery(command)
             commandGetMaxId = New OleDbCommand("Select max(LoanRepaymentId) From LoanRepayments")
@@ -43,10 +42,9 @@ Public Class LoanRepaymentManagement
             command = New OleDbCommand("Update LoanRepayments set LoanId=  " & objLoanRepayment.LoanId & _
             ",RepaymentMonth=" & CInt(objLoanRepayment.RepaymentMonth) & _
             ",RepaymentYear=" & CInt(objLoanRepayment.RepaymentYear) & _
-            ",TotalAmount=?" & _
+            ",TotalAmount=" & Str(Val(objLoanRepayment.TotalAmount)) & _
             ",IsAutoDeduct=" & CType(objLoanRepayment.IsAutoDeduct, Integer) & _
                                           ",Remarks=? where LoanRepaymentId=" & objLoanRepayment.LoanRepaymentId)
-            command.Parameters.AddWithValue("@TotalAmount", Val(objLoanRepayment.TotalAmount))
             command.Parameters.AddWithValue("@Remarks", If(objLoanRepayment.Remarks, ""))
             MyExecuteNonQuery(command)
         Catch ex As Exception

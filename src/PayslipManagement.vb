@@ -15,7 +15,7 @@ Public Class PayslipManagement
             Dim objDbCommand As OleDbCommand
             Dim objDbCommand1 As OleDbCommand
             Dim objDbDataReader As OleDbDataReader
-            objDbCommand = New OleDbCommand("Insert into PayslipRecords(EmployeeId,IsFreezed, PaySlipDate, Basic, HRA, DA, Conveyance, TDS,  PF, ESIC, PT,OTHours,OTPerHour,TotalOT,AbsentDays,LWOPDays,LOPPerDay,TotalLOP,PFEmployerContribution,ESICEmployerContribution) values(" & objPayslip.EmployeeId & "," & CInt(objPayslip.IsFreezed) & ",'" & Replace(objPayslip.PaySlipDate, "'", "''") & "'," & CDbl(objPayslip.Basic) & "," & CDbl(objPayslip.HRA) & "," & CDbl(objPayslip.DA) & "," & CDbl(objPayslip.Conveyance) & "," & CDbl(objPayslip.TDS) & "," & CDbl(objPayslip.PF) & "," & CDbl(objPayslip.ESIC) & "," & CDbl(objPayslip.PT) & " , '" & Replace(objPayslip.OTHours, "'", "''") & "'," & CDbl(objPayslip.OTPerHour) & "," & CDbl(objPayslip.TotalOT) & "," & CDbl(objPayslip.AbsentDays) & "," & CDbl(objPayslip.LWOPDays) & "," & CDbl(objPayslip.LOPPerDay) & "," & CDbl(objPayslip.TotalLOP) & "," & CDbl(objPayslip.PFEmployerContribution) & "," & CDbl(objPayslip.ESICEmployerContribution) & ")")
+            objDbCommand = New OleDbCommand("Insert into PayslipRecords(EmployeeId,IsFreezed, PaySlipDate, Basic, HRA, DA, Conveyance, TDS,  PF, ESIC, PT,OTHours,OTPerHour,TotalOT,AbsentDays,LWOPDays,LOPPerDay,TotalLOP,PFEmployerContribution,ESICEmployerContribution) values(" & objPayslip.EmployeeId & "," & CInt(objPayslip.IsFreezed) & ",'" & Replace(objPayslip.PaySlipDate, "'", "''") & "'," & Str(Val(objPayslip.Basic)) & "," & Str(Val(objPayslip.HRA)) & "," & Str(Val(objPayslip.DA)) & "," & Str(Val(objPayslip.Conveyance)) & "," & CDbl(objPayslip.TDS) & "," & CDbl(objPayslip.PF) & "," & CDbl(objPayslip.ESIC) & "," & CDbl(objPayslip.PT) & " , '" & Replace(objPayslip.OTHours, "'", "''") & "'," & CDbl(objPayslip.OTPerHour) & "," & CDbl(objPayslip.TotalOT) & "," & Str(Val(objPayslip.AbsentDays)) & "," & CDbl(objPayslip.LWOPDays) & "," & CDbl(objPayslip.LOPPerDay) & "," & CDbl(objPayslip.TotalLOP) & "," & CDbl(objPayslip.PFEmployerContribution) & "," & CDbl(objPayslip.ESICEmployerContribution) & ")")
             MyExecuteNonQuery(objDbCommand)
 
             objDbCommand1 = New OleDbCommand("Select max(PaySlipRecordId) From PayslipRecords")
@@ -40,7 +40,7 @@ Public Class PayslipManagement
 
             setupDB()
             Dim objDbCommand As OleDbCommand
-            objDbCommand = New OleDbCommand("Update PayslipRecords Set EmployeeId=" & objPayslip.EmployeeId & ",IsFreezed=" & CInt(objPayslip.IsFreezed) & ",PaySlipDate='" & Replace(objPayslip.PaySlipDate, "'", "''") & "', Basic=" & CDbl(objPayslip.Basic) & ", HRA=" & CDbl(objPayslip.HRA) & ", DA=" & CDbl(objPayslip.DA) & ", Conveyance=" & CDbl(objPayslip.Conveyance) & ", TDS=" & CDbl(objPayslip.TDS) & ", PF=" & CDbl(objPayslip.PF) & ", ESIC=" & CDbl(objPayslip.ESIC) & ",PT=" & CDbl(objPayslip.PT) & ", OTHours= '" & Replace(objPayslip.OTHours, "'", "''") & "', OTPerHour= " & CDbl(objPayslip.OTPerHour) & " , TotalOT= " & CDbl(objPayslip.TotalOT) & ", AbsentDays=" & CDbl(objPayslip.AbsentDays) & " , LWOPDays=" & CDbl(objPayslip.LWOPDays) & " , LOPPerDay=" & CDbl(objPayslip.LOPPerDay) & " , TotalLOP=" & CDbl(objPayslip.TotalLOP) & ", PFEmployerContribution=" & CDbl(objPayslip.PFEmployerContribution) & ", ESICEmployerContribution=" & CDbl(objPayslip.ESICEmployerContribution) & "  where PaySlipRecordId=  " & objPayslip.PaySlipRecordId & "")
+            objDbCommand = New OleDbCommand("Update PayslipRecords Set EmployeeId=" & objPayslip.EmployeeId & ",IsFreezed=" & CInt(objPayslip.IsFreezed) & ",PaySlipDate='" & Replace(objPayslip.PaySlipDate, "'", "''") & "', Basic=" & Str(Val(objPayslip.Basic)) & ", HRA=" & Str(Val(objPayslip.HRA)) & ", DA=" & Str(Val(objPayslip.DA)) & ", Conveyance=" & Str(Val(objPayslip.Conveyance)) & ", TDS=" & CDbl(objPayslip.TDS) & ", PF=" & CDbl(objPayslip.PF) & ", ESIC=" & CDbl(objPayslip.ESIC) & ",PT=" & CDbl(objPayslip.PT) & ", OTHours= '" & Replace(objPayslip.OTHours, "'", "''") & "', OTPerHour= " & CDbl(objPayslip.OTPerHour) & " , TotalOT= " & CDbl(objPayslip.TotalOT) & ", AbsentDays=" & Str(Val(objPayslip.AbsentDays)) & " , LWOPDays=" & CDbl(objPayslip.LWOPDays) & " , LOPPerDay=" & CDbl(objPayslip.LOPPerDay) & " , TotalLOP=" & CDbl(objPayslip.TotalLOP) & ", PFEmployerContribution=" & CDbl(objPayslip.PFEmployerContribution) & ", ESICEmployerContribution=" & CDbl(objPayslip.ESICEmployerContribution) & "  where PaySlipRecordId=  " & objPayslip.PaySlipRecordId & "")
             MyExecuteNonQuery(objDbCommand)
         Catch Ex As Exception
             objError.Message = Ex.Message
@@ -178,7 +178,7 @@ Public Class PayslipManagement
             Dim objDbCommand As OleDbCommand
             Dim objDbCommand1 As OleDbCommand
             Dim objDbDataReader As OleDbDataReader
-            objDbCommand = New OleDbCommand("Insert into PaySlipDeductions( PaySlipRecordId, DeductionType, Amount, Remarks,IsTaxable ) values(" & objDeductableDetails.PaySlipRecordId & ",'" & Replace(objDeductableDetails.DeductionType, "'", "''") & "'," & CDbl(objDeductableDetails.Amount) & ",'" & Replace(objDeductableDetails.Remarks, "'", "''") & "'," & CInt(objDeductableDetails.IsTaxable) & ")")
+            objDbCommand = New OleDbCommand("Insert into PaySlipDeductions( PaySlipRecordId, DeductionType, Amount, Remarks,IsTaxable ) values(" & objDeductableDetails.PaySlipRecordId & ",'" & Replace(objDeductableDetails.DeductionType, "'", "''") & "'," & Str(Val(objDeductableDetails.Amount)) & ",'" & Replace(objDeductableDetails.Remarks, "'", "''") & "'," & CInt(objDeductableDetails.IsTaxable) & ")")
             MyExecuteNonQuery(objDbCommand)
 
             objDbCommand1 = New OleDbCommand("Select max(PaySlipDeductionId) From PaySlipDeductions")
@@ -203,7 +203,7 @@ Public Class PayslipManagement
         Try
             setupDB()
             Dim objDbCommand As OleDbCommand
-            objDbCommand = New OleDbCommand("Update PaySlipDeductions Set PaySlipRecordId=" & objDeductableDetails.PaySlipRecordId & ",DeductionType='" & Replace(objDeductableDetails.DeductionType, "'", "''") & "', Amount=" & CDbl(objDeductableDetails.Amount) & ",Remarks='" & Replace(objDeductableDetails.Remarks, "'", "''") & "' ,IsTaxable=" & CInt(objDeductableDetails.IsTaxable) & " where PaySlipDeductionId=  " & objDeductableDetails.PaySlipDeductionId & "")
+            objDbCommand = New OleDbCommand("Update PaySlipDeductions Set PaySlipRecordId=" & objDeductableDetails.PaySlipRecordId & ",DeductionType='" & Replace(objDeductableDetails.DeductionType, "'", "''") & "', Amount=" & Str(Val(objDeductableDetails.Amount)) & ",Remarks='" & Replace(objDeductableDetails.Remarks, "'", "''") & "' ,IsTaxable=" & CInt(objDeductableDetails.IsTaxable) & " where PaySlipDeductionId=  " & objDeductableDetails.PaySlipDeductionId & "")
             MyExecuteNonQuery(objDbCommand)
         Catch Ex As Exception
             objError.Message = Ex.Message
@@ -308,7 +308,7 @@ Public Class PayslipManagement
             Dim objOleDBCommand As OleDbCommand
             Dim objDbCommand1 As OleDbCommand
             Dim objOleDBDataReader As OleDbDataReader
-            objOleDBCommand = New OleDbCommand("Insert into PaySlipEarnings( PaySlipRecordId, EarningType, Amount,Remarks,IsTaxable ) values(" & objEarningsDetails.PaySlipRecordId & ",'" & Replace(objEarningsDetails.EarningType, "'", "''") & "'," & CDbl(objEarningsDetails.Amount) & ",'" & Replace(objEarningsDetails.Remarks, "'", "''") & "'," & CInt(objEarningsDetails.IsTaxable) & ")")
+            objOleDBCommand = New OleDbCommand("Insert into PaySlipEarnings( PaySlipRecordId, EarningType, Amount,Remarks,IsTaxable ) values(" & objEarningsDetails.PaySlipRecordId & ",'" & Replace(objEarningsDetails.EarningType, "'", "''") & "'," & Str(Val(objEarningsDetails.Amount)) & ",'" & Replace(objEarningsDetails.Remarks, "'", "''") & "'," & CInt(objEarningsDetails.IsTaxable) & ")")
             MyExecuteNonQuery(objOleDBCommand)
             objDbCommand1 = New OleDbCommand("Select max(PaySlipEarningId) From PaySlipEarnings")
             objOleDBDataReader = MyExecuteReader(objDbCommand1)
@@ -331,7 +331,7 @@ Public Class PayslipManagement
         Try
             setupDB()
             Dim objDbCommand As OleDbCommand
-            objDbCommand = New OleDbCommand("Update PaySlipEarnings Set PaySlipRecordId=" & objEarningsDetails.PaySlipRecordId & ",EarningType='" & Replace(objEarningsDetails.EarningType, "'", "''") & "', Amount=" & CDbl(objEarningsDetails.Amount) & ",Remarks='" & Replace(objEarningsDetails.Remarks, "'", "''") & "' ,IsTaxable=" & CInt(objEarningsDetails.IsTaxable) & " where PaySlipEarningId=  " & objEarningsDetails.PaySlipEarningId & "")
+            objDbCommand = New OleDbCommand("Update PaySlipEarnings Set PaySlipRecordId=" & objEarningsDetails.PaySlipRecordId & ",EarningType='" & Replace(objEarningsDetails.EarningType, "'", "''") & "', Amount=" & Str(Val(objEarningsDetails.Amount)) & ",Remarks='" & Replace(objEarningsDetails.Remarks, "'", "''") & "' ,IsTaxable=" & CInt(objEarningsDetails.IsTaxable) & " where PaySlipEarningId=  " & objEarningsDetails.PaySlipEarningId & "")
             MyExecuteNonQuery(objDbCommand)
         Catch Ex As Exception
             objError.Message = Ex.Message
