@@ -15,7 +15,7 @@ Public Class LoanManagement
             Dim command As OleDbCommand
             Dim commandGetMaxId As OleDbCommand
             Dim dr As OleDbDataReader
-            command = New OleDbCommand("Insert into LoanDetails(EmployeeId,LoanDate,LoanType, LoanAmount,InterestRate, TotalAmount , Remarks,IsSalaryAdvance) values(" & objLoan.EmployeeId & ",?,?," & CDbl(objLoan.LoanAmount) & " ," & CDbl(objLoan.InterestRate) & " ," & CDbl(objLoan.TotalAmount) & ",?," & CType(objLoan.IsSalaryAdvance, Integer) & ")")
+            command = New OleDbCommand("Insert into LoanDetails(EmployeeId,LoanDate,LoanType, LoanAmount,InterestRate, TotalAmount , Remarks,IsSalaryAdvance) values(" & objLoan.EmployeeId & ",?,?," & Str(Val(objLoan.LoanAmount)) & " ," & Str(Val(objLoan.InterestRate)) & " ," & Str(Val(objLoan.TotalAmount)) & ",?," & CType(objLoan.IsSalaryAdvance, Integer) & ")")
             command.Parameters.AddWithValue("@LoanDate", If(objLoan.LoanDate, ""))
             command.Parameters.AddWithValue("@LoanType", If(objLoan.LoanType, ""))
             command.Parameters.AddWithValue("@Remarks", If(objLoan.Remarks, ""))
@@ -41,7 +41,7 @@ Public Class LoanManagement
             setupDB()
             Dim command As OleDbCommand
 
-            command = New OleDbCommand("Update LoanDetails set EmployeeId=" & objLoan.EmployeeId & ",IsSalaryAdvance=" & CType(objLoan.IsSalaryAdvance, Integer) & ", LoanDate=?,LoanType=?,LoanAmount=" & CDbl(objLoan.LoanAmount) & ",InterestRate=" & CDbl(objLoan.InterestRate) & ",TotalAmount=" & CDbl(objLoan.TotalAmount) & " , Remarks=? where LoanId =" & objLoan.LoanId)
+            command = New OleDbCommand("Update LoanDetails set EmployeeId=" & objLoan.EmployeeId & ",IsSalaryAdvance=" & CType(objLoan.IsSalaryAdvance, Integer) & ", LoanDate=?,LoanType=?,LoanAmount=" & Str(Val(objLoan.LoanAmount)) & ",InterestRate=" & Str(Val(objLoan.InterestRate)) & ",TotalAmount=" & Str(Val(objLoan.TotalAmount)) & " , Remarks=? where LoanId =" & objLoan.LoanId)
             command.Parameters.AddWithValue("@LoanDate", If(objLoan.LoanDate, ""))
             command.Parameters.AddWithValue("@LoanType", If(objLoan.LoanType, ""))
             command.Parameters.AddWithValue("@Remarks", If(objLoan.Remarks, ""))
