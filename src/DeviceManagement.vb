@@ -239,6 +239,7 @@ Partial Public Class DeviceManagement
                 objOLEConnection.Close()
             End If
             objOLEConnection.Dispose()
+            objOLEConnection = Nothing
         End Try
     End Sub
 
@@ -370,6 +371,7 @@ Partial Public Class DeviceManagement
                 objOLEConnection.Close()
             End If
             objOLEConnection.Dispose()
+            objOLEConnection = Nothing
         End Try
     End Sub
     Public Shared Sub SaveEmployeeBio(ByVal EmployeeId As Integer, ByVal Password As String, ByVal Card As String, ByVal Group As Integer, ByVal arrFP As ArrayList, ByVal Face As String, ByVal BioVer As String, ByRef objErrorObj As ErrorObj, Optional ByVal FromSensorId As Integer = -1)

@@ -69,8 +69,11 @@ Namespace Global.System.Data.OleDb
             End If
         End Sub
 
+        ''' <summary>Closes, and clears the connection string as the real providers do, so a disposed
+        ''' connection cannot be opened again.</summary>
         Public Sub Dispose() Implements IDisposable.Dispose
             Close()
+            ConnectionString = ""
         End Sub
     End Class
 
