@@ -741,22 +741,22 @@ Public Class SalaryStructureManagement
                 End If
 
                 If objSalaryStructure.Basic <> "" Then
-                    objCommand.CommandText = "Update SalaryStructures set Basic=" & CDbl(objSalaryStructure.Basic) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
+                    objCommand.CommandText = "Update SalaryStructures set Basic=" & Str(CDbl(objSalaryStructure.Basic)) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
                     DatabaseConnection.MyExecuteNonQuery(objCommand)
                 End If
 
                 If objSalaryStructure.HRA <> "" Then
-                    objCommand.CommandText = "Update SalaryStructures set HRA=" & CDbl(objSalaryStructure.HRA) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
+                    objCommand.CommandText = "Update SalaryStructures set HRA=" & Str(CDbl(objSalaryStructure.HRA)) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
                     DatabaseConnection.MyExecuteNonQuery(objCommand)
                 End If
 
                 If objSalaryStructure.DA <> "" Then
-                    objCommand.CommandText = "Update SalaryStructures set DA=" & CDbl(objSalaryStructure.DA) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
+                    objCommand.CommandText = "Update SalaryStructures set DA=" & Str(CDbl(objSalaryStructure.DA)) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
                     DatabaseConnection.MyExecuteNonQuery(objCommand)
                 End If
 
                 If objSalaryStructure.Conveyance <> "" Then
-                    objCommand.CommandText = "Update SalaryStructures set Conveyance=" & CDbl(objSalaryStructure.Conveyance) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
+                    objCommand.CommandText = "Update SalaryStructures set Conveyance=" & Str(CDbl(objSalaryStructure.Conveyance)) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
                     DatabaseConnection.MyExecuteNonQuery(objCommand)
                 End If
 
@@ -779,42 +779,42 @@ Public Class SalaryStructureManagement
                 DatabaseConnection.MyExecuteNonQuery(objCommand)
 
                 If objSalaryStructure.ESIC <> "" Then
-                    objCommand.CommandText = "Update SalaryStructures set ESIC=" & CDbl(objSalaryStructure.ESIC) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
+                    objCommand.CommandText = "Update SalaryStructures set ESIC=" & Str(CDbl(objSalaryStructure.ESIC)) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
                     DatabaseConnection.MyExecuteNonQuery(objCommand)
                 End If
 
                 If objSalaryStructure.ESICEmployerContribution <> "" Then
-                    objCommand.CommandText = "Update SalaryStructures set ESICEmployerContribution=" & CDbl(objSalaryStructure.ESICEmployerContribution) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
+                    objCommand.CommandText = "Update SalaryStructures set ESICEmployerContribution=" & Str(CDbl(objSalaryStructure.ESICEmployerContribution)) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
                     DatabaseConnection.MyExecuteNonQuery(objCommand)
                 End If
 
                 If objSalaryStructure.LOPPerHour <> "" Then
-                    objCommand.CommandText = "Update SalaryStructures set LOP=" & CDbl(objSalaryStructure.LOPPerHour) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
+                    objCommand.CommandText = "Update SalaryStructures set LOP=" & Str(CDbl(objSalaryStructure.LOPPerHour)) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
                     DatabaseConnection.MyExecuteNonQuery(objCommand)
                 End If
 
                 If objSalaryStructure.OTPerHour <> "" Then
-                    objCommand.CommandText = "Update SalaryStructures set OTPerHour=" & CDbl(objSalaryStructure.OTPerHour) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
+                    objCommand.CommandText = "Update SalaryStructures set OTPerHour=" & Str(CDbl(objSalaryStructure.OTPerHour)) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
                     DatabaseConnection.MyExecuteNonQuery(objCommand)
                 End If
 
                 If objSalaryStructure.PF <> "" Then
-                    objCommand.CommandText = "Update SalaryStructures set PF=" & CDbl(objSalaryStructure.PF) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
+                    objCommand.CommandText = "Update SalaryStructures set PF=" & Str(CDbl(objSalaryStructure.PF)) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
                     DatabaseConnection.MyExecuteNonQuery(objCommand)
                 End If
 
                 If objSalaryStructure.PFEmployerContribution <> "" Then
-                    objCommand.CommandText = "Update SalaryStructures set PFEmployerContribution=" & CDbl(objSalaryStructure.PFEmployerContribution) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
+                    objCommand.CommandText = "Update SalaryStructures set PFEmployerContribution=" & Str(CDbl(objSalaryStructure.PFEmployerContribution)) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
                     DatabaseConnection.MyExecuteNonQuery(objCommand)
                 End If
 
                 If objSalaryStructure.PT <> "" Then
-                    objCommand.CommandText = "Update SalaryStructures set PT=" & CDbl(objSalaryStructure.PT) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
+                    objCommand.CommandText = "Update SalaryStructures set PT=" & Str(CDbl(objSalaryStructure.PT)) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
                     DatabaseConnection.MyExecuteNonQuery(objCommand)
                 End If
 
                 If objSalaryStructure.TDS <> "" Then
-                    objCommand.CommandText = "Update SalaryStructures set TDS=" & CDbl(objSalaryStructure.TDS) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
+                    objCommand.CommandText = "Update SalaryStructures set TDS=" & Str(CDbl(objSalaryStructure.TDS)) & " where SalaryStructureId=" & objSalaryStructure.SalaryStructureId & ""
                     DatabaseConnection.MyExecuteNonQuery(objCommand)
                 End If
             Else

@@ -83,9 +83,10 @@ Public Class PayrollTests
         Dim p As PaySlip = Payslip("E001")
         p.Basic = "10000.5"
         p.AbsentDays = "1.5"
+        p.TDS = "12,5"
         Dim objBonus As New EarningDetails With {.EarningType = "Bonus", .Amount = "250.5"}
         Dim objLoan As New DeductableDetails With {.DeductionType = "Loan", .Amount = "100.25"}
-        Dim Sql As String = "select p.Basic, p.AbsentDays, e.Amount, d.Amount from PayslipRecords p join PaySlipEarnings e on e.PaySlipRecordId=p.PaySlipRecordId join PaySlipDeductions d on d.PaySlipRecordId=p.PaySlipRecordId"
+        Dim Sql As String = "select p.Basic, p.AbsentDays, p.TDS, e.Amount, d.Amount from PayslipRecords p join PaySlipEarnings e on e.PaySlipRecordId=p.PaySlipRecordId join PaySlipDeductions d on d.PaySlipRecordId=p.PaySlipRecordId"
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
         Try
             AddPayslip(p, E)
@@ -93,14 +94,14 @@ Public Class PayrollTests
             AddPaySlipEarning(objBonus, E)
             objLoan.PaySlipRecordId = p.PaySlipRecordId
             AddPaySlipDeductable(objLoan, E)
-            Assert.Equal({10000.5, 1.5, 250.5, 100.25}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
+            Assert.Equal({10000.5, 1.5, 12.5, 250.5, 100.25}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
             p.AbsentDays = "2.5"
             UpdatePayslip(p, E)
             objBonus.Amount = "275.75"
             UpdatePaySlipEarnings(objBonus, E)
             objLoan.Amount = "90.5"
             UpdatePaySlipDeductable(objLoan, E)
-            Assert.Equal({10000.5, 2.5, 275.75, 90.5}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
+            Assert.Equal({10000.5, 2.5, 12.5, 275.75, 90.5}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = Culture
         End Try
