@@ -394,7 +394,7 @@ Partial Public Class DeviceManagement
                 End Try
 
                 If Not oParallelDatabaseDetails.IsParallelDatabaseDowload = 0 Then
-                    DeviceManagement.UploadLogsToParallelDatabase(oDeviceLogs, oParallelDatabaseDetails)
+                    DeviceManagement.UploadLogsToParallelDatabase(oDeviceLogs, oParallelDatabaseDetails, objErrorObj)
                 End If
             Next
         Catch ex As Exception

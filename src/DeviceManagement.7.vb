@@ -20,14 +20,13 @@ Partial Public Class DeviceManagement
 
 
     ''' <summary>
-    ''' Copies one punch into the external database described by oParallelDatabaseDetails. Any
-    ''' exception, including a bad configuration or non-numeric codes, is swallowed by the empty
-    ''' Catch, so the punch is skipped without notice.
+    ''' Copies one punch into the external database described by oParallelDatabaseDetails. A
+    ''' failure, including a bad configuration or non-numeric codes, skips the punch and is reported
+    ''' in objErrorObj.
     ''' </summary>
-    Private Shared Sub UploadLogsToParallelDatabase(ByVal objDeviceLogs As DeviceLogs, ByVal oParallelDatabaseDetails As ParallelDatabaseDetails)
+    Private Shared Sub UploadLogsToParallelDatabase(ByVal objDeviceLogs As DeviceLogs, ByVal oParallelDatabaseDetails As ParallelDatabaseDetails, ByRef objErrorObj As Common.ErrorObj)
         Dim strQuery As String = ""
         Dim strCheckQuery As String
-        Dim objErrorObj As Common.ErrorObj
 
         Dim strConnectionPropterty, strProvider, strServerPath As String
         Dim val As Object
@@ -213,6 +212,7 @@ Partial Public Class DeviceManagement
                 End If
 
             Catch ex As Exception
+                objErrorObj.Message = ex.Message
             End Try
         End With
     End Sub

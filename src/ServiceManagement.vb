@@ -778,7 +778,7 @@ Public Class ServiceManagement
                     ' This runs whatever the insert's outcome, so duplicates are also offered to
                     ' the parallel database.
                     If oParallelDatabaseDetails.IsParallelDatabaseDowload Then
-                        UploadLogsToParallelDatabase(myDeviceLogs, oParallelDatabaseDetails)
+                        UploadLogsToParallelDatabase(myDeviceLogs, oParallelDatabaseDetails, objErrorObj)
                     End If
                 End If
             Next
@@ -877,10 +877,9 @@ Public Class ServiceManagement
     ''' <summary>
     ''' Builds an insert for the configured second table. Column and value lists are added under the
     ''' same conditions so their positions line up, and a change to one list must be mirrored in the
-    ''' other. All exceptions are swallowed and objError is never read afterwards, so failures here
-    ''' never reach the caller.
+    ''' other. A failure skips the log and is reported in objError.
     ''' </summary>
-    Private Shared Sub UploadLogsToParallelDatabase(ByVal objDeviceLogs As DeviceLogs, ByVal oParallelDatabaseDetails As ParallelDatabaseDetails)
+    Private Shared Sub UploadLogsToParallelDatabase(ByVal objDeviceLogs As DeviceLogs, ByVal oParallelDatabaseDetails As ParallelDatabaseDetails, ByRef objError As ErrorObj)
         Dim SQLString As String = ""
         ' A nine-character code loses its first character, so 012345678 becomes 12345678.
         If objDeviceLogs.DeviceEmpCode.Length = 9 Then
@@ -894,7 +893,7 @@ Public Class ServiceManagement
             Try
                 SQLString = "Insert Into " & .TableName & "("
                 Dim strValueCheck As String = "Select 1 from " & .TableName
-                Dim objError As New ErrorObj
+                objError = New ErrorObj
                 If .EmployeeCode <> "" Then
                     SQLString &= .EmployeeCode & ","
                     strValueCheck &= " where " & .EmployeeCode & "=" & objDeviceLogs.DeviceEmpCode
@@ -970,6 +969,7 @@ Public Class ServiceManagement
                     DeviceManagement.AddDeviceLogsToParallelDatabase(SQLString, strValueCheck, ConnectionString, objError)
                 End If
             Catch ex As Exception
+                objError.Message = ex.Message
             End Try
         End With
 

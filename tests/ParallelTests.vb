@@ -152,12 +152,17 @@ Public Class ParallelTests
         DM.AddDeviceLogsToParallelDatabase(Insert, Check, "Provider=OraOLEDB.Oracle;User ID= a;password= b;Data Source= (DESCRIPTION=)", E)
         Assert.Equal("The 'OraOLEDB.Oracle' provider is not registered on the local machine.", E.Message)
 
-        ' Pushed with Oracle settings, the punch is stored and the copy that cannot run is passed over.
+        ' Pushed with Oracle settings, the punch is stored and the copy that cannot run is reported.
         Dim Gate As Integer = DeviceTests.NewDevice("MG", "inout")
         Dim objOracle As ParallelDatabaseDetails = Settings("Oracle")
         DM.UpdateParallelDatabaseDetails(objOracle, E)
         Dim Dirty As Boolean, Data As String = "101" & vbTab & "2024-03-05 09:00:00" & vbTab & "0" & vbLf
+        Const NoOracle As String = "The 'OraOLEDB.Oracle' provider is not registered on the local machine."
         ServiceManagement.AddDeviceLogsForWebMonthwise(Gate, Data, Dirty, E, objOracle, Source)
-        Assert.Equal({"", "True", "101"}, {E.Message & "", CStr(Dirty), CStr(TestDatabase.Query(FileName, "select UserId from DeviceLogs_3_2024").Rows(0)(0))})
+        Assert.Equal({NoOracle, "True", "101"}, {E.Message & "", CStr(Dirty), CStr(TestDatabase.Query(FileName, "select UserId from DeviceLogs_3_2024").Rows(0)(0))})
+        DM.AddDeviceLogsForWebMonthwise(Gate, "102" & vbTab & "2024-03-05 09:00:00" & vbTab & "0" & vbLf, Dirty, E, objOracle)
+        Assert.Equal({NoOracle, "True"}, {E.Message & "", CStr(Dirty)})
+        DM.AddDeviceLogsForWebMonthwise(Gate, "A7" & vbTab & "2024-03-05 09:00:00" & vbTab & "0" & vbLf, Dirty, E, objOracle)
+        Assert.Equal({"Value is not numeric.", "3"}, {E.Message & "", CStr(TestDatabase.Query(FileName, "select count(*) from DeviceLogs_3_2024").Rows(0)(0))})
     End Sub
 End Class
