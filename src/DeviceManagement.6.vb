@@ -168,12 +168,12 @@ Partial Public Class DeviceManagement
                     oOleDbCommandDelete = New OleDbCommand("delete  from DeviceLogs where DeviceLogId=" & dr.Item("DeviceLogId"))
                     oOleDbCommandDelete.CommandType = CommandType.Text
                     oOleDbCommandDelete.Connection = oOleDbConnection
-                    oOleDbCommand.Dispose()
-                    dr.Close()
                     oOleDbCommandDelete.CommandText = RefineQueryForWeb(oOleDbCommandDelete.CommandText, oOleDbConnection)
                     oOleDbCommandDelete.ExecuteNonQuery()
                     oOleDbCommandDelete.Dispose()
                 End While
+                oOleDbCommand.Dispose()
+                dr.Close()
                 Dim oOleDbCommand2 As OleDbCommand
                 oOleDbCommand2 = New OleDbCommand("Update Devices set LastLogDownloadDate='" & objDeviceLogs.LogDateInString & "'  where DeviceId= " & objDeviceLogs.DeviceId & "")
                 oOleDbCommand2.CommandType = CommandType.Text
@@ -389,7 +389,7 @@ Partial Public Class DeviceManagement
                     Else
                         objErrorObj = New ErrorObj
                         objErrorObj.Message = "AddDeviceLogsToDB Web: " + ex.Message
-                        Exit Sub
+                        Exit For
                     End If
                 End Try
 

@@ -51,11 +51,11 @@ Partial Public Class DeviceManagement
                 If .EmployeeCode <> "" Then
 
                     strQuery = strQuery & .EmployeeCode & ","
-                    ' The check query gets its " where " only here. The later " and " clauses
-                    ' assume this one was added, so EmployeeCode must be configured whenever a
-                    ' date or time column is.
+                    ' The check query gets its " where " here, or below when no EmployeeCode is
+                    ' configured, so the later " and " clauses always follow one.
                     strCheckQuery = strCheckQuery & " where " & .EmployeeCode & "=" & ToNumericLiteral(objDeviceLogs.DeviceEmpCode)
                 End If
+                If .EmployeeCode = "" Then strCheckQuery = strCheckQuery & " where 1=1"
 
                 If .LogDateTime <> "" Then
 

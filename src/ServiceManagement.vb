@@ -771,7 +771,7 @@ Public Class ServiceManagement
                             ' inserted stay in the table.
                             objErrorObj = New ErrorObj
                             objErrorObj.Message = "AddDeviceLogsToDB Web: " & Ex.Message
-                            Exit Sub
+                            Exit For
                         End If
                     End Try
 
@@ -898,6 +898,7 @@ Public Class ServiceManagement
                     SQLString &= .EmployeeCode & ","
                     strValueCheck &= " where " & .EmployeeCode & "=" & objDeviceLogs.DeviceEmpCode
                 End If
+                If .EmployeeCode = "" Then strValueCheck &= " where 1=1"
                 If .LogDateTime <> "" Then
                     SQLString &= .LogDateTime & ","
                     strValueCheck &= " and " & .LogDateTime & "='" & CDate(objDeviceLogs.LogDateInString).ToString(.LogDateTimeFormat) & "'"
