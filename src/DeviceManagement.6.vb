@@ -12,7 +12,7 @@ Partial Public Class DeviceManagement
         Return Convert.ToString(value)
     End Function
     Public Shared Sub SaveEmployeeBioForWeb(ByVal EmployeeId As Integer, ByVal EmployeeName As String, ByVal Password As String, ByVal Card As String, ByVal Group As Integer, ByVal arrFP As ArrayList, ByVal Face As String, ByVal BioVer As String, ByRef objErrorObj As ErrorObj, Optional ByVal FromSensorId As Integer = -1)
-        Dim oOleDbConnection As OleDbConnection
+        Dim oOleDbConnection As New OleDbConnection
         Try
             setupDB1(oOleDbConnection)
             oOleDbConnection.Open()
@@ -107,7 +107,7 @@ Partial Public Class DeviceManagement
     End Sub
 
     Public Shared Sub AddDeviceLogsForWeb(ByVal objDeviceLogs As DeviceLogs, ByRef objError As ErrorObj)
-        Dim oOleDbConnection As OleDbConnection
+        Dim oOleDbConnection As New OleDbConnection
         Dim InOutIO As String
         Try
             setupDB1(oOleDbConnection)
@@ -206,7 +206,7 @@ Partial Public Class DeviceManagement
         Dim sArray() As String
         Dim i As Integer
         Dim oDeviceLogs As DeviceLogs
-        Dim oOleDbConnection As OleDbConnection
+        Dim oOleDbConnection As New OleDbConnection
 
         Dim nMonth As Integer = 0
         Dim nYear As Integer = 0

@@ -243,7 +243,7 @@ Partial Public Class DeviceManagement
         EmployeeId = 0
         objError = New Common.ErrorObj()
         objError.Message = ""
-        Dim objCon As OleDbConnection
+        Dim objCon As New OleDbConnection
         Try
 
 
@@ -396,7 +396,7 @@ Partial Public Class DeviceManagement
     ''' </summary>
     Public Shared Sub AddDeviceOperationLogs(ByVal DeviceOperationLogCode As Integer, ByVal DeviceOperationLogExecutedOn As String, _
                                   ByVal SerialNumber As String, ByRef objError As Common.ErrorObj)
-        Dim objCon As OleDbConnection
+        Dim objCon As New OleDbConnection
 
 
         Try
@@ -447,7 +447,7 @@ Partial Public Class DeviceManagement
     ''' objError must not be Nothing, since Message is set before the Try.
     ''' </summary>
     Public Shared Sub GetParallelDatabaseDetailsForWeb(ByRef objParallelDatabaseDetails As ParallelDatabaseDetails, ByRef objError As Common.ErrorObj)
-        Dim objCon As OleDbConnection
+        Dim objCon As New OleDbConnection
         objError.Message = ""
 
         Try
@@ -513,7 +513,7 @@ Partial Public Class DeviceManagement
     ''' </summary>
     Public Shared Sub UpdateDeviceTransactionStampBySerialNumber(ByVal SerialNumber As String, ByRef TransactionStamp As String, ByRef objErrorObj As Common.ErrorObj)
 
-        Dim objCon As OleDbConnection
+        Dim objCon As New OleDbConnection
         Try
 
 
@@ -547,7 +547,7 @@ Partial Public Class DeviceManagement
     ''' </summary>
     Public Shared Sub UpdateDeviceLastPingBySerialNumber(ByVal SerialNumber As String, ByRef LastPing As String, ByRef objErrorObj As Common.ErrorObj)
 
-        Dim objCon As OleDbConnection
+        Dim objCon As New OleDbConnection
         Try
 
 
@@ -580,7 +580,7 @@ Partial Public Class DeviceManagement
     ''' any of the three columns makes CStr throw.
     ''' </summary>
     Public Shared Sub GetDeviceTransactionStampAndOpStampAndTimeZoneBySerialNumber(ByVal SerialNumber As String, ByRef TransactionStamp As String, ByRef TimeZone As String, ByRef OpStamp As String, ByRef objError As Common.ErrorObj)
-        Dim objCon As OleDbConnection
+        Dim objCon As New OleDbConnection
 
         Try
 

@@ -139,5 +139,10 @@ Public Class DeviceTests
         Assert.Equal({"", "1", "103", "2"}, {E.Message, CStr(objView.Count), objView(0)("UserId"), CStr(objPage.Count)})
         DM.GetDeviceLogList(objView, "Mar", "2024", "0", E, "10")
         Assert.Equal("Invalid month or year.", E.Message)
+
+        ' Without a settings file the failure is reported, not thrown from the Catch.
+        IO.File.Delete(IO.Path.Combine(TestDatabase.Folder, "DatabaseSettings.txt"))
+        DM.AddDeviceLogsForWebMonthwise(Main, Lines("106,2024-03-06 11:00:00,0;"), Dirty, E, objParallel)
+        Assert.StartsWith("AddDeviceLogsToDB Web: Could not find file", E.Message)
     End Sub
 End Class

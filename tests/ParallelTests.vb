@@ -123,6 +123,11 @@ Public Class ParallelTests
         Assert.Equal({"Please Select Database Type.", "Please Enter Server Name.", "Please Enter Database Name.", "", "Please Enter ReservedField1 Name.", ""},
             {Check("My Sql", Sub(p) p.DatabaseType = " "), Check("My Sql", Sub(p) p.ServerName = ""), Check("My Sql", Sub(p) p.DatabaseName = ""),
              Check("Oracle", Sub(p) p.DatabaseName = ""), Check("My Sql", Sub(p) p.ReservedField1 = ""), DM.ValidateParallelDatabaseDetails(New ParallelDatabaseDetails)})
+
+        ' Without a settings file the failure is reported, not thrown from Finally.
+        File.Delete(Source)
+        DM.GetParallelDatabaseDetailsForWeb(objWeb, E)
+        Assert.StartsWith("Could not find file", E.Message)
     End Sub
 
     <Fact>
