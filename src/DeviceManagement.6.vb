@@ -12,7 +12,7 @@ Partial Public Class DeviceManagement
         Return Convert.ToString(value)
     End Function
     Public Shared Sub SaveEmployeeBioForWeb(ByVal EmployeeId As Integer, ByVal EmployeeName As String, ByVal Password As String, ByVal Card As String, ByVal Group As Integer, ByVal arrFP As ArrayList, ByVal Face As String, ByVal BioVer As String, ByRef objErrorObj As ErrorObj, Optional ByVal FromSensorId As Integer = -1)
-        Dim oOleDbConnection As OleDbConnection
+        Dim oOleDbConnection As New OleDbConnection
         Try
             setupDB1(oOleDbConnection)
             oOleDbConnection.Open()
@@ -107,7 +107,7 @@ Partial Public Class DeviceManagement
     End Sub
 
     Public Shared Sub AddDeviceLogsForWeb(ByVal objDeviceLogs As DeviceLogs, ByRef objError As ErrorObj)
-        Dim oOleDbConnection As OleDbConnection
+        Dim oOleDbConnection As New OleDbConnection
         Dim InOutIO As String
         Try
             setupDB1(oOleDbConnection)
@@ -168,12 +168,12 @@ Partial Public Class DeviceManagement
                     oOleDbCommandDelete = New OleDbCommand("delete  from DeviceLogs where DeviceLogId=" & dr.Item("DeviceLogId"))
                     oOleDbCommandDelete.CommandType = CommandType.Text
                     oOleDbCommandDelete.Connection = oOleDbConnection
-                    oOleDbCommand.Dispose()
-                    dr.Close()
                     oOleDbCommandDelete.CommandText = RefineQueryForWeb(oOleDbCommandDelete.CommandText, oOleDbConnection)
                     oOleDbCommandDelete.ExecuteNonQuery()
                     oOleDbCommandDelete.Dispose()
                 End While
+                oOleDbCommand.Dispose()
+                dr.Close()
                 Dim oOleDbCommand2 As OleDbCommand
                 oOleDbCommand2 = New OleDbCommand("Update Devices set LastLogDownloadDate='" & objDeviceLogs.LogDateInString & "'  where DeviceId= " & objDeviceLogs.DeviceId & "")
                 oOleDbCommand2.CommandType = CommandType.Text
@@ -206,7 +206,7 @@ Partial Public Class DeviceManagement
         Dim sArray() As String
         Dim i As Integer
         Dim oDeviceLogs As DeviceLogs
-        Dim oOleDbConnection As OleDbConnection
+        Dim oOleDbConnection As New OleDbConnection
 
         Dim nMonth As Integer = 0
         Dim nYear As Integer = 0
@@ -389,12 +389,12 @@ Partial Public Class DeviceManagement
                     Else
                         objErrorObj = New ErrorObj
                         objErrorObj.Message = "AddDeviceLogsToDB Web: " + ex.Message
-                        Exit Sub
+                        Exit For
                     End If
                 End Try
 
                 If Not oParallelDatabaseDetails.IsParallelDatabaseDowload = 0 Then
-                    DeviceManagement.UploadLogsToParallelDatabase(oDeviceLogs, oParallelDatabaseDetails)
+                    DeviceManagement.UploadLogsToParallelDatabase(oDeviceLogs, oParallelDatabaseDetails, objErrorObj)
                 End If
             Next
         Catch ex As Exception

@@ -20,14 +20,13 @@ Partial Public Class DeviceManagement
 
 
     ''' <summary>
-    ''' Copies one punch into the external database described by oParallelDatabaseDetails. Any
-    ''' exception, including a bad configuration or non-numeric codes, is swallowed by the empty
-    ''' Catch, so the punch is skipped without notice.
+    ''' Copies one punch into the external database described by oParallelDatabaseDetails. A
+    ''' failure, including a bad configuration or non-numeric codes, skips the punch and is reported
+    ''' in objErrorObj.
     ''' </summary>
-    Private Shared Sub UploadLogsToParallelDatabase(ByVal objDeviceLogs As DeviceLogs, ByVal oParallelDatabaseDetails As ParallelDatabaseDetails)
+    Private Shared Sub UploadLogsToParallelDatabase(ByVal objDeviceLogs As DeviceLogs, ByVal oParallelDatabaseDetails As ParallelDatabaseDetails, ByRef objErrorObj As Common.ErrorObj)
         Dim strQuery As String = ""
         Dim strCheckQuery As String
-        Dim objErrorObj As Common.ErrorObj
 
         Dim strConnectionPropterty, strProvider, strServerPath As String
         Dim val As Object
@@ -52,11 +51,11 @@ Partial Public Class DeviceManagement
                 If .EmployeeCode <> "" Then
 
                     strQuery = strQuery & .EmployeeCode & ","
-                    ' The check query gets its " where " only here. The later " and " clauses
-                    ' assume this one was added, so EmployeeCode must be configured whenever a
-                    ' date or time column is.
+                    ' The check query gets its " where " here, or below when no EmployeeCode is
+                    ' configured, so the later " and " clauses always follow one.
                     strCheckQuery = strCheckQuery & " where " & .EmployeeCode & "=" & ToNumericLiteral(objDeviceLogs.DeviceEmpCode)
                 End If
+                If .EmployeeCode = "" Then strCheckQuery = strCheckQuery & " where 1=1"
 
                 If .LogDateTime <> "" Then
 
@@ -213,6 +212,7 @@ Partial Public Class DeviceManagement
                 End If
 
             Catch ex As Exception
+                objErrorObj.Message = ex.Message
             End Try
         End With
     End Sub
@@ -243,7 +243,7 @@ Partial Public Class DeviceManagement
         EmployeeId = 0
         objError = New Common.ErrorObj()
         objError.Message = ""
-        Dim objCon As OleDbConnection
+        Dim objCon As New OleDbConnection
         Try
 
 
@@ -396,7 +396,7 @@ Partial Public Class DeviceManagement
     ''' </summary>
     Public Shared Sub AddDeviceOperationLogs(ByVal DeviceOperationLogCode As Integer, ByVal DeviceOperationLogExecutedOn As String, _
                                   ByVal SerialNumber As String, ByRef objError As Common.ErrorObj)
-        Dim objCon As OleDbConnection
+        Dim objCon As New OleDbConnection
 
 
         Try
@@ -447,7 +447,7 @@ Partial Public Class DeviceManagement
     ''' objError must not be Nothing, since Message is set before the Try.
     ''' </summary>
     Public Shared Sub GetParallelDatabaseDetailsForWeb(ByRef objParallelDatabaseDetails As ParallelDatabaseDetails, ByRef objError As Common.ErrorObj)
-        Dim objCon As OleDbConnection
+        Dim objCon As New OleDbConnection
         objError.Message = ""
 
         Try
@@ -513,7 +513,7 @@ Partial Public Class DeviceManagement
     ''' </summary>
     Public Shared Sub UpdateDeviceTransactionStampBySerialNumber(ByVal SerialNumber As String, ByRef TransactionStamp As String, ByRef objErrorObj As Common.ErrorObj)
 
-        Dim objCon As OleDbConnection
+        Dim objCon As New OleDbConnection
         Try
 
 
@@ -547,7 +547,7 @@ Partial Public Class DeviceManagement
     ''' </summary>
     Public Shared Sub UpdateDeviceLastPingBySerialNumber(ByVal SerialNumber As String, ByRef LastPing As String, ByRef objErrorObj As Common.ErrorObj)
 
-        Dim objCon As OleDbConnection
+        Dim objCon As New OleDbConnection
         Try
 
 
@@ -580,7 +580,7 @@ Partial Public Class DeviceManagement
     ''' any of the three columns makes CStr throw.
     ''' </summary>
     Public Shared Sub GetDeviceTransactionStampAndOpStampAndTimeZoneBySerialNumber(ByVal SerialNumber As String, ByRef TransactionStamp As String, ByRef TimeZone As String, ByRef OpStamp As String, ByRef objError As Common.ErrorObj)
-        Dim objCon As OleDbConnection
+        Dim objCon As New OleDbConnection
 
         Try
 
