@@ -79,7 +79,6 @@ Public Class PayrollTests
     <Fact>
     Public Sub PayslipAmountsKeepTheirFractionsUnderACommaCulture()
         Dim FileName As String = TestDatabase.Fresh()
-        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         Dim p As PaySlip = Payslip("E001")
         p.Basic = "10000.5"
         p.AbsentDays = "1.5"
@@ -87,24 +86,22 @@ Public Class PayrollTests
         Dim objBonus As New EarningDetails With {.EarningType = "Bonus", .Amount = "250.5"}
         Dim objLoan As New DeductableDetails With {.DeductionType = "Loan", .Amount = "100.25"}
         Dim Sql As String = "select p.Basic, p.AbsentDays, p.TDS, e.Amount, d.Amount from PayslipRecords p join PaySlipEarnings e on e.PaySlipRecordId=p.PaySlipRecordId join PaySlipDeductions d on d.PaySlipRecordId=p.PaySlipRecordId"
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-        Try
-            AddPayslip(p, E)
-            objBonus.PaySlipRecordId = p.PaySlipRecordId
-            AddPaySlipEarning(objBonus, E)
-            objLoan.PaySlipRecordId = p.PaySlipRecordId
-            AddPaySlipDeductable(objLoan, E)
-            Assert.Equal({10000.5, 1.5, 12.5, 250.5, 100.25}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
-            p.AbsentDays = "2.5"
-            UpdatePayslip(p, E)
-            objBonus.Amount = "275.75"
-            UpdatePaySlipEarnings(objBonus, E)
-            objLoan.Amount = "90.5"
-            UpdatePaySlipDeductable(objLoan, E)
-            Assert.Equal({10000.5, 2.5, 12.5, 275.75, 90.5}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = Culture
-        End Try
+        UnderGermanCulture(
+            Sub()
+                AddPayslip(p, E)
+                objBonus.PaySlipRecordId = p.PaySlipRecordId
+                AddPaySlipEarning(objBonus, E)
+                objLoan.PaySlipRecordId = p.PaySlipRecordId
+                AddPaySlipDeductable(objLoan, E)
+                Assert.Equal({10000.5, 1.5, 12.5, 250.5, 100.25}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
+                p.AbsentDays = "2.5"
+                UpdatePayslip(p, E)
+                objBonus.Amount = "275.75"
+                UpdatePaySlipEarnings(objBonus, E)
+                objLoan.Amount = "90.5"
+                UpdatePaySlipDeductable(objLoan, E)
+                Assert.Equal({10000.5, 2.5, 12.5, 275.75, 90.5}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
+            End Sub)
     End Sub
 
     <Fact>
@@ -158,24 +155,21 @@ Public Class PayrollTests
     <Fact>
     Public Sub LoanAmountsKeepTheirFractionsUnderACommaCulture()
         Dim FileName As String = TestDatabase.Fresh()
-        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         Dim l As New Loan With {.EmployeeId = PayrollEmployee("E001"), .LoanDate = "2024-04-01", .LoanType = "Personal", .LoanAmount = "1000.5", .InterestRate = "2.5", .TotalAmount = "1025.5"}
         Dim r As New LoanRepayment With {.RepaymentMonth = "5", .RepaymentYear = "2024", .TotalAmount = "87.5"}
         Dim Sql As String = "select l.LoanAmount, l.InterestRate, l.TotalAmount, r.TotalAmount as Repaid from LoanDetails l join LoanRepayments r on r.LoanId=l.LoanId"
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-        Try
-            AddLoan(l, E)
-            r.LoanId = l.LoanId
-            AddLoanRepayment(r, E)
-            Assert.Equal({1000.5, 2.5, 1025.5, 87.5}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
-            l.TotalAmount = "1030.25"
-            UpdateLoan(l, E)
-            r.TotalAmount = "90.75"
-            UpdateLoanRepayment(r, E)
-            Assert.Equal({1000.5, 2.5, 1030.25, 90.75}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = Culture
-        End Try
+        UnderGermanCulture(
+            Sub()
+                AddLoan(l, E)
+                r.LoanId = l.LoanId
+                AddLoanRepayment(r, E)
+                Assert.Equal({1000.5, 2.5, 1025.5, 87.5}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
+                l.TotalAmount = "1030.25"
+                UpdateLoan(l, E)
+                r.TotalAmount = "90.75"
+                UpdateLoanRepayment(r, E)
+                Assert.Equal({1000.5, 2.5, 1030.25, 90.75}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
+            End Sub)
     End Sub
 
     <Fact>

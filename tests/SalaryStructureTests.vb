@@ -63,30 +63,27 @@ Public Class SalaryStructureTests
     <Fact>
     Public Sub AmountsKeepTheirFractionsUnderACommaCulture()
         Dim FileName As String = TestDatabase.Fresh()
-        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         Dim s As SalaryStructure = Salary(PayrollEmployee("E001"), "2024-04-01")
         s.Basic = "10000.5"
         Dim objBonus As New EarningDetails With {.EarningType = "Bonus", .Amount = "250.5"}
         Dim objLoan As New DeductableDetails With {.DeductionType = "Loan", .Amount = "100.25"}
         Dim Sql As String = "select s.Basic, s.OTPerHour, e.Amount, d.Amount from SalaryStructures s join SalaryStructureEarnings e on e.SalaryStructureId=s.SalaryStructureId join SalaryStructureDeductions d on d.SalaryStructureId=s.SalaryStructureId"
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-        Try
-            AddSalaryStructure(s, E)
-            objBonus.SalaryStructureId = s.SalaryStructureId
-            AddSalaryEarning(objBonus, E)
-            objLoan.SalaryStructureId = s.SalaryStructureId
-            AddSalaryDeductable(objLoan, E)
-            Assert.Equal({10000.5, 50.0, 250.5, 100.25}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
-            s.OTPerHour = "52.5"
-            UpdateSalaryStructure(s, E)
-            objBonus.Amount = "275.75"
-            UpdateSalaryEarnings(objBonus, E)
-            objLoan.Amount = "90.5"
-            UpdateSalaryDeductable(objLoan, E)
-            Assert.Equal({10000.5, 52.5, 275.75, 90.5}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = Culture
-        End Try
+        UnderGermanCulture(
+            Sub()
+                AddSalaryStructure(s, E)
+                objBonus.SalaryStructureId = s.SalaryStructureId
+                AddSalaryEarning(objBonus, E)
+                objLoan.SalaryStructureId = s.SalaryStructureId
+                AddSalaryDeductable(objLoan, E)
+                Assert.Equal({10000.5, 50.0, 250.5, 100.25}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
+                s.OTPerHour = "52.5"
+                UpdateSalaryStructure(s, E)
+                objBonus.Amount = "275.75"
+                UpdateSalaryEarnings(objBonus, E)
+                objLoan.Amount = "90.5"
+                UpdateSalaryDeductable(objLoan, E)
+                Assert.Equal({10000.5, 52.5, 275.75, 90.5}, TestDatabase.Query(FileName, Sql).Rows(0).ItemArray)
+            End Sub)
     End Sub
 
     <Fact>

@@ -95,16 +95,13 @@ Public Class ShiftTests
     Public Sub ASecondExtraHourRecordOnTheSameDateIsRefusedUnderAnyCulture()
         EntriesTests.TwoEmployees()
         Dim objError As New ErrorObj With {.Message = ""}
-        Dim objCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-        Try
-            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-            For Each Answer As String In {"", "Multi shift already exists on that date for Employee"}
-                ExtraHourShiftManagement.AddExtraHourshiftManagement(New ExtraHourshift With {.EmployeeId = "1", .EmployeeName = "Asha", .OnBehalfEmployeeId = "2", .OnBehalfEmployeeName = "Ravi", .MultiShiftdate = "2024-01-20", .Remarks = ""}, New MasterSettings, objError)
-                Assert.Equal(Answer, objError.Message)
-            Next
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = objCulture
-        End Try
+        UnderGermanCulture(
+            Sub()
+                For Each Answer As String In {"", "Multi shift already exists on that date for Employee"}
+                    ExtraHourShiftManagement.AddExtraHourshiftManagement(New ExtraHourshift With {.EmployeeId = "1", .EmployeeName = "Asha", .OnBehalfEmployeeId = "2", .OnBehalfEmployeeName = "Ravi", .MultiShiftdate = "2024-01-20", .Remarks = ""}, New MasterSettings, objError)
+                    Assert.Equal(Answer, objError.Message)
+                Next
+            End Sub)
     End Sub
 
     <Fact>

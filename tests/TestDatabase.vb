@@ -41,6 +41,18 @@ Public Module TestDatabase
         Return FileName
     End Function
 
+    ''' <summary>Runs the calls under German settings (comma decimals, dots in dates), then puts the
+    ''' culture back.</summary>
+    Public Sub UnderGermanCulture(ByVal Calls As Action)
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Calls()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
+    End Sub
+
     ''' <summary>Runs one query on the file directly, to see a row the library wrote.</summary>
     Public Function Query(ByVal FileName As String, ByVal Sql As String) As DataTable
         Using objConnection As New SqliteConnection("Data Source=" & FileName & ";Version=3")
