@@ -1,7 +1,6 @@
 Imports eTimeTrackLiteLibrary.Data
 Imports eTimeTrackLiteLibrary.Data.Common
 Imports eTimeTrackLiteLibrary.Data.Master
-Imports eTimeTrackLiteLibrary.Data.Transaction
 Imports eTimeTrackLiteLibrary.Utilities
 Imports System.Data.OleDb
 

@@ -3,10 +3,7 @@ Option Explicit On
 
 Imports System.Data.OleDb
 Imports eTimeTrackLiteLibrary
-Imports System.Windows.Forms
-Imports eTimeTrackLiteLibrary.DataBaseLogic.Utility
 Imports System.Net.NetworkInformation
-Imports eTimeTrackLiteLibrary.Common
 
 Partial Public Class DeviceManagement
     Inherits DatabaseConnection

@@ -1,11 +1,8 @@
 Imports eTimeTrackLiteLibrary.Data.Common
 Imports eTimeTrackLiteLibrary.Data.Master
-Imports eTimeTrackLiteLibrary.Data.Transaction
-Imports eTimeTrackLiteLibrary.Utilities.DatabaseUtilities
 Imports System.Data.OleDb
 Imports eTimeTrackLiteLibrary.Utilities
 Imports System.Web
-Imports System.Windows.Forms
 Partial Public Class DeviceManagement
     Inherits DatabaseConnection
     Private Shared Function AsText(ByVal value As Object) As String

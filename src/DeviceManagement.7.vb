@@ -1,14 +1,11 @@
 #Region "Imports"
-Imports eTimeTrackLiteLibrary.DataBaseLayer
 Imports eTimeTrackLiteLibrary.Data
 Imports eTimeTrackLiteLibrary.Data.Master
-Imports eTimeTrackLiteLibrary.Data.Transaction
 Imports eTimeTrackLiteLibrary.Utilities
 Imports System.Data
 Imports System.Data.OleDb
 Imports System.Net.Sockets
 Imports System.IO.Stream
-Imports sjCardKey.Security
 Imports System.Runtime.InteropServices
 Imports System
 #End Region

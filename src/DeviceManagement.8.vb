@@ -2,7 +2,6 @@ Imports System.Data.OleDb
 Imports System.Linq
 Imports eTimeTrackLiteLibrary.Data.Common
 Imports eTimeTrackLiteLibrary.Data.Master
-Imports eTimeTrackLiteLibrary.Data.Transaction
 
 Partial Public Class DeviceManagement
     Inherits DatabaseConnection

@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 Imports eTimeTrackLiteLibrary.DatabaseConnection
-Imports eTimeTrackLiteLibrary.DatabaseLayer
 Public Class EmployeeShiftManagement
     Inherits DatabaseConnection
     Public Shared Sub AddEmployeeShift(ByVal objEmployeeShift As eTimeTrackLiteLibrary.Data.Master.EmployeeShift, ByRef objErrorObj As Data.Common.ErrorObj)

@@ -1,8 +1,6 @@
 Option Strict Off
 Imports eTimeTrackLiteLibrary.Data.Common
-Imports eTimeTrackLiteLibrary.Data.FunctionModels
 Imports eTimeTrackLiteLibrary.Data.Master
-Imports eTimeTrackLiteLibrary.Data.Transaction
 Imports eTimeTrackLiteLibrary.Utilities
 Imports System.IO
 Public Class SettingsManagement

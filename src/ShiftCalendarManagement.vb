@@ -1,7 +1,6 @@
 Imports eTimeTrackLiteLibrary.Data.Common
 Imports eTimeTrackLiteLibrary.Data.Master
 Imports System.Data.OleDb
-Imports eTimeTrackLiteLibrary.Common
 Imports eTimeTrackLiteLibrary.Utilities
 
 Public Class ShiftCalendarManagement

@@ -2,7 +2,6 @@ Imports eTimeTrackLiteLibrary.Data
 Imports eTimeTrackLiteLibrary.Data.Common
 Imports eTimeTrackLiteLibrary.Data.Master
 Imports System.Data.OleDb
-Imports eTimeTrackLiteLibrary.DblHelper
 
 Public Class VehicleLogManagement
     Inherits DatabaseConnection

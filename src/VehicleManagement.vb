@@ -1,4 +1,3 @@
-Imports eTimeTrackLiteLibrary.DatabaseLayer
 Imports eTimeTrackLiteLibrary.Data.Common
 Imports eTimeTrackLiteLibrary.Data.Master
 Imports System.Data.OleDb

@@ -5,8 +5,6 @@ Imports System.Data.OleDb
 Imports eTimeTrackLiteLibrary.Data
 Imports eTimeTrackLiteLibrary.Data.Master
 Imports eTimeTrackLiteLibrary.Data.Common
-Imports eTimeTrackLiteLibrary.Data.Utility
-Imports eTimeTrackLiteLibrary.Utility.Encryption
 
 Public Class VisitorManagement
     Inherits DatabaseConnection
