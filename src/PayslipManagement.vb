@@ -99,7 +99,7 @@ Public Class PayslipManagement
                 ObjPayslip.TDS = CStr(CType(objDbDataReader("TDS"), Double))
                 ObjPayslip.PF = CStr(CType(objDbDataReader("PF"), Double))
                 ObjPayslip.PT = CStr(CType(objDbDataReader("PT"), Double))
-                ObjPayslip.OTHours = CStr(CType(objDbDataReader("OTHours"), String))
+                ObjPayslip.OTHours = CType(objDbDataReader("OTHours"), String)
                 ObjPayslip.OTPerHour = CStr(CType(objDbDataReader("OTPerHour"), Double))
                 ObjPayslip.TotalOT = CStr(CType(objDbDataReader("TotalOT"), Double))
                 ObjPayslip.LWOPDays = CStr(CType(objDbDataReader("LWOPDays"), Double))
