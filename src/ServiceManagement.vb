@@ -536,8 +536,7 @@ Public Class ServiceManagement
         ' first starts with a leading LF. For example, "A<TAB>t1<TAB>0" LF "B<TAB>t2<TAB>1" LF
         ' splits into "A…0", then LF "B…1", then a lone LF.
         strData = strData.Replace(Chr(10), vbNewLine)
-        Dim sDatawithCr As String = strData
-        Dim sData() As String = sDatawithCr.Split(vbCr)
+        Dim sData() As String = strData.Split(vbCr)
         Dim i As Integer
         Dim curMonth As Integer = 0
         Dim curYear As Integer = 0
