@@ -97,11 +97,11 @@ Partial Public Class DeviceManagement
 
 
             'Select from EmpoyeeBio to get the above added/existing employee
-            Dim DatabaseCommand_updatepassword As OleDbCommand = New OleDbCommand("select 1 from EmployeesBio where EmployeeId= " + (objEmployeeBio.EmployeeId) + " and BioType=? and BioVersion=? and BioId=?")
-            DatabaseCommand_updatepassword.Parameters.AddWithValue("@BioType", If(objEmployeeBio.BioType, ""))
-            DatabaseCommand_updatepassword.Parameters.AddWithValue("@BioVersion", If(objEmployeeBio.BioVersion, ""))
-            DatabaseCommand_updatepassword.Parameters.AddWithValue("@BioId", objEmployeeBio.BioId)
-            Dim DatabaseReader_updatepassword As OleDbDataReader = MyExecuteReader(DatabaseCommand_updatepassword)
+            Dim DatabaseCommand_selectBio As OleDbCommand = New OleDbCommand("select 1 from EmployeesBio where EmployeeId= " + (objEmployeeBio.EmployeeId) + " and BioType=? and BioVersion=? and BioId=?")
+            DatabaseCommand_selectBio.Parameters.AddWithValue("@BioType", If(objEmployeeBio.BioType, ""))
+            DatabaseCommand_selectBio.Parameters.AddWithValue("@BioVersion", If(objEmployeeBio.BioVersion, ""))
+            DatabaseCommand_selectBio.Parameters.AddWithValue("@BioId", objEmployeeBio.BioId)
+            Dim DatabaseReader_selectBio As OleDbDataReader = MyExecuteReader(DatabaseCommand_selectBio)
             Dim str As String = ""
             If objEmployeeBio.BioType = "Face" Then
                 Dim EncObject As New Encryption64
@@ -109,7 +109,7 @@ Partial Public Class DeviceManagement
             Else
                 str = objEmployeeBio.Bio
             End If
-            If DatabaseReader_updatepassword.Read Then
+            If DatabaseReader_selectBio.Read Then
 
                 Dim dbcmd_updateBio As OleDbCommand = New OleDbCommand("Update EmployeesBio set Bio=? where EmployeeId=" + (objEmployeeBio.EmployeeId) + " and BioId=? and BioType=? and BioVersion=?")
                 dbcmd_updateBio.Parameters.AddWithValue("@Bio", If(str, ""))
@@ -141,9 +141,9 @@ Partial Public Class DeviceManagement
         Try
             setupDB()
 
-            Dim DatabaseCommand_updatepassword As OleDbCommand = New OleDbCommand("Update Devices set IpAddress=? where DeviceId=" & DeviceId)
-            DatabaseCommand_updatepassword.Parameters.AddWithValue("@IpAddress", If(IpAddress, ""))
-            MyExecuteNonQuery(DatabaseCommand_updatepassword)
+            Dim DbCmd As OleDbCommand = New OleDbCommand("Update Devices set IpAddress=? where DeviceId=" & DeviceId)
+            DbCmd.Parameters.AddWithValue("@IpAddress", If(IpAddress, ""))
+            MyExecuteNonQuery(DbCmd)
         Catch ex As Exception
 
             objErrorObj.Message = ex.Message
