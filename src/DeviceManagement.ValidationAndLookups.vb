@@ -344,12 +344,12 @@ Partial Public Class DeviceManagement
     ''' </summary>
     Public Shared Sub GetEmployeeIdByEmployeeDeviceCode(ByVal EmployeeDeviceCode As String, ByRef EmployeeId As Integer)
 
-        Dim FPRowCmd As New OleDbCommand("Select EmployeeId  From Employees where EmployeeCodeInDevice=?")
-        FPRowCmd.Parameters.AddWithValue("@EmployeeCodeInDevice", If(EmployeeDeviceCode, ""))
-        Dim FpReader As OleDbDataReader
-        FpReader = MyExecuteReader(FPRowCmd)
-        If FpReader.Read Then
-            EmployeeId = FpReader("EmployeeId")
+        Dim EmpRowCmd As New OleDbCommand("Select EmployeeId  From Employees where EmployeeCodeInDevice=?")
+        EmpRowCmd.Parameters.AddWithValue("@EmployeeCodeInDevice", If(EmployeeDeviceCode, ""))
+        Dim EmpReader As OleDbDataReader
+        EmpReader = MyExecuteReader(EmpRowCmd)
+        If EmpReader.Read Then
+            EmployeeId = EmpReader("EmployeeId")
         End If
 
     End Sub
