@@ -491,7 +491,7 @@ Partial Public Class DeviceManagement
             Dim objOLEDBDI As OleDbDataReader
             ' DownLoadType is an integer and is placed in the SQL text instead of passed as a
             ' parameter; the stamps and LastPing start at fixed values.
-            objOLEDBCommand = New OleDbCommand("Insert into Devices(DeviceFName,DeviceSName,SerialNumber,DeviceDirection,ConnectionType,IpAddress,BaudRate,ComPort,CommKey,TransactionStamp,OpStamp,LastPing,DeviceType,DownLoadType,TimeZone,DeviceLocation,TimeOut) values(?,?,?,?,?,?,?,?,?,'0','0','1900-01-01',?," & CInt(objDevice.DownLoadType) & ",?,?,?)")
+            objOLEDBCommand = New OleDbCommand("Insert into Devices(DeviceFName,DeviceSName,SerialNumber,DeviceDirection,ConnectionType,IpAddress,BaudRate,ComPort,CommKey,TransactionStamp,OpStamp,LastPing,DeviceType,DownLoadType,TimeZone,DeviceLocation,TimeOut) values(?,?,?,?,?,?,?,?,?,'0','0','1900-01-01',?," & objDevice.DownLoadType & ",?,?,?)")
             AddCommandParameter(objOLEDBCommand, objDevice.DeviceFName)
             AddCommandParameter(objOLEDBCommand, objDevice.DeviceSName)
             AddCommandParameter(objOLEDBCommand, objDevice.SerialNumber)
