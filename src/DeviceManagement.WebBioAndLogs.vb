@@ -176,9 +176,9 @@ Partial Public Class DeviceManagement
                 oOleDbCommand2.CommandType = CommandType.Text
                 oOleDbCommand2.Connection = oOleDbConnection
                 oOleDbCommand2.CommandText = RefineQueryForWeb(oOleDbCommand2.CommandText, oOleDbConnection)
-                Dim ds8 As OleDbDataReader
-                ds8 = oOleDbCommand2.ExecuteReader
-                ds8.Close()
+                Dim objDataReader As OleDbDataReader
+                objDataReader = oOleDbCommand2.ExecuteReader
+                objDataReader.Close()
                 oOleDbCommand2.Dispose()
                 objError = New ErrorObj
             Else
