@@ -25,7 +25,7 @@ Partial Public Class DeviceManagement
         Dim strQuery As String = ""
         Dim strCheckQuery As String
 
-        Dim strConnectionPropterty, strProvider, strServerPath As String
+        Dim strConnectionPropterty, strProvider, plainTextPwd As String
         Dim val As Object
         Dim strAuthentication As String
 
@@ -163,11 +163,11 @@ Partial Public Class DeviceManagement
                 strQuery = strQuery.Remove(strQuery.LastIndexOf(","))
                 strQuery = strQuery & ") "
 
-                strServerPath = ""
+                plainTextPwd = ""
                 strProvider = ""
 
                 strConnectionPropterty = ""
-                strServerPath = Utilities.Encryption64.Decrypt(.DatabasePassword, "ENCRYPTION_KEY_PLACEHOLDER")
+                plainTextPwd = Utilities.Encryption64.Decrypt(.DatabasePassword, "ENCRYPTION_KEY_PLACEHOLDER")
 
                 If .DatabaseType = "Oracle" Then
                     strProvider = "OraOLEDB.Oracle"
@@ -177,7 +177,7 @@ Partial Public Class DeviceManagement
                     val = "(DESCRIPTION=" _
                           + "(ADDRESS_LIST=(ADDRESS=(PROTOCOL=TCP)(HOST=" + .ServerName + ")(PORT=" + .Port + ")))" _
                           + "(CONNECT_DATA=(SERVICE_NAME=" + .Service + ")))"
-                    strConnectionPropterty = "Provider=" + strProvider + ";" + "User ID= " + Trim(.DatabaseUserName) + ";" + "password= " + strServerPath + ";" + "Data Source= " + val
+                    strConnectionPropterty = "Provider=" + strProvider + ";" + "User ID= " + Trim(.DatabaseUserName) + ";" + "password= " + plainTextPwd + ";" + "Data Source= " + val
                 ElseIf .DatabaseType = "MS SQL Server" Then
 
                     ' An empty user name selects integrated Windows sign-in, and the decrypted
@@ -186,7 +186,7 @@ Partial Public Class DeviceManagement
 
                     If strAuthentication <> "Windows Authentication" Then
                         strProvider = "sqloledb"
-                        strConnectionPropterty = "Provider=" + strProvider + ";Server=" + .ServerName + ";database=" + .DatabaseName + ";uid=" + .DatabaseUserName + ";password=" + strServerPath
+                        strConnectionPropterty = "Provider=" + strProvider + ";Server=" + .ServerName + ";database=" + .DatabaseName + ";uid=" + .DatabaseUserName + ";password=" + plainTextPwd
                     Else
                         strProvider = "sqloledb"
                         strConnectionPropterty = "Provider=" + strProvider + ";Server=" + .ServerName + ";database=" + .DatabaseName + ";Integrated Security = true;Integrated Security = sspi"
@@ -197,7 +197,7 @@ Partial Public Class DeviceManagement
                     ' routed to its own routine below. For an unrecognised DatabaseType the
                     ' connection string stays empty but is still passed on.
                     strConnectionPropterty = "DRIVER={MySQL ODBC 5.1 Driver};" + "SERVER=" + .ServerName + ";" + _
-                                                 "Port=" + .Port + ";" + "DATABASE=" + .DatabaseName + ";UID=" + .DatabaseUserName + ";PASSWORD=" + strServerPath + ";"
+                                                 "Port=" + .Port + ";" + "DATABASE=" + .DatabaseName + ";UID=" + .DatabaseUserName + ";PASSWORD=" + plainTextPwd + ";"
                 End If
 
                 objErrorObj.Message = ""
