@@ -296,7 +296,7 @@ Partial Public Class DeviceManagement
                 objEmployee.Team = ""
 
                 Dim strCheckQuery As String
-                Dim objAdminCommand As OleDbCommand
+                Dim objCheck As OleDbCommand
                 'Insert
 
                 strCheckQuery = "Select EmployeeId From Employees " & _
@@ -304,11 +304,11 @@ Partial Public Class DeviceManagement
                               " or EmployeeCodeInDevice=? )" & _
                               " and EmployeeId <> " & objEmployee.EmployeeId & _
                               " and RecordStatus=1 "
-                objAdminCommand = New OleDbCommand(strCheckQuery, objCon)
-                objAdminCommand.Parameters.AddWithValue("?", Trim(objEmployee.EmployeeCode))
-                objAdminCommand.Parameters.AddWithValue("?", Trim(objEmployee.DeviceCode))
+                objCheck = New OleDbCommand(strCheckQuery, objCon)
+                objCheck.Parameters.AddWithValue("?", Trim(objEmployee.EmployeeCode))
+                objCheck.Parameters.AddWithValue("?", Trim(objEmployee.DeviceCode))
                 Dim objDataReader As OleDbDataReader
-                objDataReader = objAdminCommand.ExecuteReader()
+                objDataReader = objCheck.ExecuteReader()
 
                 If Not objDataReader.Read Then
 
