@@ -166,11 +166,11 @@ Public Class ShiftCalendarManagement
             _sCMD = New OleDbCommand
             _sCMD.CommandText = "select * from Shifts where RecordStatus = 1 and ShiftId= " & objShiftCalendar.ShiftCalendarId & " "
 
-            Dim ods As OleDbDataReader
-            ods = DatabaseConnection.MyExecuteReader(_sCMD)
-            If ods.Read Then
-                objShiftCalendar.ShiftCalendarFullName = ods("ShiftFName")
-                objShiftCalendar.ShiftCalendarShortName = ods("ShiftSName")
+            Dim objDataReader As OleDbDataReader
+            objDataReader = DatabaseConnection.MyExecuteReader(_sCMD)
+            If objDataReader.Read Then
+                objShiftCalendar.ShiftCalendarFullName = objDataReader("ShiftFName")
+                objShiftCalendar.ShiftCalendarShortName = objDataReader("ShiftSName")
             End If
 
         Catch ex As Exception

@@ -23,13 +23,13 @@ Public Shared Sub GetTimeZones(ByRef objdataView As DataView, ByRef objError As 
 
     Try
         DatabaseConnection.setupDB()
-        Dim objAdapter As System.Data.OleDb.OleDbCommand
-        objAdapter = New System.Data.OleDb.OleDbCommand()
+        Dim objCMD As System.Data.OleDb.OleDbCommand
+        objCMD = New System.Data.OleDb.OleDbCommand()
         ' Only active zones, sorted by name.
-        objAdapter.CommandText = "select * from TimeZones  where  RecordStatus=1 order by TimeZoneName"
+        objCMD.CommandText = "select * from TimeZones  where  RecordStatus=1 order by TimeZoneName"
         Dim objds As DataSet
         objds = New DataSet
-        MyFill(objAdapter, objds)
+        MyFill(objCMD, objds)
         ' On error objdataView is left unchanged and the message goes to objError.
         objdataView = objds.Tables(0).DefaultView
     Catch ex As Exception
