@@ -378,7 +378,7 @@ Public Class LeaveEntryManagement
             ElseIf (LeaveEntryObj.FromDate.ToString("yyyy-MM-dd") < LeaveDate.ToString("yyyy-MM-dd")) Then
                 Dim MyCommand12 As New OleDb.OleDbCommand("Update LeaveEntries set FromDate= '" & DateAdd(DateInterval.Day, 1, LeaveDate).ToString("yyyy-MM-dd") & "' Where LeaveEntryId=" & LeaveEntryObj.LeaveEntryId)
                 MyExecuteNonQuery(MyCommand12)
-                Dim MyCommand13 As New OleDb.OleDbCommand("Insert into LeaveEntries(LeaveTypeId,LeaveStatus,EmployeeId,FromDate,ToDate,IsApproved,ApprovedBy,Remarks) values('" & LeaveEntryObj.LeaveTypeId & "',?,'" & LeaveEntryObj.EmployeeId & "','" & LeaveEntryObj.FromDate.ToString("yyyy-MM-dd") & "','" & DateAdd(DateInterval.Day, -1, LeaveDate).ToString("yyyy-MM-dd") & "','" & CInt(LeaveEntryObj.IsApproved) & "',?,?)")
+                Dim MyCommand13 As New OleDb.OleDbCommand("Insert into LeaveEntries(LeaveTypeId,LeaveStatus,EmployeeId,FromDate,ToDate,IsApproved,ApprovedBy,Remarks) values('" & LeaveEntryObj.LeaveTypeId & "',?,'" & LeaveEntryObj.EmployeeId & "','" & LeaveEntryObj.FromDate.ToString("yyyy-MM-dd") & "','" & DateAdd(DateInterval.Day, -1, LeaveDate).ToString("yyyy-MM-dd") & "','" & LeaveEntryObj.IsApproved & "',?,?)")
                 MyCommand13.Parameters.AddWithValue("?", LeaveEntryObj.LeaveStatus)
                 MyCommand13.Parameters.AddWithValue("?", LeaveEntryObj.ApprovedBy)
                 MyCommand13.Parameters.AddWithValue("?", LeaveEntryObj.Remarks)
