@@ -321,8 +321,7 @@ Public Class LeaveEntryManagement
             If (sqlDataReader.Read()) Then
                 StartDate = Year & "-" & sqlDataReader.Item("AttendanceYearStartMonth") & "-" & sqlDataReader.Item("AttendanceYearStartDate")
                 month = DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Year, 1, StartDate))
-                Dim a As DateTime = month.ToString("yyyy-MM-dd")
-                month = a
+                month = month.ToString("yyyy-MM-dd")
             End If
 
             FilterExpression = FilterExpression & " and IsApproved=-1 and (FromDate Between #" & StartDate.ToString("yyyy-MM-dd") & "# And #" & month.ToString("yyyy-MM-dd") & "# or ToDate  between #" & StartDate.ToString("yyyy-MM-dd") & "# And #" & month.ToString("yyyy-MM-dd") & "#)"
