@@ -310,7 +310,7 @@ Public Class LeaveEntryManagement
             setupDB()
             Dim sqlCommand As OleDb.OleDbCommand
             Dim sqlDataReader As OleDb.OleDbDataReader
-            Dim month As DateTime
+            Dim EndDate As DateTime
             Dim StartDate As DateTime
             sqlCommand = New OleDb.OleDbCommand("Select AttendanceYearStartMonth,AttendanceYearStartDate From MasterSettings")
             sqlDataReader = MyExecuteReader(sqlCommand)
@@ -320,18 +320,18 @@ Public Class LeaveEntryManagement
             Dim objLeave As New Data.Master.LeaveEntry
             If (sqlDataReader.Read()) Then
                 StartDate = Year & "-" & sqlDataReader.Item("AttendanceYearStartMonth") & "-" & sqlDataReader.Item("AttendanceYearStartDate")
-                month = DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Year, 1, StartDate))
-                month = month.ToString("yyyy-MM-dd")
+                EndDate = DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Year, 1, StartDate))
+                EndDate = EndDate.ToString("yyyy-MM-dd")
             End If
 
-            FilterExpression = FilterExpression & " and IsApproved=-1 and (FromDate Between #" & StartDate.ToString("yyyy-MM-dd") & "# And #" & month.ToString("yyyy-MM-dd") & "# or ToDate  between #" & StartDate.ToString("yyyy-MM-dd") & "# And #" & month.ToString("yyyy-MM-dd") & "#)"
+            FilterExpression = FilterExpression & " and IsApproved=-1 and (FromDate Between #" & StartDate.ToString("yyyy-MM-dd") & "# And #" & EndDate.ToString("yyyy-MM-dd") & "# or ToDate  between #" & StartDate.ToString("yyyy-MM-dd") & "# And #" & EndDate.ToString("yyyy-MM-dd") & "#)"
             GetLeaveEntryDetailsWithFilterExperession(objdataview, ObjCompanyIdList, AccessI, FilterExpression, objError)
             While (objdataview.Count <> i)
                 If (objdataview(i).Item("FromDate") < StartDate) Then
                     objdataview(i).Item("FromDate") = StartDate
                 End If
-                If (objdataview(i).Item("ToDate") > month) Then
-                    objdataview(i).Item("ToDate") = month
+                If (objdataview(i).Item("ToDate") > EndDate) Then
+                    objdataview(i).Item("ToDate") = EndDate
                 End If
                 i += 1
             End While
