@@ -310,7 +310,7 @@ Public Class LeaveEntryManagement
             setupDB()
             Dim sqlCommand As OleDb.OleDbCommand
             Dim sqlDataReader As OleDb.OleDbDataReader
-            Dim month As DateTime
+            Dim EndDate As DateTime
             Dim StartDate As DateTime
             sqlCommand = New OleDb.OleDbCommand("Select AttendanceYearStartMonth,AttendanceYearStartDate From MasterSettings")
             sqlDataReader = MyExecuteReader(sqlCommand)
@@ -320,19 +320,18 @@ Public Class LeaveEntryManagement
             Dim objLeave As New Data.Master.LeaveEntry
             If (sqlDataReader.Read()) Then
                 StartDate = Year & "-" & sqlDataReader.Item("AttendanceYearStartMonth") & "-" & sqlDataReader.Item("AttendanceYearStartDate")
-                month = DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Year, 1, StartDate))
-                Dim a As DateTime = month.ToString("yyyy-MM-dd")
-                month = a
+                EndDate = DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Year, 1, StartDate))
+                EndDate = EndDate.ToString("yyyy-MM-dd")
             End If
 
-            FilterExpression = FilterExpression & " and IsApproved=-1 and (FromDate Between #" & StartDate.ToString("yyyy-MM-dd") & "# And #" & month.ToString("yyyy-MM-dd") & "# or ToDate  between #" & StartDate.ToString("yyyy-MM-dd") & "# And #" & month.ToString("yyyy-MM-dd") & "#)"
+            FilterExpression = FilterExpression & " and IsApproved=-1 and (FromDate Between #" & StartDate.ToString("yyyy-MM-dd") & "# And #" & EndDate.ToString("yyyy-MM-dd") & "# or ToDate  between #" & StartDate.ToString("yyyy-MM-dd") & "# And #" & EndDate.ToString("yyyy-MM-dd") & "#)"
             GetLeaveEntryDetailsWithFilterExperession(objdataview, ObjCompanyIdList, AccessI, FilterExpression, objError)
             While (objdataview.Count <> i)
                 If (objdataview(i).Item("FromDate") < StartDate) Then
                     objdataview(i).Item("FromDate") = StartDate
                 End If
-                If (objdataview(i).Item("ToDate") > month) Then
-                    objdataview(i).Item("ToDate") = month
+                If (objdataview(i).Item("ToDate") > EndDate) Then
+                    objdataview(i).Item("ToDate") = EndDate
                 End If
                 i += 1
             End While
@@ -378,7 +377,7 @@ Public Class LeaveEntryManagement
             ElseIf (LeaveEntryObj.FromDate.ToString("yyyy-MM-dd") < LeaveDate.ToString("yyyy-MM-dd")) Then
                 Dim MyCommand12 As New OleDb.OleDbCommand("Update LeaveEntries set FromDate= '" & DateAdd(DateInterval.Day, 1, LeaveDate).ToString("yyyy-MM-dd") & "' Where LeaveEntryId=" & LeaveEntryObj.LeaveEntryId)
                 MyExecuteNonQuery(MyCommand12)
-                Dim MyCommand13 As New OleDb.OleDbCommand("Insert into LeaveEntries(LeaveTypeId,LeaveStatus,EmployeeId,FromDate,ToDate,IsApproved,ApprovedBy,Remarks) values('" & LeaveEntryObj.LeaveTypeId & "',?,'" & LeaveEntryObj.EmployeeId & "','" & LeaveEntryObj.FromDate.ToString("yyyy-MM-dd") & "','" & DateAdd(DateInterval.Day, -1, LeaveDate).ToString("yyyy-MM-dd") & "','" & CInt(LeaveEntryObj.IsApproved) & "',?,?)")
+                Dim MyCommand13 As New OleDb.OleDbCommand("Insert into LeaveEntries(LeaveTypeId,LeaveStatus,EmployeeId,FromDate,ToDate,IsApproved,ApprovedBy,Remarks) values('" & LeaveEntryObj.LeaveTypeId & "',?,'" & LeaveEntryObj.EmployeeId & "','" & LeaveEntryObj.FromDate.ToString("yyyy-MM-dd") & "','" & DateAdd(DateInterval.Day, -1, LeaveDate).ToString("yyyy-MM-dd") & "','" & LeaveEntryObj.IsApproved & "',?,?)")
                 MyCommand13.Parameters.AddWithValue("?", LeaveEntryObj.LeaveStatus)
                 MyCommand13.Parameters.AddWithValue("?", LeaveEntryObj.ApprovedBy)
                 MyCommand13.Parameters.AddWithValue("?", LeaveEntryObj.Remarks)
