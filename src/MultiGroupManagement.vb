@@ -14,12 +14,12 @@ Public Class MultiGroupManagement
     Public Shared Sub GetMultiGroups(ByRef objdataView As DataView, ByRef objError As Common.ErrorObj)
         Try
             DatabaseConnection.setupDB()
-            Dim x_sqlCommand As New OleDbCommand
+            Dim sqlCommand As New OleDbCommand
             ' Only active groups, sorted by name for display.
-            x_sqlCommand.CommandText = "select * from MultiGroups  where  RecordStatus=1 order by MultiGroupName"
-            Dim x_DataSet As New DataSet()
-            DatabaseConnection.MyFill(x_sqlCommand, x_DataSet)
-            objdataView = x_DataSet.Tables(0).DefaultView
+            sqlCommand.CommandText = "select * from MultiGroups  where  RecordStatus=1 order by MultiGroupName"
+            Dim objDataSet As New DataSet()
+            DatabaseConnection.MyFill(sqlCommand, objDataSet)
+            objdataView = objDataSet.Tables(0).DefaultView
         Catch ex As Exception
             objError.Message = ex.Message
         Finally
@@ -34,18 +34,18 @@ Public Class MultiGroupManagement
             Exit Sub
         End If
         Try
-            Dim x_sqlCommand As OleDbCommand
-            Dim x_DataReader As OleDbDataReader
+            Dim sqlCommand As OleDbCommand
+            Dim objDataReader As OleDbDataReader
             DatabaseConnection.setupDB()
-            x_sqlCommand = New OleDbCommand("Insert into MultiGroups(MultiGroupName,Description,RecordStatus) values('" & Replace(Trim(objMultiGroup.MultiGroupName), "'", "''") & "','" & Replace(objMultiGroup.Description, "'", "''") & "',1)")
-            DatabaseConnection.MyExecuteNonQuery(x_sqlCommand)
+            sqlCommand = New OleDbCommand("Insert into MultiGroups(MultiGroupName,Description,RecordStatus) values('" & Replace(Trim(objMultiGroup.MultiGroupName), "'", "''") & "','" & Replace(objMultiGroup.Description, "'", "''") & "',1)")
+            DatabaseConnection.MyExecuteNonQuery(sqlCommand)
 
             ' The new id is taken as the highest MultiGroupId after the insert and copied into the
             ' ByRef object only when a row is returned.
-            x_sqlCommand = New OleDbCommand("Select max(MultiGroupId) From MultiGroups")
-            x_DataReader = DatabaseConnection.MyExecuteReader(x_sqlCommand)
-            If x_DataReader.Read Then
-                objMultiGroup.MultiGroupId = x_DataReader.Item(0)
+            sqlCommand = New OleDbCommand("Select max(MultiGroupId) From MultiGroups")
+            objDataReader = DatabaseConnection.MyExecuteReader(sqlCommand)
+            If objDataReader.Read Then
+                objMultiGroup.MultiGroupId = objDataReader.Item(0)
 
             End If
 
@@ -62,10 +62,10 @@ Public Class MultiGroupManagement
             Exit Sub
         End If
         Try
-            Dim x_sqlCommand As OleDbCommand
+            Dim sqlCommand As OleDbCommand
             DatabaseConnection.setupDB()
-            x_sqlCommand = New OleDbCommand("Update MultiGroups set MultiGroupName='" & Replace(Trim(objMultiGroup.MultiGroupName), "'", "''") & "',Description='" & Replace(objMultiGroup.Description, "'", "''") & "' where MultiGroupId=  " & objMultiGroup.MultiGroupId & "")
-            DatabaseConnection.MyExecuteNonQuery(x_sqlCommand)
+            sqlCommand = New OleDbCommand("Update MultiGroups set MultiGroupName='" & Replace(Trim(objMultiGroup.MultiGroupName), "'", "''") & "',Description='" & Replace(objMultiGroup.Description, "'", "''") & "' where MultiGroupId=  " & objMultiGroup.MultiGroupId & "")
+            DatabaseConnection.MyExecuteNonQuery(sqlCommand)
         Catch ex As Exception
             objError.Message = ex.Message
         Finally
@@ -81,12 +81,12 @@ Public Class MultiGroupManagement
     ''' </summary>
     Public Shared Function IsMultiGroupExist(ByVal MultiGroupId As Integer) As String
         Try
-            Dim x_DataReader As OleDbDataReader
-            Dim x_sqlCommand As OleDbCommand
+            Dim objDataReader As OleDbDataReader
+            Dim sqlCommand As OleDbCommand
             DatabaseConnection.setupDB()
-            x_sqlCommand = New OleDbCommand("Select MultiCardCombinationId From MultiCardCombinations where (Group1=" & MultiGroupId & " or  Group2=" & MultiGroupId & " or Group3=" & MultiGroupId & " or Group4=" & MultiGroupId & " or Group5=" & MultiGroupId & ") and  MultiCardCombinations.RecordStatus = 1")
-            x_DataReader = DatabaseConnection.MyExecuteReader(x_sqlCommand)
-            If x_DataReader.Read Then
+            sqlCommand = New OleDbCommand("Select MultiCardCombinationId From MultiCardCombinations where (Group1=" & MultiGroupId & " or  Group2=" & MultiGroupId & " or Group3=" & MultiGroupId & " or Group4=" & MultiGroupId & " or Group5=" & MultiGroupId & ") and  MultiCardCombinations.RecordStatus = 1")
+            objDataReader = DatabaseConnection.MyExecuteReader(sqlCommand)
+            If objDataReader.Read Then
                 Return "MultiGroup  exists in Multi Card Combinations."
             End If
 
@@ -109,16 +109,16 @@ Public Class MultiGroupManagement
 				Exit Sub
 			End If
 
-			Dim x_sqlCommand As OleDbCommand
+			Dim sqlCommand As OleDbCommand
 			DatabaseConnection.setupDB()
 			' The group is renamed with the "del_" prefix and made inactive. Its member rows are
 			' deactivated by the next, separate statement, so an error there is reported after the
 			' group update has already run.
-			x_sqlCommand = New OleDbCommand("Update MultiGroups set RecordStatus=0, MultiGroupName= 'del_'+ MultiGroupName   where MultiGroupId= " & MultiGroupId & "")
-			DatabaseConnection.MyExecuteNonQuery(x_sqlCommand)
+			sqlCommand = New OleDbCommand("Update MultiGroups set RecordStatus=0, MultiGroupName= 'del_'+ MultiGroupName   where MultiGroupId= " & MultiGroupId & "")
+			DatabaseConnection.MyExecuteNonQuery(sqlCommand)
 
-			x_sqlCommand = New OleDbCommand("Update MultiGroupMembers set RecordStatus=0   where MultiGroupId= " & MultiGroupId & "")
-			DatabaseConnection.MyExecuteNonQuery(x_sqlCommand)
+			sqlCommand = New OleDbCommand("Update MultiGroupMembers set RecordStatus=0   where MultiGroupId= " & MultiGroupId & "")
+			DatabaseConnection.MyExecuteNonQuery(sqlCommand)
 
 
 		Catch ex As Exception
@@ -131,15 +131,15 @@ Public Class MultiGroupManagement
 	Public Shared Sub GetMultiGroupDetailsById(ByRef objMultiGroup As Master.MultiGroup, ByRef objError As Common.ErrorObj)
         Try
             DatabaseConnection.setupDB()
-            Dim x_DataReader As OleDbDataReader
-            Dim x_sqlCommand As New OleDbCommand
-            x_sqlCommand.CommandText = "select * from MultiGroups where MultiGroupId= " & objMultiGroup.MultiGroupId & " and RecordStatus=1 "
-            x_DataReader = DatabaseConnection.MyExecuteReader(x_sqlCommand)
+            Dim objDataReader As OleDbDataReader
+            Dim sqlCommand As New OleDbCommand
+            sqlCommand.CommandText = "select * from MultiGroups where MultiGroupId= " & objMultiGroup.MultiGroupId & " and RecordStatus=1 "
+            objDataReader = DatabaseConnection.MyExecuteReader(sqlCommand)
             ' If no active row matches, the object keeps its previous name and description and
             ' objError is not set.
-            If x_DataReader.Read Then
-                objMultiGroup.MultiGroupName = x_DataReader.Item("MultiGroupName")
-                objMultiGroup.Description = x_DataReader.Item("Description")
+            If objDataReader.Read Then
+                objMultiGroup.MultiGroupName = objDataReader.Item("MultiGroupName")
+                objMultiGroup.Description = objDataReader.Item("Description")
             End If
 
         Catch ex As Exception
@@ -171,14 +171,14 @@ Public Class MultiGroupManagement
         End If
 
         Try
-            Dim x_DataReader As OleDbDataReader
-            Dim x_sqlCommand As OleDbCommand
+            Dim objDataReader As OleDbDataReader
+            Dim sqlCommand As OleDbCommand
             DatabaseConnection.setupDB()
             ' Only active groups count, and the group's own id is excluded, so an update may keep
             ' its current name.
-            x_sqlCommand = New OleDbCommand("Select MultiGroupId From MultiGroups where MultiGroupName='" & Replace(Trim(objMultiGroup.MultiGroupName), "'", "''") & "'  and MultiGroupId <>" & objMultiGroup.MultiGroupId & " and  RecordStatus = 1")
-            x_DataReader = DatabaseConnection.MyExecuteReader(x_sqlCommand)
-            If x_DataReader.Read Then
+            sqlCommand = New OleDbCommand("Select MultiGroupId From MultiGroups where MultiGroupName='" & Replace(Trim(objMultiGroup.MultiGroupName), "'", "''") & "'  and MultiGroupId <>" & objMultiGroup.MultiGroupId & " and  RecordStatus = 1")
+            objDataReader = DatabaseConnection.MyExecuteReader(sqlCommand)
+            If objDataReader.Read Then
                 Return "Multi Group already exists."
             End If
         Catch ex As Exception
@@ -200,24 +200,24 @@ Public Class MultiGroupManagement
     Public Shared Sub AddMultiGroupMembers(ByRef objMultiGroup As Master.MultiGroup, ByRef Message As String, ByRef objError As Common.ErrorObj)
 
         Try
-            Dim x_DataReader As OleDbDataReader, x_sqlCommand As OleDbCommand, iCounter As Integer
-            Dim x_sqlCommand1 As OleDbCommand, x_sqlCommand2 As OleDbCommand, x_DataReader1 As OleDbDataReader
+            Dim objDataReader As OleDbDataReader, sqlCommand As OleDbCommand, iCounter As Integer
+            Dim sqlCommand1 As OleDbCommand, sqlCommand2 As OleDbCommand, objDataReader1 As OleDbDataReader
             DatabaseConnection.setupDB()
             For iCounter = 0 To objMultiGroup.EmplyeeIdList.Count - 1
 
                 ' An employee already active in a different group is skipped, so this path keeps
                 ' each employee in at most one active group.
-                x_sqlCommand = New OleDbCommand("Select EmployeeId From MultiGroupMembers where MultiGroupId<>" & objMultiGroup.MultiGroupId & " and  EmployeeId=" & CType(objMultiGroup.EmplyeeIdList.Item(iCounter), Master.Employee).EmployeeId & " and  RecordStatus = 1")
-                x_DataReader = DatabaseConnection.MyExecuteReader(x_sqlCommand)
-                If Not x_DataReader.Read Then
+                sqlCommand = New OleDbCommand("Select EmployeeId From MultiGroupMembers where MultiGroupId<>" & objMultiGroup.MultiGroupId & " and  EmployeeId=" & CType(objMultiGroup.EmplyeeIdList.Item(iCounter), Master.Employee).EmployeeId & " and  RecordStatus = 1")
+                objDataReader = DatabaseConnection.MyExecuteReader(sqlCommand)
+                If Not objDataReader.Read Then
 
                     ' Prevents a second active row for the same employee and group.
-                    x_sqlCommand1 = New OleDbCommand("Select EmployeeId From MultiGroupMembers where MultiGroupId=" & objMultiGroup.MultiGroupId & " and  EmployeeId=" & CType(objMultiGroup.EmplyeeIdList.Item(iCounter), Master.Employee).EmployeeId & " and  RecordStatus = 1")
-                    x_DataReader1 = DatabaseConnection.MyExecuteReader(x_sqlCommand1)
-                    If Not x_DataReader1.Read Then
+                    sqlCommand1 = New OleDbCommand("Select EmployeeId From MultiGroupMembers where MultiGroupId=" & objMultiGroup.MultiGroupId & " and  EmployeeId=" & CType(objMultiGroup.EmplyeeIdList.Item(iCounter), Master.Employee).EmployeeId & " and  RecordStatus = 1")
+                    objDataReader1 = DatabaseConnection.MyExecuteReader(sqlCommand1)
+                    If Not objDataReader1.Read Then
 
-                        x_sqlCommand2 = New OleDbCommand("Insert into MultiGroupMembers(MultiGroupId,EmployeeId,RecordStatus) values('" & objMultiGroup.MultiGroupId & "','" & CType(objMultiGroup.EmplyeeIdList.Item(iCounter), Master.Employee).EmployeeId & "',1)")
-                        DatabaseConnection.MyExecuteNonQuery(x_sqlCommand2)
+                        sqlCommand2 = New OleDbCommand("Insert into MultiGroupMembers(MultiGroupId,EmployeeId,RecordStatus) values('" & objMultiGroup.MultiGroupId & "','" & CType(objMultiGroup.EmplyeeIdList.Item(iCounter), Master.Employee).EmployeeId & "',1)")
+                        DatabaseConnection.MyExecuteNonQuery(sqlCommand2)
                     Else
                         Message = "Employee exists to this Multi Group "
                     End If
@@ -236,20 +236,20 @@ Public Class MultiGroupManagement
     Public Shared Sub GetMultiGroupMembers(ByVal MultiGroupId As Integer, ByRef objdataView As DataView, ByRef objError As Common.ErrorObj)
         Try
             DatabaseConnection.setupDB()
-            Dim x_sqlCommand As New OleDbCommand
+            Dim sqlCommand As New OleDbCommand
             ' All joins are inner joins, so a member is listed only if the employee has matching
             ' department, category and company rows. Only active members of an active group
             ' appear.
-            x_sqlCommand.CommandText = "SELECT MultiGroupMembers.MultiGroupMemberId, MultiGroupMembers.MultigroupId, MultiGroupMembers.EmployeeId, MultiGroups.MultiGroupName, Employees.EmployeeName," _
+            sqlCommand.CommandText = "SELECT MultiGroupMembers.MultiGroupMemberId, MultiGroupMembers.MultigroupId, MultiGroupMembers.EmployeeId, MultiGroups.MultiGroupName, Employees.EmployeeName," _
                                         & " Employees.EmployeeCode, Employees.StringCode, Employees.NumericCode, Employees.EmployeeRFIDNumber, Employees.EmployeeCodeInDevice, Employees.DOJ,Employees.DOR,Employees.DepartmentId," _
                                         & " Employees.CompanyId, Employees.CategoryId, Departments.DepartmentSName, Categories.CategorySName, Companies.CompanySName" _
                                         & " FROM ((Departments INNER JOIN ((MultiGroups INNER JOIN MultiGroupMembers ON MultiGroups.MultiGroupId = MultiGroupMembers.MultigroupId)" _
                                         & " INNER JOIN Employees ON MultiGroupMembers.EmployeeId = Employees.EmployeeId) ON Departments.DepartmentId = Employees.DepartmentId)" _
                                         & " INNER JOIN Categories ON Employees.CategoryId = Categories.CategoryId) INNER JOIN Companies ON Employees.CompanyId = Companies.CompanyId" _
                                         & " where MultiGroupMembers.RecordStatus = 1 And MultiGroups.RecordStatus = 1 And MultiGroupMembers.MultiGroupId = " & MultiGroupId & ""
-            Dim x_DataSet As New DataSet()
-            DatabaseConnection.MyFill(x_sqlCommand, x_DataSet)
-            objdataView = x_DataSet.Tables(0).DefaultView
+            Dim objDataSet As New DataSet()
+            DatabaseConnection.MyFill(sqlCommand, objDataSet)
+            objdataView = objDataSet.Tables(0).DefaultView
         Catch ex As Exception
             objError.Message = ex.Message
         Finally
@@ -259,12 +259,12 @@ Public Class MultiGroupManagement
 
     Public Shared Sub DeleteMultiGroupMembers(ByRef MultiGroupId As Integer, ByVal EmployeeId As Integer, ByRef objError As Common.ErrorObj)
         Try
-            Dim x_sqlCommand As OleDbCommand
+            Dim sqlCommand As OleDbCommand
             DatabaseConnection.setupDB()
             ' Deactivates every active row for this employee and group pair. A later
             ' AddMultiGroupMembers call inserts a new row and leaves this one inactive.
-            x_sqlCommand = New OleDbCommand("Update MultiGroupMembers set RecordStatus=0   where EmployeeId =" & EmployeeId & " and MultigroupId= " & MultiGroupId & "")
-            DatabaseConnection.MyExecuteNonQuery(x_sqlCommand)
+            sqlCommand = New OleDbCommand("Update MultiGroupMembers set RecordStatus=0   where EmployeeId =" & EmployeeId & " and MultigroupId= " & MultiGroupId & "")
+            DatabaseConnection.MyExecuteNonQuery(sqlCommand)
         Catch ex As Exception
             objError.Message = ex.Message
         Finally
