@@ -52,14 +52,14 @@ Public Class MultiCardCombinationManagement
 
 
         Try
-            Dim x_DataReader As OleDbDataReader
-            Dim x_sqlCommand As OleDbCommand
+            Dim objDataReader As OleDbDataReader
+            Dim sqlCommand As OleDbCommand
             setupDB()
             ' Only active rows count, and the record's own id is excluded, so an update can keep
             ' its current name. A name held only by deleted rows passes this check.
-            x_sqlCommand = New OleDbCommand("Select MultiCardCombinationId From MultiCardCombinations where MultiCardCombinationName='" & Replace(objMultiCardCombination.MultiCardCombinationName, "'", "''") & "' and MultiCardCombinationId <>" & objMultiCardCombination.MultiCardCombinationId & " and  RecordStatus = 1")
-            x_DataReader = MyExecuteReader(x_sqlCommand)
-            If x_DataReader.Read Then
+            sqlCommand = New OleDbCommand("Select MultiCardCombinationId From MultiCardCombinations where MultiCardCombinationName='" & Replace(objMultiCardCombination.MultiCardCombinationName, "'", "''") & "' and MultiCardCombinationId <>" & objMultiCardCombination.MultiCardCombinationId & " and  RecordStatus = 1")
+            objDataReader = MyExecuteReader(sqlCommand)
+            If objDataReader.Read Then
                 Return "Multi Card Combination already exists."
             End If
         Catch ex As Exception
@@ -81,19 +81,19 @@ Public Class MultiCardCombinationManagement
             Exit Sub
         End If
         Try
-            Dim x_sqlCommand As OleDbCommand
-            Dim x_DataReader As OleDbDataReader
+            Dim sqlCommand As OleDbCommand
+            Dim objDataReader As OleDbDataReader
             setupDB()
 
-			x_sqlCommand = New OleDbCommand("Insert into MultiCardCombinations(MultiCardCombinationName,ControllerId,DoorId,Group1,Group2,Group3,Group4,Group5,RecordStatus) values('" & Replace(Trim(objMultiCardCombination.MultiCardCombinationName), "'", "''") & "','" & objMultiCardCombination.ControllerId & "','" & objMultiCardCombination.DoorId & "','" & objMultiCardCombination.Group1 & "','" & objMultiCardCombination.Group2 & "','" & objMultiCardCombination.Group3 & "','" & objMultiCardCombination.Group4 & "','" & objMultiCardCombination.Group5 & "',1)")
-            MyExecuteNonQuery(x_sqlCommand)
+			sqlCommand = New OleDbCommand("Insert into MultiCardCombinations(MultiCardCombinationName,ControllerId,DoorId,Group1,Group2,Group3,Group4,Group5,RecordStatus) values('" & Replace(Trim(objMultiCardCombination.MultiCardCombinationName), "'", "''") & "','" & objMultiCardCombination.ControllerId & "','" & objMultiCardCombination.DoorId & "','" & objMultiCardCombination.Group1 & "','" & objMultiCardCombination.Group2 & "','" & objMultiCardCombination.Group3 & "','" & objMultiCardCombination.Group4 & "','" & objMultiCardCombination.Group5 & "',1)")
+            MyExecuteNonQuery(sqlCommand)
 
             ' The new id is read back as the highest id in the table. It is copied into the ByRef
             ' object only when a row is returned.
-            x_sqlCommand = New OleDbCommand("Select max(MultiCardCombinationId) From MultiCardCombinations")
-            x_DataReader = MyExecuteReader(x_sqlCommand)
-            If x_DataReader.Read Then
-                objMultiCardCombination.MultiCardCombinationId = x_DataReader.Item(0)
+            sqlCommand = New OleDbCommand("Select max(MultiCardCombinationId) From MultiCardCombinations")
+            objDataReader = MyExecuteReader(sqlCommand)
+            If objDataReader.Read Then
+                objMultiCardCombination.MultiCardCombinationId = objDataReader.Item(0)
             End If
 
         Catch ex As Exception
@@ -111,10 +111,10 @@ Public Class MultiCardCombinationManagement
             Exit Sub
         End If
         Try
-            Dim x_sqlCommand As OleDbCommand
+            Dim sqlCommand As OleDbCommand
             setupDB()
-            x_sqlCommand = New OleDbCommand("Update MultiCardCombinations set MultiCardCombinationName='" & Replace(Trim(objMultiCardCombination.MultiCardCombinationName), "'", "''") & "',ControllerId='" & objMultiCardCombination.ControllerId & "',DoorId='" & Trim(objMultiCardCombination.DoorId) & "',Group1='" & objMultiCardCombination.Group1 & "',Group2= " & objMultiCardCombination.Group2 & ",Group3='" & objMultiCardCombination.Group3 & "',Group4='" & objMultiCardCombination.Group4 & "',Group5='" & objMultiCardCombination.Group5 & "' where MultiCardCombinationId=  " & objMultiCardCombination.MultiCardCombinationId & "")
-            MyExecuteNonQuery(x_sqlCommand)
+            sqlCommand = New OleDbCommand("Update MultiCardCombinations set MultiCardCombinationName='" & Replace(Trim(objMultiCardCombination.MultiCardCombinationName), "'", "''") & "',ControllerId='" & objMultiCardCombination.ControllerId & "',DoorId='" & Trim(objMultiCardCombination.DoorId) & "',Group1='" & objMultiCardCombination.Group1 & "',Group2= " & objMultiCardCombination.Group2 & ",Group3='" & objMultiCardCombination.Group3 & "',Group4='" & objMultiCardCombination.Group4 & "',Group5='" & objMultiCardCombination.Group5 & "' where MultiCardCombinationId=  " & objMultiCardCombination.MultiCardCombinationId & "")
+            MyExecuteNonQuery(sqlCommand)
         Catch ex As Exception
             objError.Message = ex.Message
         Finally
@@ -126,13 +126,13 @@ Public Class MultiCardCombinationManagement
 
     Public Shared Sub DeleteMultiCardCombination(ByVal MultiCardCombinationId As Integer, ByRef objError As Common.ErrorObj)
         Try
-            Dim x_sqlCommand As OleDbCommand
+            Dim sqlCommand As OleDbCommand
             setupDB()
             ' Soft delete. RecordStatus=0 hides the row from every lookup here that filters on
             ' RecordStatus=1, and the stored name gets a prefix. For example, "Main" becomes
             ' "del_Main". Deleting the same id again adds a second prefix.
-            x_sqlCommand = New OleDbCommand("Update MultiCardCombinations set RecordStatus=0, MultiCardCombinationName= 'del_'+ MultiCardCombinationName   where MultiCardCombinationId= " & MultiCardCombinationId & "")
-            MyExecuteNonQuery(x_sqlCommand)
+            sqlCommand = New OleDbCommand("Update MultiCardCombinations set RecordStatus=0, MultiCardCombinationName= 'del_'+ MultiCardCombinationName   where MultiCardCombinationId= " & MultiCardCombinationId & "")
+            MyExecuteNonQuery(sqlCommand)
         Catch ex As Exception
             objError.Message = ex.Message
         Finally
@@ -146,21 +146,21 @@ Public Class MultiCardCombinationManagement
     Public Shared Sub GetMultiCardCombinationDetailsById(ByRef objMultiCardCombination As Master.MultiCardCombination, ByRef objError As Common.ErrorObj)
         Try
             setupDB()
-            Dim x_DataReader As OleDbDataReader
-            Dim x_sqlCommand As New OleDbCommand
+            Dim objDataReader As OleDbDataReader
+            Dim sqlCommand As New OleDbCommand
             ' Only active rows are loaded. If no row matches, the object keeps its previous values
             ' and objError is not set.
-            x_sqlCommand.CommandText = "select * from MultiCardCombinations where MultiCardCombinationId= " & objMultiCardCombination.MultiCardCombinationId & " and RecordStatus=1 "
-            x_DataReader = MyExecuteReader(x_sqlCommand)
-            If x_DataReader.Read Then
-                objMultiCardCombination.MultiCardCombinationName = x_DataReader.Item("MultiCardCombinationName")
-                objMultiCardCombination.ControllerId = x_DataReader.Item("ControllerId")
-                objMultiCardCombination.DoorId = x_DataReader.Item("DoorId")
-                objMultiCardCombination.Group1 = x_DataReader.Item("Group1")
-                objMultiCardCombination.Group2 = x_DataReader.Item("Group2")
-                objMultiCardCombination.Group3 = x_DataReader.Item("Group3")
-                objMultiCardCombination.Group4 = x_DataReader.Item("Group4")
-                objMultiCardCombination.Group5 = x_DataReader.Item("Group5")
+            sqlCommand.CommandText = "select * from MultiCardCombinations where MultiCardCombinationId= " & objMultiCardCombination.MultiCardCombinationId & " and RecordStatus=1 "
+            objDataReader = MyExecuteReader(sqlCommand)
+            If objDataReader.Read Then
+                objMultiCardCombination.MultiCardCombinationName = objDataReader.Item("MultiCardCombinationName")
+                objMultiCardCombination.ControllerId = objDataReader.Item("ControllerId")
+                objMultiCardCombination.DoorId = objDataReader.Item("DoorId")
+                objMultiCardCombination.Group1 = objDataReader.Item("Group1")
+                objMultiCardCombination.Group2 = objDataReader.Item("Group2")
+                objMultiCardCombination.Group3 = objDataReader.Item("Group3")
+                objMultiCardCombination.Group4 = objDataReader.Item("Group4")
+                objMultiCardCombination.Group5 = objDataReader.Item("Group5")
 
             End If
 
@@ -175,15 +175,15 @@ Public Class MultiCardCombinationManagement
 	Public Shared Sub GetMultiCardCombinations(ByRef objdataView As DataView, ByVal DoorId As Integer, ByVal ControllerId As Integer, ByRef objError As Common.ErrorObj)
 		Try
 			setupDB()
-			Dim x_sqlCommand As OleDbCommand
-			Dim x_DataSet As DataSet
-			x_sqlCommand = New OleDbCommand
+			Dim sqlCommand As OleDbCommand
+			Dim objDataSet As DataSet
+			sqlCommand = New OleDbCommand
 			' A row is listed only when both the combination and its controller are active and
 			' both DoorId and ControllerId match.
-			x_sqlCommand.CommandText = "SELECT MultiCardCombinations.MultiCardCombinationId, MultiCardCombinations.MultiCardCombinationName, MultiCardCombinations.ControllerId, MultiCardCombinations.Group1, MultiCardCombinations.Group2, MultiCardCombinations.Group3, MultiCardCombinations.Group4, MultiCardCombinations.Group5, MultiCardCombinations.RecordStatus, Controllers.ControllerName, MultiCardCombinations.DoorId FROM MultiCardCombinations INNER JOIN Controllers ON MultiCardCombinations.ControllerId = Controllers.ControllerId WHERE (((MultiCardCombinations.RecordStatus)=1) AND ((Controllers.RecordStatus)=1)  and MultiCardCombinations.DoorId=" & DoorId & " and  Controllers.ControllerId =" & ControllerId & ")"
-			x_DataSet = New DataSet()
-			MyFill(x_sqlCommand, x_DataSet)
-			objdataView = x_DataSet.Tables(0).DefaultView
+			sqlCommand.CommandText = "SELECT MultiCardCombinations.MultiCardCombinationId, MultiCardCombinations.MultiCardCombinationName, MultiCardCombinations.ControllerId, MultiCardCombinations.Group1, MultiCardCombinations.Group2, MultiCardCombinations.Group3, MultiCardCombinations.Group4, MultiCardCombinations.Group5, MultiCardCombinations.RecordStatus, Controllers.ControllerName, MultiCardCombinations.DoorId FROM MultiCardCombinations INNER JOIN Controllers ON MultiCardCombinations.ControllerId = Controllers.ControllerId WHERE (((MultiCardCombinations.RecordStatus)=1) AND ((Controllers.RecordStatus)=1)  and MultiCardCombinations.DoorId=" & DoorId & " and  Controllers.ControllerId =" & ControllerId & ")"
+			objDataSet = New DataSet()
+			MyFill(sqlCommand, objDataSet)
+			objdataView = objDataSet.Tables(0).DefaultView
 		Catch ex As Exception
 			' On failure objdataView is not assigned, so the caller keeps whatever view it passed
 			' in.
