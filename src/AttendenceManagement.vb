@@ -18,9 +18,9 @@ Public Class AttendenceManagement
             Else
                 varOleDbCommand.CommandText = "select * from ( " & vw_AttendanceLogs & " )  a  where RecordStatus =1 and a.CompanyId In(" & ObjCompanyIdList & ") And " & FilterExpression & " order By AttendanceDate Desc,StringCode,NumericCode"
             End If
-            Dim store_varDataSet As New DataSet
-            MyFill(varOleDbCommand, store_varDataSet)
-            objdataview = store_varDataSet.Tables(0).DefaultView
+            Dim objDataSet As New DataSet
+            MyFill(varOleDbCommand, objDataSet)
+            objdataview = objDataSet.Tables(0).DefaultView
         Catch ex As Exception
             objError.Message = ex.ToString()
         Finally

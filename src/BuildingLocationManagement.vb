@@ -43,9 +43,9 @@ Public Class BuildingLocationManagement
             setupDB()
             Dim varOleDbCommand As New OleDbCommand
             varOleDbCommand.CommandText = "select * from BuildingLocations  where  RecordStatus=1 order by BuildingLocationName "
-            Dim store_varDataSet As New DataSet
-            MyFill(varOleDbCommand, store_varDataSet)
-            objdataView = store_varDataSet.Tables(0).DefaultView
+            Dim objDataSet As New DataSet
+            MyFill(varOleDbCommand, objDataSet)
+            objdataView = objDataSet.Tables(0).DefaultView
         Catch ex As Exception
             objError.Message = ex.Message
         Finally

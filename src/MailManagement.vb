@@ -107,9 +107,9 @@ Public Class MailManagement
 
     Public Shared Function Sendmail(ByVal toMail As String, ByVal subject As String, ByVal Content As String, Optional ByVal IsHTML As Boolean = True, Optional ByVal IsHighPriority As Boolean = False) As String
         Dim ObjMailmsg As MailMessage
-        Dim error_Renamed As String
+        Dim errorMessage As String
 
-        error_Renamed = ""
+        errorMessage = ""
         Dim ObjMailDetails As New eTimeTrackLiteLibrary.Data.Master.MailDetails
         Dim objError As New eTimeTrackLiteLibrary.Data.Common.ErrorObj
         Manage.MailManagement.GetMailDetails(ObjMailDetails, objError)
@@ -147,11 +147,11 @@ Public Class MailManagement
             If ObjMailmsg IsNot Nothing Then
                 ObjMailmsg.Dispose()
             End If
-            error_Renamed = ex.Message
-            Return error_Renamed
+            errorMessage = ex.Message
+            Return errorMessage
         End Try
 
-        Return error_Renamed
+        Return errorMessage
 
     End Function
 
