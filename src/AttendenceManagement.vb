@@ -128,8 +128,8 @@ Public Class AttendenceManagement
             SQLCommand = "SELECT * FROM " + _
                            "  AttendanceLogs " + _
                            " where AttendanceDate=#" & CDate(AttDate).ToString("yyyy-MM-dd") & "#"
-            Dim DataReaderObject As New OleDbCommand(SQLCommand)
-            Dim objDataReader As OleDbDataReader = MyExecuteReader(DataReaderObject)
+            Dim objOleDbCommand As New OleDbCommand(SQLCommand)
+            Dim objDataReader As OleDbDataReader = MyExecuteReader(objOleDbCommand)
             Dim objAttendanceLogs As eTimeTrackLiteLibrary.Data.Master.AttendenceLogs
             While objDataReader.Read
                 objAttendanceLogs = New eTimeTrackLiteLibrary.Data.Master.AttendenceLogs

@@ -8,11 +8,11 @@ Public Class ControllerHolidayManagement
     Public Shared Sub GetControllerHolidays(ByRef objdataView As DataView, ByRef objError As Data.Common.ErrorObj)
         Try
             setupDB()
-            Dim daCont As New OleDb.OleDbCommand
+            Dim cmdCont As New OleDb.OleDbCommand
             Dim dsCont As DataSet
-            daCont.CommandText = "select * from ControllerHolidays  where  RecordStatus=1 order by HolidayName"
+            cmdCont.CommandText = "select * from ControllerHolidays  where  RecordStatus=1 order by HolidayName"
             dsCont = New DataSet
-            MyFill(daCont, dsCont)
+            MyFill(cmdCont, dsCont)
             objdataView = dsCont.Tables(0).DefaultView
         Catch ex As Exception
             objError.Message = ex.Message

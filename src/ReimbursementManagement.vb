@@ -19,12 +19,12 @@ Public Class ReimbursementManagement
             objCommand.Parameters.AddWithValue("@ReimbursementReason", If(objReimbursement.ReimbursementReason, ""))
             objCommand.Parameters.AddWithValue("@Remarks", If(objReimbursement.Remarks, ""))
             MyExecuteNonQuery(objCommand)
-            Dim MaximReimbursementId As OleDbDataReader
+            Dim objReader As OleDbDataReader
             Dim objCommand2 As OleDbCommand
             objCommand2 = New OleDbCommand("Select max(ReimbursementId) From Reimbursements")
-            MaximReimbursementId = MyExecuteReader(objCommand2)
-            If MaximReimbursementId.Read() Then
-                objReimbursement.ReimbursementId = CInt(MaximReimbursementId(0))
+            objReader = MyExecuteReader(objCommand2)
+            If objReader.Read() Then
+                objReimbursement.ReimbursementId = CInt(objReader(0))
             End If
         Catch ex As Exception
             objError.Message = ex.Message
