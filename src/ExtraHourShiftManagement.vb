@@ -64,7 +64,7 @@ Public Class ExtraHourShiftManagement
                 If CDate(objExtraHourShift.MultiShiftdate) < CDate(objExtraHourShift.CompensatedDate) Then
 
 
-                    If Math.Abs(DateDiff(DateInterval.Day, CDate(objExtraHourShift.MultiShiftdate), CDate(objExtraHourShift.CompensatedDate))) <= CInt(objMasterSettings.ExtraHourShiftExpires) Then
+                    If Math.Abs(DateDiff(DateInterval.Day, CDate(objExtraHourShift.MultiShiftdate), CDate(objExtraHourShift.CompensatedDate))) <= objMasterSettings.ExtraHourShiftExpires Then
 
                         Dim oCmd As New OleDb.OleDbCommand("Update  ExtraHourshift set MultiShiftdate='" & CDate(objExtraHourShift.MultiShiftdate).ToString("yyyy-MM-dd") & "',EmployeeId='" & CInt(objExtraHourShift.EmployeeId) & "',OnBehalfEmployeeId='" & CInt(objExtraHourShift.OnBehalfEmployeeId) & "',Remarks='" & Replace(objExtraHourShift.Remarks, "'", "''") & "',IsCompensated=" & objExtraHourShift.IsCompensated & " , CompensatedDate='" & CDate(objExtraHourShift.CompensatedDate).ToString("yyyy-MM-dd") & "' where ExtraHourshiftId=" & objExtraHourShift.ExtraHourshiftId & " ")
                         MyExecuteNonQuery(oCmd)
