@@ -18,9 +18,9 @@ Public Class AttendenceManagement
             Else
                 varOleDbCommand.CommandText = "select * from ( " & vw_AttendanceLogs & " )  a  where RecordStatus =1 and a.CompanyId In(" & ObjCompanyIdList & ") And " & FilterExpression & " order By AttendanceDate Desc,StringCode,NumericCode"
             End If
-            Dim store_varDataSet As New DataSet
-            MyFill(varOleDbCommand, store_varDataSet)
-            objdataview = store_varDataSet.Tables(0).DefaultView
+            Dim objDataSet As New DataSet
+            MyFill(varOleDbCommand, objDataSet)
+            objdataview = objDataSet.Tables(0).DefaultView
         Catch ex As Exception
             objError.Message = ex.ToString()
         Finally
@@ -128,8 +128,8 @@ Public Class AttendenceManagement
             SQLCommand = "SELECT * FROM " + _
                            "  AttendanceLogs " + _
                            " where AttendanceDate=#" & CDate(AttDate).ToString("yyyy-MM-dd") & "#"
-            Dim DataReaderObject As New OleDbCommand(SQLCommand)
-            Dim objDataReader As OleDbDataReader = MyExecuteReader(DataReaderObject)
+            Dim objOleDbCommand As New OleDbCommand(SQLCommand)
+            Dim objDataReader As OleDbDataReader = MyExecuteReader(objOleDbCommand)
             Dim objAttendanceLogs As eTimeTrackLiteLibrary.Data.Master.AttendenceLogs
             While objDataReader.Read
                 objAttendanceLogs = New eTimeTrackLiteLibrary.Data.Master.AttendenceLogs
