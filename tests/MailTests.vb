@@ -31,8 +31,8 @@ Public Class MailTests
         Assert.Equal({"a@b.com", "127.0.0.1", "2525", "u", objMail.SMTPPassword},
                      {objRead.email, objRead.SMTPHost, objRead.Port, objRead.SMTPUserName, objRead.SMTPPassword})
         Assert.False(objRead.EnableSSL)
-        Dim objRow As DataTable = TestDatabase.Query(FileName, "select count(*) as n, max(EnableSSL * 1) as ssl from MailDetails")
-        Assert.Equal({1L, 0L}, {objRow.Rows(0)("n"), objRow.Rows(0)("ssl")})
+        Dim objTable As DataTable = TestDatabase.Query(FileName, "select count(*) as n, max(EnableSSL * 1) as ssl from MailDetails")
+        Assert.Equal({1L, 0L}, {objTable.Rows(0)("n"), objTable.Rows(0)("ssl")})
 
         objMail.EnableSSL = True
         Assert.Equal("", Saved(objMail))
