@@ -1116,8 +1116,8 @@ Public Class CalculateAttendenceManagement
             ' not need to again fire does attendncelogid until save functionality save it
             If objAttendenceLogs.AttendanceLogId = 0 Then
                 ' 0 still means no row exists, and an insert follows.
-                Dim ObjaERR As New eTimeTrackLiteLibrary.Data.Common.ErrorObj
-                objAttendenceLogs.AttendanceLogId = AttendenceManagement.GetAttLogIdByEmployeeIdAndAttDate(objAttendenceLogs.EmployeeId, objAttendenceLogs.AttendanceDate, ObjaERR)
+                Dim objError As New eTimeTrackLiteLibrary.Data.Common.ErrorObj
+                objAttendenceLogs.AttendanceLogId = AttendenceManagement.GetAttLogIdByEmployeeIdAndAttDate(objAttendenceLogs.EmployeeId, objAttendenceLogs.AttendanceDate, objError)
             End If
 
             'Insert or update records accordingly
