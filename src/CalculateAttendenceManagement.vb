@@ -157,8 +157,8 @@ Public Class CalculateAttendenceManagement
             Do While dtMonth.Year * 12 + dtMonth.Month <= ToDate1.Year * 12 + ToDate1.Month
                 strSql = vw_LogRecords
                 mydatatable = New DataTable
-                rsMonth = Convert.ToDateTime(dtMonth).Month
-                rsYear = Convert.ToDateTime(dtMonth).Year
+                rsMonth = dtMonth.Month
+                rsYear = dtMonth.Year
                 ' The month is not zero-padded: March gives "DeviceLogs_3_" followed by the year.
                 Tablename = rsMonth & "_" & rsYear
                 Tablename = "DeviceLogs_" & Tablename
@@ -1070,7 +1070,7 @@ Public Class CalculateAttendenceManagement
                 ' And/Or here act bitwise on mixed Boolean and Integer, where True is -1. Example:
                 ' True And (1 Or 0) And True And True gives 1, which is nonzero. The result is 0
                 ' as soon as any part is False or both WO and H are 0.
-                IsPreDayStatusChangeToAbsent = objAttendenceLogs.PrevdayIsAbsent And (objAttendenceLogs.Holiday Or objAttendenceLogs.WeeklyOff) And (objAttendenceLogs.Present = 0) And Not CBool(objAttendenceLogs.IsOnLeave)
+                IsPreDayStatusChangeToAbsent = objAttendenceLogs.PrevdayIsAbsent And (objAttendenceLogs.Holiday Or objAttendenceLogs.WeeklyOff) And (objAttendenceLogs.Present = 0) And Not objAttendenceLogs.IsOnLeave
                 If IsPreDayStatusChangeToAbsent <> 0 Then
                     objAttendenceLogs.Absent = 1
                     objAttendenceLogs.Status = "Absent"
@@ -1082,7 +1082,7 @@ Public Class CalculateAttendenceManagement
             End If
 
             'If present day is marked absent by continous late day logic then half or full day is marked as absent
-            If objAttendenceLogs.MarkAsAbsentForContiousdays = True And (objAttendenceLogs.Holiday = 0 And objAttendenceLogs.WeeklyOff = 0 And Not CBool(objAttendenceLogs.IsOnLeave) And ContinousLateCount >= objAttendenceLogs.ContiousLateDays And objAttendenceLogs.Present = 1) Then
+            If objAttendenceLogs.MarkAsAbsentForContiousdays = True And (objAttendenceLogs.Holiday = 0 And objAttendenceLogs.WeeklyOff = 0 And Not objAttendenceLogs.IsOnLeave And ContinousLateCount >= objAttendenceLogs.ContiousLateDays And objAttendenceLogs.Present = 1) Then
                 If (objAttendenceLogs.AbsentDayType = "Half Day") Then
                     objAttendenceLogs.Absent = objAttendenceLogs.Absent + 0.5
                     objAttendenceLogs.Present = objAttendenceLogs.Present - 0.5
@@ -2019,7 +2019,7 @@ SearchNextPunchout1:
 
 
         'Check for min OT
-        If OverTime < CInt(objCategory.MinOT) Then
+        If OverTime < objCategory.MinOT Then
             ' Below MinOT no overtime is kept and Duration keeps those minutes. Example: MinOT 30
             ' and 20 extra minutes gives OT 0.
             objAttendanceLog.OverTime = 0
@@ -2031,7 +2031,7 @@ SearchNextPunchout1:
         'check for max ot
         If objCategory.MaxOT <> 0 Then
             If objAttendanceLog.OverTime > CDbl(objCategory.MaxOT) Then
-                objAttendanceLog.OverTime = CInt(objCategory.MaxOT)
+                objAttendanceLog.OverTime = objCategory.MaxOT
             End If
 
         End If
@@ -2293,8 +2293,8 @@ SearchNextPunchout1:
                 'comman device log for all month
                 Dim dtMonth As Date = FromDate
                 Do While dtMonth.Year * 12 + dtMonth.Month <= ToDate.Year * 12 + ToDate.Month
-                    Dim rsMonth As Integer = Convert.ToDateTime(dtMonth).Month
-                    Dim rsYear As Integer = Convert.ToDateTime(dtMonth).Year
+                    Dim rsMonth As Integer = dtMonth.Month
+                    Dim rsYear As Integer = dtMonth.Year
                     Dim Tablename As String = rsMonth & "_" & rsYear
                     Tablename = "DeviceLogs_" & Tablename
                     Objcmd = New OleDbCommand("delete FROM " + Tablename + " WHERE DeviceLogId   in (SELECT     Min(b.DeviceLogId) FROM   (SELECT     UserId, LogDate FROM(SELECT     COUNT(1) AS S, UserId, LogDate FROM          " + Tablename + " where " + FilterExpression + "  GROUP BY UserId, LogDate  ) a WHERE      S <> 1) a LEFT OUTER JOIN " + Tablename + " b ON a.UserId = b.UserId AND a.LogDate = b.LogDate GROUP BY b.UserId,b.LogDate)")
