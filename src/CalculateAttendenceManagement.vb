@@ -992,8 +992,7 @@ Public Class CalculateAttendenceManagement
         ' off or holiday all worked minutes move to OverTime and Duration becomes 0, unless OT is
         ' not applicable.
         If ObjAttendanceLog.Holiday = 1 Or ObjAttendanceLog.WeeklyOff = 1 Then
-            Dim var As String = ObjCategory.OvertimeFormula
-            If var = "OT Not Applicable" Then
+            If ObjCategory.OvertimeFormula = "OT Not Applicable" Then
                 ObjAttendanceLog.OverTime = 0
             Else
                 'Here this statement is done bcoz on holiday and weekly off all duration is added in Over over time and duration becomes zero.
@@ -1315,8 +1314,7 @@ Public Class CalculateAttendenceManagement
             DVEmpRoster = New DataView(GlobalDataSet.Tables("EmpShiftFromRosters"), "ShiftId = " & Shiftid, "", DataViewRowState.CurrentRows)
             If DVEmpRoster.Count > 0 Then
 
-                Dim dtEmpRoster As DataTable = GlobalDataSet.Tables("EmpShiftFromRosters")
-                Dim DVEmpRosterShift As DataView = New DataView(dtEmpRoster, "ShiftDate = #" & CDate(AttendanceDate).ToString("yyyy-MM-dd") & "# and ShiftId=" & Shiftid & " and EmployeeId=" & EmployeeId, "", DataViewRowState.CurrentRows)
+                Dim DVEmpRosterShift As DataView = New DataView(GlobalDataSet.Tables("EmpShiftFromRosters"), "ShiftDate = #" & CDate(AttendanceDate).ToString("yyyy-MM-dd") & "# and ShiftId=" & Shiftid & " and EmployeeId=" & EmployeeId, "", DataViewRowState.CurrentRows)
                 If DVEmpRosterShift.Count = 1 Then
                     Shiftid = DVEmpRosterShift(0).Item("ShiftId")
                 Else
